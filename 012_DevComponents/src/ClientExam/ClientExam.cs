@@ -1,0 +1,16 @@
+using System.Windows.Forms;
+using ClientShell;
+using ExamControlLib;
+using FileTransferDll;
+
+namespace ClientExam
+{
+   // delegate for command response
+   public delegate void ServerCommandResponseDelegate (string szResponse);
+
+   // delegate for status notification event handler
+   public delegate void StatusUpdateEventHandler (object sender, StatusUpdateEventArgs e);
+
+   // delegate for EventMessageBox text and return value from window
+   public delegate string delMessageToSend (object sender, ClientMessageEventArgs e);
+}

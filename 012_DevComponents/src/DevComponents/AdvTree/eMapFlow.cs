@@ -1,0 +1,32 @@
+using System.Runtime.InteropServices;
+
+namespace DevComponents.AdvTree
+{
+   /// <summary>
+   /// Specifies the orientation of nodes when using Diagram layout.
+   /// </summary>
+   [ComVisible (true)]
+      public enum eMapFlow
+   {
+      /// <summary>
+      /// Spread nodes to both sides.
+      /// </summary>
+      Spread,
+      /// <summary>
+      /// Layouts nodes from top to bottom.
+      /// </summary>
+      TopToBottom,
+      /// <summary>
+      /// Layouts nodes from bottom to top.
+      /// </summary>
+      BottomToTop,
+      /// <summary>
+      /// Layouts nodes from left to right.
+      /// </summary>
+      LeftToRight,
+      /// <summary>
+      /// Layouts nodes from right to left.
+      /// </summary>
+      RightToLeft,
+   }
+}
