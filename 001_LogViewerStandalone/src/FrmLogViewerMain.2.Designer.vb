@@ -1,6 +1,7 @@
 Partial Class FrmLogViewerMain
     Inherits DevComponents.DotNetBar.Office2007Form
 
+    Private components As System.ComponentModel.IContainer
     Friend WithEvents PanelEx1 As DevComponents.DotNetBar.PanelEx
     Friend WithEvents GroupPanel As DevComponents.DotNetBar.PanelEx
     Friend WithEvents HeaderPanel As DevComponents.DotNetBar.PanelEx

@@ -126,7 +126,7 @@ Partial Public Class FrmLogViewerMain
         Else
             Try
                 Dim pd As New PrintDialog
-                PrintDocument_entries.DefaultPageSettings.Landscape = True
+                PrintDocument_violations.DefaultPageSettings.Landscape = True
                 pd.Document = PrintDocument_violations
                 If pd.ShowDialog = Windows.Forms.DialogResult.OK Then
                     ' The skip threshold outlives a print job, so it has to be reset before every
@@ -381,6 +381,9 @@ Partial Public Class FrmLogViewerMain
         LogFilesLocation = cmdLine.Split("|"c)(1)
         LogViewerServer.LogFileDirectory = LogFilesLocation
         InvokeLabel = Label1
+        ' Label1 is hidden, and Mono gives a hidden control no handle of its own; without one its
+        ' InvokeRequired is False on every thread, so the handle is made here, on this thread.
+        Label1.Handle.ToString()
         ' Must run before the GetPhrase calls below so every caption comes out in the chosen
         ' language.
         myLanguageResources.SystemSetLanguage(iLanguage)

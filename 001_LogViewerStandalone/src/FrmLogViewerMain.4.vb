@@ -105,15 +105,15 @@ Partial Public Class FrmLogViewerMain
         ShowAllComputersForUserAndDate
         ShowAllLogonTimesForComputerUserAndDate
         ShowUserSummaryAndLogs
-        DoSearch
-        DoReport
+        Search
+        Report
     End Enum
 
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
         LogFunctionCall("btnExport_Click")
         Try
             ' Level 0 is a date node. A level 3 node has a four-part path, which ExportUserLogs
-            ' reads as date, computer, user and logon time. A missing selection or a failed write
+            ' reads as date, user, computer and logon time. A missing selection or a failed write
             ' throws, and the empty Catch below drops it without any message.
             If Me.tvDates.SelectedNode.Level = 0 Then
                 Me.ExportTodaysViolations()
@@ -238,8 +238,8 @@ Partial Public Class FrmLogViewerMain
 
         strLineArray = Me.tvDates.SelectedNode.FullPath.Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
         strDate = strLineArray(0)
-        strPC = strLineArray(1)
-        strUser = strLineArray(2)
+        strPC = strLineArray(2)
+        strUser = strLineArray(1)
 
         ' The path must have at least four parts or this index throws; the caller only calls this
         ' for level 3 nodes.

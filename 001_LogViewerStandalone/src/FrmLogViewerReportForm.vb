@@ -373,12 +373,12 @@ Public Class FrmLogViewerReportForm
         ' Any failure while setting these captions leaves the remaining designer texts in place
         ' and does not stop the load.
         Try
-            Me.ComboBox_report1.Items.Item(0).text = myLanguageResources.GetPhrase("No Report", Nothing)
-            Me.ComboBox_report1.Items.Item(1).text = myLanguageResources.GetPhrase("Most Visited Websites", Nothing)
-            Me.ComboBox_report1.Items.Item(2).text = myLanguageResources.GetPhrase("Most Used Software", Nothing)
-            Me.ComboBox_report1.Items.Item(3).text = myLanguageResources.GetPhrase("Most Used PCs", Nothing)
-            Me.ComboBox_report1.Items.Item(4).text = myLanguageResources.GetPhrase("Most Frequent User Logons", Nothing)
-            Me.ComboBox_report1.Items.Item(5).text = myLanguageResources.GetPhrase("Longest Time Used (Window caption)", Nothing)
+            Me.ComboBox_report1.Items.Item(0) = myLanguageResources.GetPhrase("No Report", Nothing)
+            Me.ComboBox_report1.Items.Item(1) = myLanguageResources.GetPhrase("Most Visited Websites", Nothing)
+            Me.ComboBox_report1.Items.Item(2) = myLanguageResources.GetPhrase("Most Used Software", Nothing)
+            Me.ComboBox_report1.Items.Item(3) = myLanguageResources.GetPhrase("Most Used PCs", Nothing)
+            Me.ComboBox_report1.Items.Item(4) = myLanguageResources.GetPhrase("Most Frequent User Logons", Nothing)
+            Me.ComboBox_report1.Items.Item(5) = myLanguageResources.GetPhrase("Longest Time Used (Window caption)", Nothing)
             Me.ComboBox_report1.Items.Item(6).text = myLanguageResources.GetPhrase("Most Common Window Caption", Nothing)
         Catch ex As Exception
 

@@ -170,4 +170,31 @@ Module modMain
             Return ""
         End Try
     End Function
+
+    ''' <summary>
+    ''' Runs one search on the main window's worker thread; the results go to pForm.AppendSearchResultsToUI.
+    ''' </summary>
+    Public Sub DoSearch(ByVal pForm As frmLogViewerSearchForm, ByVal pWhat As String, ByVal pWhere As LogViewerDll.Enums.SearchOption, ByVal pDateFrom As String, ByVal pDateTo As String, ByVal pTimeFrom As String, ByVal pTimeTo As String, ByVal pType As LogViewerDll.Enums.SearchType)
+        If FrmLogViewerMain.ShowWaitForm(pForm) Then
+            StartOperation(New Object() {FrmLogViewerMain.EnumOperation.Search, pForm, pWhat, pWhere, pDateFrom, pDateTo, pTimeFrom, pTimeTo, pType})
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Runs one report on the main window's worker thread; the results go to the report form. The
+    ''' flags say whether term 1 (user) and term 2 (PC) must match exactly.
+    ''' </summary>
+    Public Sub ExecuteReport(ByVal pWhat As LogViewerDll.Enums.SearchOption, ByVal pTerm1 As String, ByVal pTerm2 As String, ByVal pStartDate As String, ByVal pEndDate As String, ByVal pStartTime As String, ByVal pEndTime As String, ByVal pExact1 As Boolean, ByVal pExact2 As Boolean)
+        If FrmLogViewerMain.ShowWaitForm(FrmLogViewerReportForm) Then
+            FrmLogViewerMain.WaitingForReport = True
+            StartOperation(New Object() {FrmLogViewerMain.EnumOperation.Report, FrmLogViewerReportForm, 0, pWhat, pStartDate, pEndDate, pStartTime, pEndTime, pTerm1, pTerm2, pExact1, pExact2})
+        End If
+    End Sub
+
+    Private Sub StartOperation(ByVal pParams As Object())
+        Dim worker As New System.Threading.Thread(AddressOf FrmLogViewerMain.PerformOperationThread)
+        worker.IsBackground = True
+        FrmLogViewerMain.WorkerThread = worker
+        worker.Start(pParams)
+    End Sub
 End Module

@@ -7,9 +7,9 @@ using System.Windows.Forms;
 using System.IO;
 using examdata.client.examProperties;
 using examdata.client.examProperties.answers;
-using examdata.client.examProperties.answers.DropDown;
-using examdata.client.examProperties.answers.PaletteConfig;
-using examdata.client.examProperties.answers.Match;
+using static examdata.client.examProperties.answers.DropDown;
+using static examdata.client.examProperties.answers.PaletteConfig;
+using static examdata.client.examProperties.answers.Match;
 using LanviRo;
 
 

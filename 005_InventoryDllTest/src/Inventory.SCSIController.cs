@@ -95,7 +95,7 @@ namespace InventoryDllTest
 
         /// <summary>
         /// Sets one field by item name, compared after upper-casing against the enum member names.
-        /// MAXTRANSFERATE is matched as spelled in the enum. Unknown names are ignored.
+        /// Unknown names are ignored.
         /// </summary>
         public override void SetSingleInfo(string s, string val)
         {
@@ -124,7 +124,7 @@ namespace InventoryDllTest
             {
                 _strManufacturer = val;
             }
-            if (s == EInventoryItem_SCSICONTROLLER.MAXTRANSFERATE.ToString())
+            if (s == EInventoryItem_SCSICONTROLLER.MAXTRANSFERRATE.ToString())
             {
                 _strMaxTransferRate = val;
             }

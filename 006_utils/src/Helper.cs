@@ -137,13 +137,13 @@ namespace utils
 
         /// <summary>
         /// Returns three frames from the current stack trace, skipping the first three lines, which
-        /// belong to the trace and this helper. It splits on the second character of NewLine ('\n'
-        /// on Windows), so each line keeps its trailing '\r'.
+        /// belong to the trace and this helper. It splits on '\n', so on Windows each line keeps its
+        /// trailing '\r'.
         /// </summary>
         public static string getStackTrace()
         {
             string stack = System.Environment.StackTrace;
-            string[] stackLines = stack.Split(Environment.NewLine.ToCharArray()[1]);
+            string[] stackLines = stack.Split('\n');
             return "\n" + string.Join("\n", stackLines[3], stackLines[4], stackLines[5]);
         }
     }

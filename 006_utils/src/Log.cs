@@ -17,9 +17,12 @@ namespace utils
         /// <summary>
         /// Place where all the logging file settings are.
         /// </summary>
-        public const string LogFileLocation = @"C:/Exam.Logging"; 
+        public static readonly string LogFileLocation = Root + "Exam.Logging";
 
-        public const string ErrorLoggingFile = @"C:/TaltetraCriticalErrors.txt";
+        public static readonly string ErrorLoggingFile = Root + "TaltetraCriticalErrors.txt";
+
+        /// <summary>Folder of the log files: C:/ on Windows, the temp folder elsewhere.</summary>
+        public static string Root { get { return Path.DirectorySeparatorChar == '\\' ? @"C:/" : Path.GetTempPath(); } }
 
         /// <summary>
         /// Used when a config category lists no levels, so that it logs everything.
@@ -53,7 +56,7 @@ namespace utils
 
         private static void LogLog(string text)
         {
-            File.AppendAllText(@"C:/loglog.txt", text + Environment.NewLine);
+            File.AppendAllText(Root + "loglog.txt", text + Environment.NewLine);
         }
 
         static Log staticLog = null;
@@ -214,7 +217,7 @@ namespace utils
                                                 readCatName = r.Value;
                                                 break;
                                             case "Levels":
-                                                Array levels = Enum.GetValues(typeof(LogLevel));
+                                                Array levels = System.Linq.Enumerable.ToArray(System.Linq.Enumerable.Distinct((LogLevel[])Enum.GetValues(typeof(LogLevel))));
                                                 char[] chLevels = r.Value.ToCharArray();
 
                                                 // -1 so that we don't get LogLevel.None being read in.

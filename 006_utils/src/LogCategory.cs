@@ -69,9 +69,9 @@ namespace utils
 
             DateTime dtDate = DateTime.Today;
             
-            // For example, FileName "exam" on the client gives C:/taltetraClient_exam_2024-01-31.log
+            // For example, FileName "exam" on the client gives <Log.Root>taltetraClient_exam_2024-01-31.log
             // for that date.
-            filenameFullLogPath = String.Format("{0}_{1}.log", @"C:/taltetra" + szApp + "_" + _FileName, dtDate.ToString("yyyy-MM-dd"));
+            filenameFullLogPath = String.Format("{0}_{1}.log", Log.Root + "taltetra" + szApp + "_" + _FileName, dtDate.ToString("yyyy-MM-dd"));
         }
 
         /// <summary>

@@ -50,7 +50,19 @@ namespace utils
         /// <summary>
         /// Impersonation
         /// </summary>
-        Impersonate = 128
+        Impersonate = 128,
+
+		// Other names the parts log with, each the same value as one of the levels above.
+		DEBUG = Verbose, DEBUG_MESSAGE = Verbose, Debug = Verbose, EXTENDEDINFO = Verbose, FINE = Verbose,
+		FULLDETAILS = Verbose, FUNCTIONCALLS = Verbose, FUNCTIONCALLSHI = Verbose, FUNCTION_DIVING = Verbose,
+		FUNCTION_TRACE = Verbose, INFO = Verbose, INFORM = Verbose, Info = Verbose, LOGDEBUG = Verbose,
+		LOGINFO = Verbose, LOGVERBOSE = Verbose, LOGTOSCREEN = Verbose, PROD = Verbose, TRACE = Verbose,
+		VerboseMed = Verbose, ALWAYS = Verbose, INITONLYERROR = Verbose, WARN = Verbose, WARNING = Verbose,
+		WARNING_MESSAGE = Verbose, Warning = Verbose, logANNOUNCE = Verbose, logINFORM = Verbose, logWARN = Verbose,
+		loglevel_2_keywarnings = Verbose, loglevel_3_functionparameters = Verbose, loglevel_4_functionenterexit = Verbose,
+		Critical = Error, ERROR = Error, ERROR_MESSAGE = Error, FUNCTIONFAILURE = Error, LOGERROR = Error,
+		SEVERE = Error, logCRIT = Error, loglevel_1_errors = Error, Exception = Error,
+		Transport = Comms
 	}
 
 }

@@ -14,17 +14,41 @@ Imports System.Timers
 Public Class clsNamedPipes
 
 #Region " Windows API "
+    ' The Win32 pipe calls below are not to be had off Windows. Each one that the class calls is
+    ' kept by name over System.IO.Pipes in byte mode (message mode and WaitForPipeDrain throw on
+    ' Mono); a handle is a key into s_Pipes, -1 meaning none.
+    Private Shared s_Pipes As New Dictionary(Of Integer, PipeStream)
+    Private Shared s_LastHandle As Integer = 0
+
+    Private Shared Function AddPipe(ByVal pStream As PipeStream) As Integer
+        SyncLock s_Pipes
+            s_LastHandle += 1
+            s_Pipes(s_LastHandle) = pStream
+            Return s_LastHandle
+        End SyncLock
+    End Function
+
+    Private Shared Function Pipe(ByVal pHandle As Integer) As PipeStream
+        SyncLock s_Pipes
+            Return If(s_Pipes.ContainsKey(pHandle), s_Pipes(pHandle), Nothing)
+        End SyncLock
+    End Function
+
+    Private Shared Function BareName(ByVal pPipeName As String) As String
+        Return pPipeName.Replace("\\.\pipe\", "")
+    End Function
     Private Const SECURITY_DESCRIPTOR_REVISION As Integer = 1
     Private Const SECURITY_DESCRIPTOR_MIN_LENGTH As Integer = 20
     Private Const GPTR As Long = &H40
 
 
 
-    <DllImport("ADVAPI32.dll", CharSet:=CharSet.Auto, SetLastError:=True)>
-    Private Shared Function ConvertStringSecurityDescriptorToSecurityDescriptor(<MarshalAs(UnmanagedType.VBByRefStr)> ByRef StringSecurityDescriptor As String,
+    ''' <summary>Windows security descriptors have no place here: 0, so the pipe keeps the default security.</summary>
+    Private Shared Function ConvertStringSecurityDescriptorToSecurityDescriptor(ByRef StringSecurityDescriptor As String,
                                                                              ByVal StringSDRevision As Integer,
                                                                              ByRef SecurityDescriptor As IntPtr,
                                                                              ByRef SecurityDescriptorSize As Integer) As Integer
+        Return 0
     End Function
 
     Private Declare Function InitializeSecurityDescriptor Lib "advapi32.dll" (ByVal pSecurityDescriptor As Integer,
@@ -69,7 +93,7 @@ Public Class clsNamedPipes
     Private m_WindowsVersion As Integer = System.Environment.OSVersion.Version.Major
 
     'Functions
-    Private Declare Function CreateNamedPipe Lib "kernel32" Alias "CreateNamedPipeA" (ByVal lpName As String,
+    Private Shared Function CreateNamedPipe(ByVal lpName As String,
                                                      ByVal dwOpenMode As Integer,
                                                      ByVal dwPipeMode As Integer,
                                                      ByVal nMaxInstances As Integer,
@@ -77,28 +101,54 @@ Public Class clsNamedPipes
                                                      ByVal nInBufferSize As Integer,
                                                      ByVal nDefaultTimeOut As Integer,
                                                      ByRef lpSecurityAttributes As SECURITY_ATTRIBUTES) As Integer
+        Return AddPipe(New NamedPipeServerStream(BareName(lpName), PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances, PipeTransmissionMode.Byte, PipeOptions.WriteThrough))
+    End Function
 
 
-    Private Declare Function ConnectNamedPipe Lib "kernel32" (ByVal hNamedPipe As Integer,
+    Private Shared Function ConnectNamedPipe(ByVal hNamedPipe As Integer,
                                                   ByVal lpOverlapped As Integer) As Integer
+        CType(Pipe(hNamedPipe), NamedPipeServerStream).WaitForConnection()
+        Return 1
+    End Function
 
-    Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
+    Private Shared Function CloseHandle(ByVal hObject As Integer) As Integer
+        Dim stream As PipeStream = Pipe(hObject)
+        If stream Is Nothing Then Return 0
+        SyncLock s_Pipes
+            s_Pipes.Remove(hObject)
+        End SyncLock
+        stream.Dispose()
+        Return 1
+    End Function
 
-    Private Declare Function WriteFile Lib "kernel32" (ByVal hFile As Integer,
-                                             ByRef lpBuffer As Byte,
+    Private Shared Function WriteFile(ByVal hFile As Integer,
+                                             ByVal lpBuffer() As Byte,
                                             ByVal nNumberOfBytesToWrite As Integer,
                                              ByRef lpNumberOfBytesWritten As Integer,
                                              ByVal lpOverlapped As Integer) As Integer
+        Pipe(hFile).Write(lpBuffer, 0, nNumberOfBytesToWrite)
+        lpNumberOfBytesWritten = nNumberOfBytesToWrite
+        Return 1
+    End Function
 
-    Private Declare Function ReadFile Lib "kernel32" (ByVal hFile As Integer,
-                                           ByRef lpBuffer As Byte,
+    Private Shared Function ReadFile(ByVal hFile As Integer,
+                                           ByVal lpBuffer() As Byte,
                                           ByVal nNumberOfBytesToRead As Integer,
                                            ByRef lpNumberOfBytesRead As Integer,
                                            ByVal lpOverlapped As Integer) As Integer
+        lpNumberOfBytesRead = Pipe(hFile).Read(lpBuffer, 0, nNumberOfBytesToRead)
+        Return 1
+    End Function
 
-    Private Declare Function FlushFileBuffers Lib "kernel32" (ByVal hFile As Integer) As Integer
+    Private Shared Function FlushFileBuffers(ByVal hFile As Integer) As Integer
+        Pipe(hFile).Flush()
+        Return 1
+    End Function
 
-    Private Declare Function DisconnectNamedPipe Lib "kernel32" (ByVal hNamedPipe As Integer) As Integer
+    ''' <summary>CloseHandle ends the connection with the stream.</summary>
+    Private Shared Function DisconnectNamedPipe(ByVal hNamedPipe As Integer) As Integer
+        Return 1
+    End Function
 
     Private Declare Function CallNamedPipe Lib "kernel32" Alias "CallNamedPipeA" (ByVal lpNamedPipeName As String,
                                                    ByRef lpInBuffer As Byte,
@@ -109,32 +159,56 @@ Public Class clsNamedPipes
                                                   ByVal nTimeOut As Integer) As Integer
 
 
-    Private Declare Function TransactNamedPipe Lib "kernel32" (ByVal hFile As Integer,
-                                                       ByRef lpInBuffer As Byte,
+    ''' <summary>Writes the message, then reads the reply until the server closes or lpOutBuffer is full.</summary>
+    Private Shared Function TransactNamedPipe(ByVal hFile As Integer,
+                                                       ByVal lpInBuffer() As Byte,
                                                        ByVal nInBufferSize As Integer,
-                                                       ByRef lpOutBuffer As Byte,
+                                                       ByVal lpOutBuffer() As Byte,
                                                        ByVal nOutBufferSize As Integer,
                                                        ByRef lpBytesRead As Integer,
                                                        ByVal lpOverlapped As Integer) As Integer
+        Dim stream As PipeStream = Pipe(hFile)
+        stream.Write(lpInBuffer, 0, nInBufferSize)
+        lpBytesRead = 0
+        Dim count As Integer = -1
+        While count <> 0 AndAlso lpBytesRead < nOutBufferSize
+            count = stream.Read(lpOutBuffer, lpBytesRead, nOutBufferSize - lpBytesRead)
+            lpBytesRead += count
+        End While
+        Return 1
+    End Function
 
-    Private Declare Function SetNamedPipeHandleState Lib "kernel32" (ByVal lpNamedPipeName As Integer,
+    ''' <summary>The pipes stay in byte mode.</summary>
+    Private Shared Function SetNamedPipeHandleState(ByVal lpNamedPipeName As Integer,
                                                     ByRef lpMode As Integer,
                                                     ByVal lpMaxCollectionCount As Integer,
                                                     ByVal lpCollectDataTimeout As Integer) As Integer
+        Return 1
+    End Function
 
-    Private Declare Function WaitNamedPipe Lib "kernel32.dll" Alias "WaitNamedPipeA" (ByVal lpNamedPipeName As String,
+    ''' <summary>Waits the time out; CreateFile then tries again.</summary>
+    Private Shared Function WaitNamedPipe(ByVal lpNamedPipeName As String,
                                           ByVal nTimeOut As Integer) As Integer
+        Thread.Sleep(nTimeOut)
+        Return 1
+    End Function
 
-    <DllImport("kernel32.dll", CharSet:=CharSet.Auto, SetLastError:=True)>
-    Private Shared Function CreateFile(<MarshalAs(UnmanagedType.VBByRefStr)>
-                                          ByRef lpFileName As String,
+    ''' <summary>Connects a client to the named pipe; -1 when no server answers within 10 ms.</summary>
+    Private Shared Function CreateFile(ByRef lpFileName As String,
                                           ByVal dwDesiredAccess As Integer,
                                           ByVal dwShareMode As Integer,
                                           ByVal lpSecurityAttributes As IntPtr,
                                           ByVal dwCreationDisposition As Integer,
                                           ByVal dwFlagsAndAttributes As Integer,
                                           ByVal hTemplateFile As IntPtr) As Integer
-
+        Dim client As New NamedPipeClientStream(".", BareName(lpFileName), PipeDirection.InOut)
+        Try
+            client.Connect(10)
+        Catch ex As Exception
+            client.Dispose()
+            Return -1
+        End Try
+        Return AddPipe(client)
     End Function
 #End Region
 
@@ -350,8 +424,8 @@ Public Class clsNamedPipes
             Dim bConnected As Boolean
             ' FILE_FLAG_WRITE_THROUGH Or PIPE_ACCESS_DUPLEX (&H80000000 Or 3).
             lOpenMode = &H80000003
-            ' PIPE_TYPE_MESSAGE Or PIPE_READMODE_MESSAGE Or PIPE_WAIT (4 Or 2 Or 0). Message mode
-            ' keeps each client write as one unit for ReadFile and TransactNamedPipe.
+            ' PIPE_TYPE_MESSAGE Or PIPE_READMODE_MESSAGE Or PIPE_WAIT (4 Or 2 Or 0), which the
+            ' byte-mode CreateNamedPipe above does not take: a short read ends a message.
             lPipeMode = 6
 L_Again:
             ' Allows up to 255 instances, 64 KB buffers in each direction, and a 500 ms default
@@ -645,9 +719,7 @@ L_exit:
                 strPacketData = ""
                 bMoreItemsToRead = True
                 Do While bMoreItemsToRead
-                    ' Passing the first element ByRef gives ReadFile the start of the whole 64 KB
-                    ' array.
-                    readResult = ReadFile(tempClient.handle, tempReadBuffer(0), BUFFER_SIZE, bytesRead, 0)
+                    readResult = ReadFile(tempClient.handle, tempReadBuffer, BUFFER_SIZE, bytesRead, 0)
                     lastError = System.Runtime.InteropServices.Marshal.GetLastWin32Error
                     If readResult <> 0 Then
                         bMoreItemsToRead = False
@@ -736,8 +808,7 @@ L_exit:
     End Function
 
     ''' <summary>
-    ''' The whole reply is sent in one write. An empty message throws at buffer(0), and that
-    ''' exception is logged.
+    ''' The whole reply is sent in one write.
     ''' </summary>
     Private Sub SendMessageBackToClient(ByVal message As String, ByVal Client As PipeClient)
         Try
@@ -750,7 +821,7 @@ L_exit:
             Dim lBufferCalValue As Double = buffer.Length / BUFFER_SIZE
             Dim largestIndex As Integer = -1
             Dim intvalue As Integer = -1
-            intvalue = WriteFile(Client.handle, buffer(0), buffer.Length, numBytesWritten, 0)
+            intvalue = WriteFile(Client.handle, buffer, buffer.Length, numBytesWritten, 0)
             Dim intTest As Integer = 0
             Integer.TryParse(lBufferCalValue.ToString, intTest)
             If intTest = 0 Then
@@ -759,7 +830,7 @@ L_exit:
                 System.Threading.Thread.Sleep(200)
                 buffer = New Byte(0) {}
                 buffer(0) = 0
-                intvalue = WriteFile(Client.handle, buffer(0), buffer.Length, numBytesWritten, 0)
+                intvalue = WriteFile(Client.handle, buffer, buffer.Length, numBytesWritten, 0)
             End If
 
         Catch ex As Exception
@@ -878,12 +949,11 @@ L_exit:
                 Dim lastError As Integer = -1
                 Dim bufferRead As Integer = 0
                 Dim tempReadBuffer() As Byte = New Byte(BUFFER_SIZE - 1) {}
-                ' 2 is PIPE_READMODE_MESSAGE. TransactNamedPipe fails unless the client handle is
-                ' in message read mode.
+                ' 2 is PIPE_READMODE_MESSAGE, which the byte-mode stand-in does not need.
                 lReturn = SetNamedPipeHandleState(lHandle, lTransferMode, 0, 0)
 
                 ' Writes the message and reads the first part of the reply in one call.
-                lReturn = TransactNamedPipe(lHandle, buffer(0), buffer.Length, tempReadBuffer(0), tempReadBuffer.Length, bufferRead, 0)
+                lReturn = TransactNamedPipe(lHandle, buffer, buffer.Length, tempReadBuffer, tempReadBuffer.Length, bufferRead, 0)
                 If lReturn Then
                     bMoreItemsToRead = False
                     'We hav all data into buffer
@@ -900,7 +970,7 @@ L_exit:
                         Array.Copy(tempReadBuffer, byteMessage, bufferRead)
                         lMessageRead.AddRange(byteMessage)
                         Do
-                            lReturn = ReadFile(lHandle, tempReadBuffer(0), tempReadBuffer.Length, bufferRead, 0)
+                            lReturn = ReadFile(lHandle, tempReadBuffer, tempReadBuffer.Length, bufferRead, 0)
                             If lReturn Then
                                 bMoreItemsToRead = False
                                 Dim byteMessage2() As Byte = New Byte(bufferRead - 1) {}

@@ -199,8 +199,8 @@ Public Class frmCollectFile
 
         End Try
         Try
-            ' The path is quoted so folders with spaces open. /n opens a new window.
-            Shell("explorer.exe /n,""" & dpath & """", AppWinStyle.NormalFocus)
+            ' The path is quoted so folders with spaces open.
+            Shell(FolderOpener & """" & dpath.Replace("\"c, System.IO.Path.DirectorySeparatorChar) & """", AppWinStyle.NormalFocus)
         Catch ex As Exception
             ' Catch errors, or if the directory isn't been created at all
             DevComponents.DotNetBar.MessageBoxEx.Show(Me, LanguageResources.GetPhrase("The downloads folder could not be accessed", Nothing), "Taltetra Console -" & LanguageResources.GetPhrase("View Downloads Folder", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -215,6 +215,8 @@ Public Class frmCollectFile
             Me.BeginInvoke(New SendFileCompleteDelegate(AddressOf SendFileComplete), New Object() {filename})
         Else
             Dim numctd As Integer = m_FileSvr.NumClientsTotal
+            ' The receive folder ends in "\", which is no separator off Windows.
+            filename = filename.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
             Dim ndonect As Integer = m_FileSvr.NumClientsDone
             If Not String.IsNullOrEmpty(filename) Then
                 ' need to create a user callsign...
@@ -324,7 +326,7 @@ Public Class frmCollectFile
             ' A node that has not reported has a Tag of Nothing, which concatenates as empty, so
             ' this opens the base folder.
             dpath += e.Node.Tag
-            Shell("explorer.exe /n,""" & dpath & """", AppWinStyle.NormalFocus)
+            Shell(FolderOpener & """" & dpath.Replace("\"c, System.IO.Path.DirectorySeparatorChar) & """", AppWinStyle.NormalFocus)
         Catch ex As Exception
             ' Catch errors, or if the directory isn't been created at all
             DevComponents.DotNetBar.MessageBoxEx.Show(Me, LanguageResources.GetPhrase("The downloads folder could not be accessed", Nothing), "Taltetra Console -" & LanguageResources.GetPhrase("View Downloads Folder", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)

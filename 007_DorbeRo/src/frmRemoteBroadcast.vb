@@ -53,9 +53,9 @@ Public Class FRMRemoteBroadcast
 
             End With
 
-            ' A zero size keeps the window out of sight until Shown maximizes it.
-            Me.Width = 0
-            Me.Height = 0
+            ' A one-pixel client area keeps the window out of sight until Shown maximizes it (under
+            ' Mono, a size smaller than the frame leaves a negative client area that fails to paint).
+            Me.ClientSize = New Size(1, 1)
 
             ' Six Chr(1)-separated fields are expected, with the port last. Too few fields throw,
             ' and the empty Catch then skips both the connection and the title. A False third

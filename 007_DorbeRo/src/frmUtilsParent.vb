@@ -79,7 +79,7 @@ Public Class frmUtilsParent
         If thisParent.InvokeRequired Then
             Dim UIDel As DoActionDelegate = AddressOf DoAction
             Dim st() As Object = {actionToTake, params}
-            thisParent.BeginInvoke(UIDel, st)
+            thisParent.Invoke(UIDel, st)
         Else
             Dim allParams() As String = params.Split(Chr(1))
             Select Case actionToTake

@@ -74,7 +74,11 @@ Public Class clsFileServer
         Try
             clientSocket = listener.EndAccept(newConnection)
             ' Reads m_filename for each connection, so changing FileName affects later clients.
-            clientSocket.SendFile(m_filename)
+            ' Mono's Socket.SendFile can spin after the last byte and never return (seen in the
+            ' test host), so the file is copied through a NetworkStream.
+            Using fileData As New System.IO.FileStream(m_filename, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                fileData.CopyTo(New NetworkStream(clientSocket))
+            End Using
             clientSocket.Shutdown(SocketShutdown.Both)
             clientSocket.Close()
             serverSocket.BeginAccept(New AsyncCallback(AddressOf OnConnect), serverSocket)

@@ -323,7 +323,7 @@ Public Class IconListbox
         ' keeps the unvisited lower indices valid. Every item with this text is removed.
         For i = Items.Count - 1 To 0 Step -1
             If Me.Items(i).ItemText = pItemText Then
-                Remove(Items(i).ItemIndex)
+                Remove(CInt(Items(i).ItemIndex))
             End If
         Next
         RearrangeControls()

@@ -517,7 +517,7 @@ Public Class RCcontrol
             ' A second call does nothing, so the viewer and its message handler are created only
             ' once.
             If RC IsNot Nothing Then Exit Sub
-            System.Threading.Thread.CurrentThread.SetApartmentState(System.Threading.ApartmentState.STA)
+            If System.Threading.Thread.CurrentThread.GetApartmentState() <> System.Threading.ApartmentState.STA Then System.Threading.Thread.CurrentThread.SetApartmentState(System.Threading.ApartmentState.STA)
             ' RC is a windows form object so needs to run in a STA thread 
             'and not a MTA thread
 

@@ -222,9 +222,9 @@ Public Class RoomView
                     NewPos.Y = 0
                 End If
 
-                ' The item is placed through the Win32 message, which takes a POINT by reference.
-                ' The stored position below mirrors it so the host can save the layout.
-                SendMessage(lvRoomView.Handle, LVM_SETITEMPOSITION32, Sel.Index, NewPos)
+                ' The item is placed through its Position. The stored position below mirrors it
+                ' so the host can save the layout.
+                Sel.Position = NewPos
 
                 m_UsersList(Sel.Index).RoomPositionX = NewPos.X
                 m_UsersList(Sel.Index).RoomPositionY = NewPos.Y
@@ -550,6 +550,7 @@ Public Class RoomView
             If ScrollHeight <> 0 Then
                 ShowScrollBar(lvRoomView.Handle, 1, True)
             End If
+        Catch ex As EntryPointNotFoundException ' no user32 scroll-bar calls here (Mono): the bars are left as they are
         Catch ex As Exception
             RaiseEvent ErrorCaptured(ex)
         End Try

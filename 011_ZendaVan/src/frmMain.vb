@@ -573,14 +573,19 @@ Public Class frmMain
 
     ''' <summary>
     ''' When the clicked cell's text contains "http" in any case, a fixed error-code page opens in a
-    ''' new explorer window; the cell text itself is never used as the address.
+    ''' new explorer window (on Linux/Mono with xdg-open, this machine's opener); the cell text itself
+    ''' is never used as the address.
     ''' </summary>
     Private Sub AdvTree_InstallPCs_NodeClick(ByVal sender As Object, ByVal e As DevComponents.AdvTree.TreeNodeMouseEventArgs) Handles AdvTree_InstallPCs.NodeClick
         Try
             For Each theCell As DevComponents.AdvTree.Cell In e.Node.Cells
                 If theCell.IsMouseOver = True Then
                     If theCell.Text.IndexOf("http", StringComparison.OrdinalIgnoreCase) > -1 Then
-                        Shell("explorer.exe /n,""" & "http://www.imperov3.co.uk/MsiErrorCodes.asp" & """", AppWinStyle.MinimizedFocus)
+                        If Environment.OSVersion.Platform = PlatformID.Unix Then
+                            Process.Start("xdg-open", "http://www.imperov3.co.uk/MsiErrorCodes.asp")
+                        Else
+                            Shell("explorer.exe /n,""" & "http://www.imperov3.co.uk/MsiErrorCodes.asp" & """", AppWinStyle.MinimizedFocus)
+                        End If
                     End If
                 End If
             Next

@@ -3,8 +3,6 @@ using System.IO;
 using System.Drawing;
 using System.Text;
 
-using Taltetra.Util;
-using Taltetra.Exam;
 using utils;
 using System.Xml;
 

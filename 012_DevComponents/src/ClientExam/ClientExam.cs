@@ -1,6 +1,4 @@
 using System.Windows.Forms;
-using ClientShell;
-using ExamControlLib;
 using FileTransferDll;
 
 namespace ClientExam
@@ -12,5 +10,5 @@ namespace ClientExam
    public delegate void StatusUpdateEventHandler (object sender, StatusUpdateEventArgs e);
 
    // delegate for EventMessageBox text and return value from window
-   public delegate string delMessageToSend (object sender, ClientMessageEventArgs e);
+   public delegate string delMessageToSend (object sender, ClientShell.ClientMessageEventArgs e);
 }

@@ -110,8 +110,8 @@ namespace ClientExam
 
             // The question is copied through an XML round trip so that filling in the student
             // answer does not change the question held in ipadStore.
-            Question q1 = new Question(0, null);
-            Question q2 = ipadStore.getExam(_examID).GetQuestionByIndexInThisExam(prevQID);
+            examdata.client.examProperties.Question q1 = new examdata.client.examProperties.Question(0, null);
+            examdata.client.examProperties.Question q2 = ipadStore.getExam(_examID).GetQuestionByIndexInThisExam(prevQID);
 
             string xmlQ1 = utils.SerializeHelper.generateXMLStr(q2);
             utils.SerializeHelper.populateFromXML(xmlQ1, q1);
@@ -940,7 +940,7 @@ namespace ClientExam
             return (strStream.ToString());
         }
 
-        internal void updateQuestion(uint curInd, Question updatedQuestion)
+        internal void updateQuestion(uint curInd, examdata.client.examProperties.Question updatedQuestion)
         {
             SendCommand("updateQuesion",
                 String.Format("{0}", curInd),
@@ -1226,7 +1226,7 @@ namespace ClientExam
 
             for (int i = 0; i < exam.GetNumberOfQuestions(); i++)
             {
-                Question quest = exam.GetQuestionByIndexInThisExam(i);
+                examdata.client.examProperties.Question quest = exam.GetQuestionByIndexInThisExam(i);
                 
                 if (!(quest.answerDetail is Essay) && 
                         !(quest.answerDetail is MultiChoice))
@@ -1414,7 +1414,7 @@ namespace ClientExam
         /// ImpersonateContext. The value is then taken and cleared, so each result is returned only
         /// once.
         /// </summary>
-        public object Impersonate(object obj)
+        public object Impersonate(params object[] obj)
         {
             if (ImpersonateDialog != null)
                 ImpersonateDialog(obj, EventArgs.Empty);

@@ -6,7 +6,6 @@ using ExamClient.UserControls;
 using examlib.UserControls;
 using examlib;
 using examdata;
-using examdata.exIO;
 using ClientExam.QuestionWizard;
 using DevComponents.DotNetBar;
 

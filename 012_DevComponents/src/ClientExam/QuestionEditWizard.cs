@@ -5,8 +5,6 @@ using System.Windows.Forms;
 using examdata.client.examProperties;
 using clientstores;
 using ClientExam.QuestionWizard;
-using responses.answers;
-using examdata.exceptions;
 using DevComponents.DotNetBar;
 
 namespace ClientExam

@@ -8,7 +8,6 @@ namespace FileTransferClient
 {
 	public delegate void FileCompleteDelegate(string strFileName);
 	public delegate void StatusDelegate(string strStatus);
-	public delegate void ExceptionHandlerDelegate(Exception e);
 	public delegate void ProgressDelegate(long iBytesProcessed, long iBytesTotal);
 
 	public class Client

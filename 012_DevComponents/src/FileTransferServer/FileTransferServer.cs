@@ -12,6 +12,10 @@ public delegate void ExceptionHandlerDelegate (Exception ex);
 
 namespace FileTransferServer
 {
+   public delegate void FileCompleteDelegate (string strFileName);
+   public delegate void StatusDelegate (string strStatus);
+   public delegate void ProgressDelegate (long iBytesProcessed, long iBytesTotal);
+
    /// <summary>
    /// Listens on a TCP port and gives each accepted client its own background thread. That thread
    /// either sends FileName or receives into the receive folder, depending on Direction. Progress

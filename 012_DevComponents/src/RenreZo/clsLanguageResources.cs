@@ -131,7 +131,7 @@ namespace RenreZo
         // This is the function used to retrieve a phrase based on the pEnglishPhraseToTranslate
         // that currently has the language language set.
 
-        public string GetPhrase(string pEnglishPhraseToTranslate, string[] pVariables)
+        public string GetPhrase(string pEnglishPhraseToTranslate, params string[] pVariables)
         {
             string returnVal;
             char firstCharOfPhrase;
@@ -620,6 +620,7 @@ namespace RenreZo
             try
             {
                 p_PhraseList.Sort(new Comparison<clsPhrase>(SortPhrases));
+                Array.Clear(charLocations, 0, charLocations.Length);
 
                 char currentChar = '\0';
                 char newChar;
@@ -641,8 +642,8 @@ namespace RenreZo
                             asciiVal = Strings.Asc(newChar);
 
                             // Only a zero slot is written, which keeps the earliest index for that
-                            // character. The array is never reset, so entries from an earlier load
-                            // stay in place.
+                            // character. The array is cleared before each indexing, so no entry from
+                            // an earlier load or sort stays in place.
                             if (charLocations[asciiVal] == 0)
                             {
                                 charLocations[asciiVal] = count;

@@ -8,6 +8,7 @@ using System.Drawing;
 using utils;
 using examdata;
 using examdata.client;
+using examProperties = examdata.client.examProperties;
 using stores;
 using clientstores;
 using System.Windows.Forms;
@@ -310,7 +311,7 @@ namespace clientstores
                     {
                         Log.LogMessage("exam.client.massstore", LogLevel.Error, "ERROR updateQuestion called with curInd=nullID");
                         // Unlike AddExam, a failure here throws rather than returning null.
-                        throw new InvalidQuestionException("add exam returned null id this is wrong");
+                        throw new InvalidQuestionException("add exam returned null id this is wrong", null);
                     }
 
                     examProperties.Question newQuestion = new examProperties.Question(id, this);
@@ -355,7 +356,7 @@ namespace clientstores
                 if (curInd == uint.MaxValue)
                 {
                     Log.LogMessage("exam.client.massstore", LogLevel.Error, "ERROR updateQuestion called with curInd=nullID");
-                    throw new InvalidQuestionException("updating a nullID question is invalid");
+                    throw new InvalidQuestionException("updating a nullID question is invalid", null);
                 }
 
                 questions.updateItem(curInd, updatedQuestion);
@@ -388,7 +389,7 @@ namespace clientstores
                 if (curInd == uint.MaxValue)
                 {
                     Log.LogMessage("exam.client.massstore", LogLevel.Error, "ERROR updateExam called with curInd=nullID");
-                    throw new InvalidExamException("updating a nullID question is invalid");
+                    throw new InvalidExamException("updating a nullID question is invalid", null);
                 }
 
                 exams.updateItem(curInd, updatedExam);

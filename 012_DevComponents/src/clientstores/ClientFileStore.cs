@@ -9,14 +9,8 @@ using System.Diagnostics;
 using System.Text;
 
 using examdata;
-using examdata.exceptions;
 using examdata.client.examProperties;
-using examdata.client.examProperties.xml;
-using examdata.client.examProperties.studentResults;
-using examdata.client.examProperties.publisher;
 using examdata.client.examProperties.answers;
-using examdata.client.clientMessage;
-using network;
 using utils;
 using stores;
 using ClientExam;

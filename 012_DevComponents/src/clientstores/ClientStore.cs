@@ -4,13 +4,7 @@ using System.Windows.Forms;
 using System.Security.Principal;
 
 using examdata;
-using examdata.exceptions;
 using examdata.client.examProperties;
-using examdata.client.examProperties.xml;
-using examdata.client.examProperties.studentResults;
-using examdata.client.examProperties.publisher;
-using examdata.client.clientMessage;
-using network;
 using utils;
 using stores;
 

@@ -8,7 +8,6 @@ using System.Timers;
 
 using utils;
 using examdata;
-using examdata.exceptions;
 using examdata.client.examProperties;
 using examdata.client.examProperties.answers;
 
@@ -172,7 +171,7 @@ namespace examlib
 
         private void btnFinish_MouseUp(object sender, MouseEventArgs e)
         {
-            if (MessageBox2Btns.Show(this, ClientExam.ClientShell.getLanguagePhrase("Are you sure you wish to end the exam?"), ClientExam.ClientShell.getLanguagePhrase("Finish"), ClientExam.ClientShell.getLanguagePhrase("Yes"), ClientExam.ClientShell.getLanguagePhrase("No"), false, StartingPosition.AboveMouse) == MessageBoxResult.A)
+            if (MessageBox2Btns.Show(this, ClientExam.ClientShell.getLanguagePhrase("Are you sure you wish to end the exam?"), ClientExam.ClientShell.getLanguagePhrase("Finish"), ClientExam.ClientShell.getLanguagePhrase("Yes"), ClientExam.ClientShell.getLanguagePhrase("No"), false, StartingPosition.AboveMouse) == MessageResult.Btn1)
             {
                 finish();
             }
@@ -193,7 +192,7 @@ namespace examlib
                 ClientExam.ClientShell.getLanguagePhrase("No"),
                 false,
                 StartingPosition.AboveMouse)
-                    == MessageBoxResult.A)
+                    == MessageResult.Btn1)
             {
                 next();
             }

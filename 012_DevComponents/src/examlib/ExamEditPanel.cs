@@ -153,7 +153,7 @@ namespace examlib
         /// </summary>
         private void chkRandomOrder_CheckedChanged(object sender, EventArgs e)
         {
-            _exam.QuestionOrder = chkRandomOrder.Checked ? examdata.client.examProperties.ExamDetail.Order.Random : examdata.client.examProperties.ExamDetail.Order.Ordered;
+            _exam.QuestionOrder = chkRandomOrder.Checked ? examdata.client.examProperties.ExamDetail.Order.Random : examdata.client.examProperties.ExamDetail.Order.Straight;
             _exam.updateMeInStore();
         }
         #endregion

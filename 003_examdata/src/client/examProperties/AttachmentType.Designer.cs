@@ -20,5 +20,10 @@ namespace examdata.client.examProperties {
         /// Value ANY
         /// </summary>
         ANY = 5,
+        
+        /// <summary>
+        /// Value KnownLength, the same as ANY: asks for attachments of every type
+        /// </summary>
+        KnownLength = ANY,
     }
 }

@@ -7,6 +7,17 @@ namespace examdata.client.examProperties {
     public enum ValidateResult {
         
         /// <summary>
+        /// Value OK, the same as Good
+        /// </summary>
+        OK = Good,
+        
+        /// <summary>
+        /// Values NoQuestionText, NoCorrectAnswers and NotEnoughAnswers, the names the exam windows
+        /// use for MissingQuestionText, MissingCorrectAnswer and MissingAnAnswer
+        /// </summary>
+        NoQuestionText = MissingQuestionText, NoCorrectAnswers = MissingCorrectAnswer, NotEnoughAnswers = MissingAnAnswer,
+        
+        /// <summary>
         /// Value Good
         /// </summary>
         Good = 0,

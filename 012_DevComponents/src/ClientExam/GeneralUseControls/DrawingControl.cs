@@ -1,27 +1,22 @@
 using System;
-using System.Runtime.InteropServices;
 using System.Windows.Forms;
 namespace ClientExam.GeneralUseControls
 {
     /// <summary>
-    /// Stops and restarts painting of a control so a batch of changes shows in one repaint.
+    /// Holds back the layout of a control while a batch of changes is made, so they show in one
+    /// repaint (painting waits for the message loop in any case).
     /// </summary>
     internal class DrawingControl
     {
-        [DllImport("user32.dll")]
-        public static extern int SendMessage(IntPtr hWnd, int wMsg, bool wParam, int lParam);
-
-        private const int WM_SETREDRAW = 11;
-
         public static void SuspendDrawing(Control parent)
         {
-            SendMessage(parent.Handle, WM_SETREDRAW, false, 0);
+            parent.SuspendLayout();
         }
 
         public static void ResumeDrawing(Control parent)
         {
-            SendMessage(parent.Handle, WM_SETREDRAW, true, 0);
-            // Redraw alone does not repaint what was hidden, so Refresh forces it.
+            parent.ResumeLayout(true);
+            // Refresh repaints the batch at once.
             parent.Refresh();
         }
     }

@@ -9,7 +9,7 @@ namespace ClientExam.QuestionWizard
     /// Wizard step to add or clear the question's background image. A getBackgroundImageID result
     /// of uint.MaxValue means no image is set.
     /// </summary>
-    public class EditPanelGenericBackImg : examlib.UserControls.SuperEditPanel
+    public class EditPanelGenericBackImg : ClientExam.QuestionWizard.SuperEditPanel
     {
         private System.ComponentModel.IContainer components = null;
         private DevComponents.DotNetBar.ButtonX btnBackground;
@@ -23,7 +23,7 @@ namespace ClientExam.QuestionWizard
             InitializeComponent();
 
             btnBackground.Location = new Point(8, 8);
-            if (jfv.getBackgroundImageID() != uint.MaxValue)
+            if (answerDetail.getBackgroundImageID() != uint.MaxValue)
             {
                 btnBackground.Text = ClientShell.getLanguagePhrase("Clear Background Image");
             }
@@ -51,7 +51,7 @@ namespace ClientExam.QuestionWizard
             {
                 InfoLabelText(ClientShell.getLanguagePhrase("Add A Background Image (Optional)"));
 
-                jfu.showPanelForBackground();
+                answerControl.showPanelForBackground();
             }
         }
 
@@ -62,10 +62,10 @@ namespace ClientExam.QuestionWizard
         private void btnBackground_Click(object sender, EventArgs e)
         {
             //image4 : user can add their own messy diagram
-            if (jfv.getBackgroundImageID() == uint.MaxValue)
+            if (answerDetail.getBackgroundImageID() == uint.MaxValue)
             {
-                ClientExam.examlib.UserControls.EditAttachSelectDialog a = new examlib.UserControls.EditAttachSelectDialog(this,
-                    jfv.massStore, examdata.client.examProperties.AttachmentType.IMAGE);
+                examlib.UserControls.EditAttachSelectDialog a = new examlib.UserControls.EditAttachSelectDialog(this,
+                    answerDetail.massStore, examdata.client.examProperties.AttachmentType.IMAGE);
                 // Reading Handle creates the dialog's window before ShowDialog, as the panel
                 // constructors do with their own handles.
                 var b = a.Handle;
@@ -73,14 +73,14 @@ namespace ClientExam.QuestionWizard
                 {
                     // The text and the redraw change only after OK, so cancelling the picker
                     // leaves the image, the button and the answer as they were.
-                    jfv.setBackgroundImage(a.FileID);
+                    answerDetail.setBackgroundImage(a.FileID);
                     btnBackground.Text = ClientShell.getLanguagePhrase("Clear Background Image");
                     this.RecalcSaveAndReDrawAnswer();
                 }
             }
             else
             {
-                jfv.setBackgroundImage(uint.MaxValue);
+                answerDetail.setBackgroundImage(uint.MaxValue);
                 btnBackground.Text = ClientShell.getLanguagePhrase("Add Background Image");
                 this.RecalcSaveAndReDrawAnswer();
             }

@@ -43,13 +43,13 @@ namespace ClientExam.QuestionWizard
                 // the answer. Visibility updates still run.
                 loading = true;
 
-                chkMarkLater.Checked = jfv.MarkLater;
-                chkMarkAllNeeded.Checked = jfv.MarksPerItem == 0;
+                chkMarkLater.Checked = answerDetail.MarkLater;
+                chkMarkAllNeeded.Checked = answerDetail.MarksPerItem == 0;
 
                 // The spinner's range is 1 to 99, so a stored 0 cannot be assigned to it. In that
                 // case the spinner keeps its previous value.
                 if (!chkMarkAllNeeded.Checked)
-                    numMarksPerItem.Value = jfv.MarksPerItem;
+                    numMarksPerItem.Value = answerDetail.MarksPerItem;
 
                 loading = false;
             }
@@ -59,7 +59,7 @@ namespace ClientExam.QuestionWizard
         {
             if (!loading)
             {
-                jfv.MarkLater = chkMarkLater.Checked;
+                answerDetail.MarkLater = chkMarkLater.Checked;
                 SaveOnly();
             }
 
@@ -84,9 +84,9 @@ namespace ClientExam.QuestionWizard
             if (!loading)
             {
                 if (chkMarkAllNeeded.Checked)
-                    jfv.MarksPerItem = 0;
+                    answerDetail.MarksPerItem = 0;
                 else
-                    jfv.MarksPerItem = (int)numMarksPerItem.Value;
+                    answerDetail.MarksPerItem = (int)numMarksPerItem.Value;
 
                 SaveOnly();
 
@@ -100,7 +100,7 @@ namespace ClientExam.QuestionWizard
         {
             if (!loading)
             {
-                jfv.MarksPerItem = (int)numMarksPerItem.Value;
+                answerDetail.MarksPerItem = (int)numMarksPerItem.Value;
                 SaveOnly();
             }
         }

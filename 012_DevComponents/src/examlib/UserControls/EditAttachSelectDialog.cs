@@ -6,7 +6,6 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using System.Threading;
-using examdata.exdata;
 using LanviRo;
 using examdata.client.examProperties.answers;
 using DevComponents.DotNetBar.Controls;

@@ -262,11 +262,11 @@ namespace examlib.UserControls
 				{
 					switch (item.AttachType)
 					{
-						case AttachmentType.ServerImage: //its specified as an image, and needs to be downloaded.
+						case AttachmentType.FILE: //a file, offered through the attachments button.
 							displayBtn = true;
 							break;
-						case AttachmentType.DisplayImage://its a "preview" of an image attachment, and has already been downloaded.
-							// Only a single preview picture is shown. A second DisplayImage hides
+						case AttachmentType.IMAGE://an image, shown as a preview beside the text.
+							// Only a single preview picture is shown. A second image hides
 							// the picture, shows the attachment button instead, and stays in that
 							// state for the rest of the loop.
 							if (displayPic || displayPicHit)

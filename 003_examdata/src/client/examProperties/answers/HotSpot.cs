@@ -4,7 +4,7 @@ using System.Text;
 using System.Collections.Generic;
 using System.Drawing;
 using utils;
-using examdata.stores;
+using stores;
 
 namespace examdata.client.examProperties.answers
 {

@@ -1,6 +1,6 @@
 using System;
 
-using examdata.stores;
+using stores;
 using System.Drawing;
 using System.Xml;
 using utils;

@@ -3,7 +3,7 @@ using System.Xml;
 using System.Text;
 using System.Collections.Generic;
 using System.Drawing;
-using examdata.stores;
+using stores;
 using utils;
 
 namespace examdata.client.examProperties.answers

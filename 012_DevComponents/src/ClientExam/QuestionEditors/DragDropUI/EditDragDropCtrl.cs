@@ -173,16 +173,16 @@ namespace ClientExam.QuestionEditors.DragDropUI
             this.EditFixed = false;
             switch (val)
             {
-                case AnswerView.FixedLocations:
+                case AnswerView.Fixed:
                     this.EditFixed = true;
                     break;
-                case AnswerView.Location:
+                case AnswerView.Locations:
                     this.EditLocations = true;
                     break;
-                case AnswerView.UserAnswers:
+                case AnswerView.Answers:
                     this.EditAnswers = true;
                     break;
-                case AnswerView.CorrectAnswers:
+                case AnswerView.Correct:
                     this.EditCorrect = true;
                     break;
             }

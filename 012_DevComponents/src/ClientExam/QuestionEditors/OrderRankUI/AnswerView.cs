@@ -1,6 +1,4 @@
 using ClientExam;
-using ClientShell;
-using ExamControlLib;
 
 /// <summary>
 /// editor for UI of question

@@ -9,6 +9,7 @@ using System.Drawing.Imaging;
 using examlib;
 using examlib.Usercontrols;
 using examlib.UserControls;
+using examlib.UserControls.Draggable;
 
 using examdata;
 using examdata.client.examProperties;

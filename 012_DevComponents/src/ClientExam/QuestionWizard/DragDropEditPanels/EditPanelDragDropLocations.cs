@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using examdata;
 using examdata.client.examProperties.answers;
 using ClientExam.QuestionWizard;
-using examlib.UserControls.AnswerUI;
 using examlib.UserControls;
 using examlib.Usercontrols;
 using examlib.UserControls.DragDropUI;
@@ -77,7 +76,7 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
             // runs before the add, so a total of 70 still allows one more item.
             if ((unique_count + _answer.Answers.Count + _answer.Storyboard.Count) <= 70)
             {
-                ItemLocation newAnswer = new ItemLocation(_answer.massStore, new Point(0, 0), StaticValues.ItemMinSize);
+                ItemLocation newAnswer = new ItemLocation(_answer.massStore, new Point(0, 0), StaticValues.ItemMinSize, String.Empty, uint.MaxValue);
                 _answer.addUserAnswer(newAnswer);
 
                 // Sizes are corrected first so that the placement step below works with final item

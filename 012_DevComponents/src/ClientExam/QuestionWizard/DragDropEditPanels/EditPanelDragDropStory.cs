@@ -10,6 +10,7 @@ using DevComponents.DotNetBar;
 
 using examlib.Usercontrols;
 using examlib.UserControls;
+using examlib.UserControls.Draggable;
 using examdata;
 using examdata.client.examProperties;
 using examdata.client.examProperties.answers;

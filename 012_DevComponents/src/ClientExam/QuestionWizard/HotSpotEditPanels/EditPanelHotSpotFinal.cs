@@ -9,7 +9,7 @@ namespace ClientExam.QuestionWizard.HotSpotEditPanels
     /// Wizard step for the correct hotspots, how hotspots are drawn, and how many a candidate may
     /// select. A MaxToSelect of 0 means unlimited.
     /// </summary>
-    public class EditPanelHotSpotFinal : examlib.UserControls.SuperEditPanel
+    public class EditPanelHotSpotFinal : ClientExam.QuestionWizard.SuperEditPanel
     {
         private examlib.UserControls.HotSpotUI.EditHotSpotCtrl _ctrl;
         private examdata.client.examProperties.answers.HotSpot _answer;

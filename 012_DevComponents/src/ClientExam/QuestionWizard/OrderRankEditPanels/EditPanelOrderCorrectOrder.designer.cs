@@ -29,7 +29,7 @@ namespace ClientExam.QuestionWizard.OrderRankEditPanels
         /// </summary>
         private void InitializeComponent()
         {
-            this.editPanelGenericMark1 = new ClientExam.QuestionWizard.OrderRankEditPanels.EditPanelGenericMark();
+            this.editPanelGenericMark1 = new ClientExam.QuestionWizard.EditPanelGenericMark();
             this.SuspendLayout();
             // 
             // editPanelGenericMark1

@@ -9,12 +9,12 @@ using System.Threading;
 namespace ClientExam.QuestionWizard.OrderRankEditPanels
 {
     using examdata.client.examProperties.answers;
-    using examdata.client.examProperties.fileStore;
     using examlib.UserControls;
     using ClientExam.QuestionEditors.OrderRankUI;
 
     public partial class EditPanelOrderItems : EditPanelGenericAddAndScroll
     {
+        private readonly int makeButtonSize = 40;
         private EditOrderRankCtrl _ctrl;
         private OrderRank _answer;
 

@@ -75,13 +75,13 @@ namespace examlib.UserControls.ColorPicUI
 
 		protected void palette1_DrawModeChange(
 		    object sender,
-		    utils.DrawModeChangeEventArgs e)
+		    DrawModeChangeEventArgs e)
 		{
 			this.Mode = e.Mode;
 
 			switch (this.Mode)
 			{
-				case PaletteConfig.DrawType.FloodFill:
+				case PaletteConfig.DrawType.Fill:
 				CursorBitmap = ClientExam.Properties.Resources.fillMouse;
 				break;
 				
@@ -118,7 +118,7 @@ namespace examlib.UserControls.ColorPicUI
 
 		protected virtual void palette1_PenChange(
 			object sender,
-		    utils.ColorChangeEventArgs e)
+		    ColorChangeEventArgs e)
 		{
 			this.CurrentPen.Color = e.color;
 
@@ -130,7 +130,7 @@ namespace examlib.UserControls.ColorPicUI
 
 		protected virtual void palette1_ErasePenChange(
 			object sender,
-		    utils.ColorChangeEventArgs e)
+		    ColorChangeEventArgs e)
 		{
 			this.ErasePen.Color = e.color;
 
@@ -148,7 +148,7 @@ namespace examlib.UserControls.ColorPicUI
 
 		protected virtual void palette1_PenWidthChange(
 			object sender,
-		    utils.PenWidthChangeEventArgs e)
+		    PenWidthChangeEventArgs e)
 		{
 			// All three pens share one width, so erasing and drawing keep the same stroke size.
 			this.CurrentPen.Width = e.width;
@@ -468,7 +468,7 @@ namespace examlib.UserControls.ColorPicUI
 						}
 						break;
 					}
-					case PaletteConfig.DrawType.FloodFill:
+					case PaletteConfig.DrawType.Fill:
 					{
                         if (rightButton)
 						{

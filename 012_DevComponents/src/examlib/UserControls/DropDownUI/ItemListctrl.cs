@@ -6,7 +6,6 @@ using System.Windows.Forms;
 
 using DevComponents.DotNetBar;
 using examdata.client.examProperties.answers;
-using examdata.client.examProperties.questions;
 using System.Xml.Serialization;
 
 namespace examlib.UserControls.DropDownUI

@@ -3,17 +3,13 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using examlib.Usercontrols;
 using examdata.client.examProperties.answers;
-using examlib.QuestionRenderers;
 using examdata.client.examProperties;
 using examdata;
 using System.Drawing;
 using utils;
 using System.Drawing.Design;
 using examdata.client;
-using examdata.client.circles;
 using System.Threading;
-using mastermind.dataflow;
-using examlib.EditPanels;
 
 namespace examlib.UserControls.OrderRankUI
 {

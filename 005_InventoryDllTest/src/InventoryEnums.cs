@@ -1,0 +1,52 @@
+namespace InventoryDllTest
+{
+    /// <summary>The inventory categories; each name is the "name" attribute of its ITEM.</summary>
+    public enum EInventoryItem_WMIClass
+    {
+        BASEBOARD, BATTERY, BIOS, CDROM, COMPUTERSYSTEM, DISKDRIVE, DISPLAY, FAN, HEATPIPE,
+        IDECONTROLLER, IEEE1394CONTROLLER, IRDEVICE, KEYBOARD, MEMORY, NETWORKADAPTER, OS,
+        PARALLELPORT, PCMCIA, POINTINGDEVICE, PORTABLEBATTERY, PORTCONNECTOR, POTSMODEM, PRINTER,
+        PROCESSOR, PRODUCT, REFRIGERATION, SCSICONTROLLER, SERIALPORT, SOUND, SYSTEMENCLOSURE,
+        USBCONTROLLER, VIDEOADAPTER
+    }
+
+    /// <summary>The structural element names of an inventory document.</summary>
+    public enum EInventoryItem_Main
+    {
+        HARDWARE, SOFTWARE, ITEM, ELEMENT
+    }
+
+    public enum EInventoryItem_VIDEOADAPTER
+    {
+        NONE = 0,
+        ADAPTERDACTYPE = 1, ADAPTERRAM = 2, AVAILABILITY = 3, CURRENTREFRESHRATE = 4, DESCRIPTION = 5,
+        DEVICEID = 6, DRIVERDATE = 7, DRIVERVERSION = 8, MAXREFRESHRATE = 9, MINREFRESHRATE = 10,
+        MONOCHROME = 11, NAME = 12, PROTOCOLSUPPORTED = 13, STATUS = 14, VIDEOARCHITECTURE = 15,
+        VIDEOMEMORYTYPE = 16, VIDEOMODEDESCRIPTION = 17, VIDEOPROCESSOR = 18
+    }
+
+    public enum EInventoryItem_PRODUCT
+    {
+        NONE = 0,
+        INSTALLLOCATION = 1, VENDOR = 2, NAME = 3, VERSION = 4, UNINSTALLSTRING = 5, INSTALLDATE = 6
+    }
+
+    public enum EInventoryItem_REFRIGERATION
+    {
+        NONE = 0,
+        ACTIVECOOLING = 1, AVAILABILITY = 2, DEVICEID = 3, NAME = 4, PNPDEVICEID = 5, STATUS = 6
+    }
+
+    public enum EInventoryItem_SCSICONTROLLER
+    {
+        NONE = 0,
+        AVAILABILITY = 1, CAPTION = 2, DEVICEID = 3, DRIVERNAME = 4, HARDWAREVERSION = 5,
+        MANUFACTURER = 6, MAXTRANSFERRATE = 7, NAME = 8, PROTECTIONMANAGEMENT = 9,
+        PROTOCOLSUPPORTED = 10, STATUS = 11
+    }
+
+    public enum EQueryType
+    {
+        QueryType_NONE
+    }
+}

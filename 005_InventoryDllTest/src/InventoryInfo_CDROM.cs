@@ -1,0 +1,25 @@
+using System.Xml;
+
+namespace InventoryDllTest
+{
+    /// <summary>Win32_CDROMDrive instances: the inventory records each one's Name.</summary>
+    public class InventoryInfo_CDROM : InventoryInfo_Base
+    {
+        private string _strName = "";
+
+        public string Name
+        {
+            get { return _strName; }
+        }
+
+        public override void SetSingleInfo(string s, string val)
+        {
+            if (s.ToUpper() == EInventoryItem_CDROM.NAME.ToString()) _strName = val;
+        }
+
+        public override XmlDocument CollectInfo()
+        {
+            return CollectProperty("Win32_CDROMDrive", EInventoryItem_WMIClass.CDROM, "Name");
+        }
+    }
+}

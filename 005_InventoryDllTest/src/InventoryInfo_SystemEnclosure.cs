@@ -1,0 +1,25 @@
+using System.Xml;
+
+namespace InventoryDllTest
+{
+    /// <summary>Win32_SystemEnclosure instances: the inventory records each one's Name.</summary>
+    public class InventoryInfo_SystemEnclosure : InventoryInfo_Base
+    {
+        private string _strName = "";
+
+        public string Name
+        {
+            get { return _strName; }
+        }
+
+        public override void SetSingleInfo(string s, string val)
+        {
+            if (s.ToUpper() == "NAME") _strName = val;
+        }
+
+        public override XmlDocument CollectInfo()
+        {
+            return CollectProperty("Win32_SystemEnclosure", EInventoryItem_WMIClass.SYSTEMENCLOSURE, "Name");
+        }
+    }
+}
