@@ -227,6 +227,10 @@ namespace ExamData
         private static List<string> GetLocalIPAddresses() {
             
             List<string> ls = new List<string>();
+            if (StaticValues.TransferAddress != null) {
+                ls.Add(StaticValues.TransferAddress);
+                return ls;
+            }
             try {
                 foreach (NetworkInterface netInterface in NetworkInterface.GetAllNetworkInterfaces()) {
                     try {

@@ -32,6 +32,10 @@ namespace examdata
 
         static public string FileStoreDirectory = StoresSaveLocation + FileStoreName; // pathproperty [exam] 
         /// <summary>
+        /// The address offered for file transfers; null offers this machine's network addresses.
+        /// </summary>
+        static public string TransferAddress = null;
+        /// <summary>
         /// 150 MB, converted to bytes by clsUtils.
         /// </summary>
         static public long MaxFileSize = clsUtils.ConvertMBtoBytes(150);

@@ -46,7 +46,8 @@ Public Class Form1
             ' Startup failures are only written to this file. The helper then exits rather than
             ' run without a discovery object.
             LogToFile(ex.ToString, "C:\MetroAppDebugOut.txt")
-            Application.Exit()
+            ' Posted, so the exit comes after Load (exiting within Load crashes Mono's WinForms).
+            BeginInvoke(New MethodInvoker(AddressOf Application.Exit))
         End Try
     End Sub
 
@@ -56,6 +57,6 @@ Public Class Form1
     End Sub
 
     Private Sub Button6_Click(sender As Object, e As EventArgs)
-        m_packageDiscovery.namedPipe.SendMessageToPipeServer("TaltetraNPmet" & PackageDiscovery.GetSessionIDOfApplication(), "UNBLOCKALL" & ChrW(1), False)
+        m_packageDiscovery.namedPipe.SendMessageToPipeServer("TaltetraNPMet" & PackageDiscovery.GetSessionIDOfApplication(), "UNBLOCKALL" & ChrW(1), False)
     End Sub
 End Class

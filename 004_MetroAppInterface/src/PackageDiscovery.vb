@@ -14,9 +14,15 @@ Public Class PackageDiscovery
 
     ''' <summary>
     ''' ProcessIdToSessionId returns zero on failure. GetSessionIDOfApplication maps that to -1.
+    ''' The kernel32 calls are not to be had here: the process's session id as this machine gives it.
     ''' </summary>
-    Private Declare Function ProcessIdToSessionId Lib "kernel32" (ProcessId As UInteger, ByRef SessionId As UInteger) As Integer
-    Private Declare Function GetCurrentProcessId Lib "kernel32" () As UInteger
+    Private Function ProcessIdToSessionId(ProcessId As UInteger, ByRef SessionId As UInteger) As Integer
+        SessionId = CUInt(Process.GetProcessById(CInt(ProcessId)).SessionId)
+        Return 1
+    End Function
+    Private Function GetCurrentProcessId() As UInteger
+        Return CUInt(Process.GetCurrentProcess().Id)
+    End Function
 
     Private packageManager As PackageManager = New PackageManager
     Private packageBlocker As PackageBlocker
@@ -78,7 +84,8 @@ Public Class PackageDiscovery
         For Each p As Package In pkgs
             t = New MetroPackage
             Try
-                t = DoesPackageExist(p.Id.FullName)
+                ' The dictionary is keyed by friendly name (the package's name).
+                t = DoesPackageExist(p.Id.Name)
             Catch ex As Exception
                 ' "Nothing" is the sentinel for a package not yet discovered, the same value
                 ' DoesPackageExist returns for an unknown key.
@@ -193,7 +200,7 @@ Public Class PackageDiscovery
         context = Impersonation.StartImperosonation()
 
         Dim oUserAccount As System.Security.Principal.NTAccount = New System.Security.Principal.NTAccount(Environment.UserDomainName, Environment.UserName)
-        Dim oUserSID As System.Security.Principal.SecurityIdentifier = oUserAccount.Translate(GetType(System.Security.Principal.SecurityIdentifier))
+        Dim oUserSID As System.Security.Principal.SecurityIdentifier = AccountSid.SidOf(oUserAccount)
 
         ' sessionID holds the SID string, which is the key name of the user's hive under
         ' HKEY_USERS.
@@ -208,10 +215,10 @@ Public Class PackageDiscovery
                 For Each currentID In packageIDs
                     Dim key As RegistryKey = regPack.OpenSubKey(currentID)
                     Try
-                        ' Registry value names are case-insensitive, so "AppUserModelId" and
-                        ' "AppUserModelID" read the same value.
+                        ' Read under the name it was checked by: Mono's registry, unlike Windows's,
+                        ' tells the case of value names apart.
                         If Not key.GetValue("AppUserModelId") Is Nothing Then
-                            aumid = key.GetValue("AppUserModelID").ToString
+                            aumid = key.GetValue("AppUserModelId").ToString
                             ' The first Server subkey that carries an AUMID wins.
                             Return aumid
                         End If
@@ -231,9 +238,8 @@ Public Class PackageDiscovery
 
                 Dim classIDs As String() = regPackClasses.GetSubKeyNames
                 For Each currentClsID In classIDs
-                    ' String.Contains is ordinal and case-sensitive, so only names with exactly
-                    ' "AppX" are searched.
-                    If currentClsID.Contains("AppX") Then
+                    ' Any case of "AppX": Mono's registry hands key names back in lower case.
+                    If currentClsID.IndexOf("AppX", StringComparison.OrdinalIgnoreCase) >= 0 Then
                         Using reggPackIDs = Registry.Users.CreateSubKey(sessionID & "\SOFTWARE\Classes\" & currentClsID, RegistryKeyPermissionCheck.ReadSubTree)
                             Dim packageIDs As String() = reggPackIDs.GetSubKeyNames
                             For Each currentID In packageIDs
@@ -295,7 +301,8 @@ Public Class PackageDiscovery
         Dim checkReply As String = namedPipe.SendMessageToPipeServer("IMPERONPC" & GetSessionIDOfApplication(), "RESPONSECHECKFORMETROINTERFACE", True)
         If checkReply Is Nothing OrElse Not checkReply = "TRUE" Then
             namedPipe.StopPipe()
-            Application.Exit()
+            ' On the UI thread: under Mono, Application.Exit from the timer's thread leaves the UI running.
+            Application.OpenForms(0).BeginInvoke(New MethodInvoker(AddressOf Application.Exit))
         End If
     End Sub
 

@@ -140,9 +140,14 @@ Public Class clsNamedPipes
         Return 1
     End Function
 
+    ''' <summary>0, as in Win32, where the client has already gone.</summary>
     Private Shared Function FlushFileBuffers(ByVal hFile As Integer) As Integer
-        Pipe(hFile).Flush()
-        Return 1
+        Try
+            Pipe(hFile).Flush()
+            Return 1
+        Catch ex As Exception
+            Return 0
+        End Try
     End Function
 
     ''' <summary>CloseHandle ends the connection with the stream.</summary>
@@ -303,9 +308,10 @@ Public Class clsNamedPipes
 
     ''' <summary>
     ''' Expects "COMMAND" &amp; ChrW(1) &amp; fields separated by ChrW(1). Returns "FALSE" if
-    ''' handling throws, otherwise "True", so the reply is never empty.
+    ''' handling throws, otherwise "True", so the reply is never empty. A program with commands of
+    ''' its own (004) overrides it.
     ''' </summary>
-    Private Function ParsePipeCommand(ByVal pPipeData As String) As String
+    Protected Overridable Function ParsePipeCommand(ByVal pPipeData As String) As String
         Try
             Dim strPipeCommand As String = ""
             Dim strPipeVariable As String = ""

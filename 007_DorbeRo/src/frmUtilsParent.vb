@@ -79,6 +79,7 @@ Public Class frmUtilsParent
         If thisParent.InvokeRequired Then
             Dim UIDel As DoActionDelegate = AddressOf DoAction
             Dim st() As Object = {actionToTake, params}
+            ' Invoke, not BeginInvoke: a command that fails comes back to the pipe, which answers "FALSE".
             thisParent.Invoke(UIDel, st)
         Else
             Dim allParams() As String = params.Split(Chr(1))

@@ -51,7 +51,7 @@ static class RtfBitmapRipper
             }
             // Creates the per-exam folder before any file is saved; it does nothing if the folder
             // already exists.
-            System.IO.Directory.CreateDirectory(AppDomain.CurrentDomain.BaseDirectory + "oldExamImport\\" + examName);
+            System.IO.Directory.CreateDirectory(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "oldExamImport", examName));
             int imgCount = 1;
             while (firstIndex > -1)
             {
@@ -65,7 +65,7 @@ static class RtfBitmapRipper
                 // exam, e.g. "MathsQ3Img2-754.5.bmp".
                 bitmapData.filename = examName + "Q" + questionNumber + "Img"+imgCount.ToString() + "-" + DateTime.Now.TimeOfDay.TotalMinutes.ToString() + ".bmp" ;
                
-                bitmapData.filepath = AppDomain.CurrentDomain.BaseDirectory + "oldExamImport\\" + examName + "\\";
+                bitmapData.filepath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "oldExamImport", examName) + Path.DirectorySeparatorChar;
                 CreateImage(bitmapData);
                 listOfRawData.Add(bitmapData);
 

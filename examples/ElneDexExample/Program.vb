@@ -143,6 +143,12 @@ Module Program
                 AddHandler c.SnapshotComplete, Sub(u, failed) Say("SnapshotComplete " & u & " failed=" & failed)
                 setup = Sub() c.GetWebsiteSnapshot(data(0))
                 shown = c
+            Case "ad"
+                Dim c As New AdBrowser()
+                Say("TestDirectorySettings " & AdBrowser.TestDirectorySettings(data(0), data(1), data(2), data(3)))
+                setup = Sub() c.RefreshBrowser(True, data(0), data(1), data(2), data(3), data.Contains("ous"))
+                finish = Sub() Say("GetSelectedEntries " & String.Join(";", c.GetSelectedEntries().Select(Function(en) en.ItemName)))
+                shown = c
             Case "email"
                 Dim mail As New Utilities.Email(data(0), CInt(data(1)), "", "")
                 mail.AddRecipient(data(3))

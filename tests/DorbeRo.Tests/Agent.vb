@@ -18,10 +18,14 @@ Public Class FakeAgent
     End Sub
 
     Private Sub Serve()
+        Dim name As String = "IMPERONPC" & DorbeRo.clsUtils.GetSessionIDOfApplication()
+        Dim server As New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
         Do
-            Dim server As New NamedPipeServerStream("IMPERONPC" & DorbeRo.clsUtils.GetSessionIDOfApplication(), PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
             server.WaitForConnection()
-            ThreadPool.QueueUserWorkItem(Sub() Answer(server))
+            Dim connected As NamedPipeServerStream = server
+            ' The next instance is made before this one closes, so the pipe never goes away.
+            server = New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
+            ThreadPool.QueueUserWorkItem(Sub() Answer(connected))
         Loop
     End Sub
 

@@ -20,7 +20,11 @@ Public Class DialogTests
                               Dim f() As String = message.Split(ChrW(1))
                               Dim client As New FileTransferClient.Client With {.RemoteIP = "127.0.0.1", .RemotePort = CInt(If(f.Length > 8, f(7), f.Last())), .RecvFolder = received & "/"}
                               client.TheFileCompleteDelegate = Sub(name) got.Add(name)
-                              client.Connect()
+                              ' Like the agent, the users' machines fetch the file once the dialog has its answer.
+                              ThreadPool.QueueUserWorkItem(Sub()
+                                                               Thread.Sleep(500)
+                                                               client.Connect()
+                                                           End Sub)
                           End If
                           Return "True"
                       End Function
@@ -58,7 +62,6 @@ Public Class DialogTests
         Assert.Equal({"True", notes & ", " & project}, {fields(9), fields(10)})
         Dim zip As String = Nothing
         Assert.True(got.TryTake(zip, 15000))
-        Console.WriteLine("DBG " & zip & " " & New FileInfo(zip).Length & " " & BitConverter.ToString(File.ReadAllBytes(zip).Take(16).ToArray()) & " src " & New FileInfo(fields(1)).Length)
         Using archive = Ionic.Zip.ZipFile.Read(zip)
             Dim names = archive.Entries.Where(Function(en) Not en.IsDirectory).Select(Function(en) en.FileName.TrimStart("."c, "/"c)).OrderBy(Function(n) n, StringComparer.Ordinal)
             Assert.Equal({"Project/plan.txt", "notes.txt"}, names)

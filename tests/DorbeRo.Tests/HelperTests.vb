@@ -93,9 +93,8 @@ Public Class HelperTests
         Assert.Equal("Use the network kindly.", aup.txtAUP.Text)
         Assert.False(IO.File.Exists(file))
         OnUi(helper, Sub() aup.btnAccept.PerformClick())
-        Dim answers = {Agent.Take(), Agent.Take()}
-        Assert.Contains("UTILAUPSIGNATURE" & ChrW(2) & "TRUE", answers)
-        Assert.Contains("UTILSDONE", answers)
+        ' Both go out at once without waiting, so either may arrive first.
+        Assert.Equal({"UTILAUPSIGNATURE" & ChrW(2) & "TRUE", "UTILSDONE"}, {Agent.Take(), Agent.Take()}.OrderBy(Function(m) m, StringComparer.Ordinal))
         OnUi(helper, Sub()
                          aup.Dispose()
                          helper.m_aup = Nothing

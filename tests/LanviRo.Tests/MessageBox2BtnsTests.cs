@@ -11,26 +11,30 @@ namespace LanviRo.Tests
         /// <summary>Shows the prompt and, once it is up, does what the user would.</summary>
         static MessageResult Answer(StartingPosition pos, Action<Form> user)
         {
+            Rectangle bounds = Rectangle.Empty;
             var timer = new Timer { Interval = 50 };
             timer.Tick += (s, e) =>
             {
                 Form box = Application.OpenForms.OfType<MessageBox2Btns>().FirstOrDefault(f => f.Visible);
                 if (box == null) return;
                 timer.Stop();
-                if (pos == StartingPosition.AboveMouse)
-                {
-                    // Centred on the mouse, its bottom edge at the mouse, inside the screen.
-                    Point m = Control.MousePosition;
-                    Rectangle area = Screen.FromPoint(m).WorkingArea;
-                    Assert.True(area.Contains(box.Bounds));
-                    Assert.True(Math.Abs(box.Left + box.Width / 2 - m.X) <= 1 || box.Left == area.Left + 5 || box.Right == area.Right - 5);
-                    Assert.True(box.Bottom == m.Y || box.Top == area.Top + 5);
-                }
+                bounds = box.Bounds;
                 user(box);
             };
             timer.Start();
-            try { return MessageBox2Btns.Show(null, "Save the exam?", "Exam", "Save", "Discard", true, pos); }
+            MessageResult result;
+            try { result = MessageBox2Btns.Show(null, "Save the exam?", "Exam", "Save", "Discard", true, pos); }
             finally { timer.Dispose(); }
+            if (pos == StartingPosition.AboveMouse)
+            {
+                // Centred on the mouse with its bottom edge there, kept 5 pixels inside the screen.
+                Point m = Control.MousePosition;
+                Rectangle area = Screen.FromPoint(m).WorkingArea;
+                Assert.True(area.Contains(bounds));
+                Assert.True(Math.Abs(bounds.Left + bounds.Width / 2 - m.X) <= 1 || bounds.Left == area.Left + 5 || bounds.Right == area.Right - 5);
+                Assert.True(bounds.Bottom == m.Y || bounds.Top == area.Top + 5);
+            }
+            return result;
         }
 
         [Fact]

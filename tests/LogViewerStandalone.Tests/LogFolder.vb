@@ -6,7 +6,6 @@ Public Module LogFolder
     Public Function Write(bigDay As Boolean) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "logviewer-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "Images"))
-        Directory.CreateDirectory(Path.Combine(dir, "bin"))
         Day(dir, "2024-05-02",
             "WINDOW|SCHOOL\alice|PC-01|2024-05-02 08:55:10|08:56:00|OPEN|Inbox - Mail|00:12:30",
             "WINDOW|SCHOOL\alice|PC-01|2024-05-02 08:55:10|09:08:30|CLOSED|Inbox - Mail|",

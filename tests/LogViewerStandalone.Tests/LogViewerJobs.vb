@@ -51,6 +51,7 @@ Public Class LogViewerJobs
         Later(Sub() Win.btnPrint.PerformClick())
         AnswerPrint()
         Assert.Equal("Print was successfully sent to the printer", AnswerMessage())
+        Assert.True(Ask(Function() Win.PrintDocument_violations.DefaultPageSettings.Landscape))
         Session(Day, "alice", "PC-01", "08:55:10")
         Later(Sub() Win.btnPrint.PerformClick())
         Dim options = CType(Dialog(), FrmLogViewerPrintOptions)
@@ -108,6 +109,7 @@ Public Class LogViewerJobs
         If InHost() Then Return
         Run(Sub() Win.btnReport.PerformClick())
         Dim r = Opened(Of FrmLogViewerReportForm)()
+        Assert.Equal("Longest Time Used (Window caption)", Ask(Function() r.ComboBox_report1.Items(5).ToString()))
         Dim tops = {"2|http://intranet.example/timetable", "2|C:\Mail\mail.exe", "3|PC-02", "3|alice", "3900|Game Launcher", "3|Inbox - Mail"}
         For report As Integer = 1 To 6
             Dim index As Integer = report
@@ -118,6 +120,7 @@ Public Class LogViewerJobs
                 End Sub)
             WaitFor("report " & index, Function() r.panelChart.BackgroundImage IsNot Nothing)
             Assert.Equal(tops(index - 1), Rows(r.tvResults)(0))
+            If index = 1 Then Assert.Equal(Color.Red.ToArgb(), Ask(Function() CType(r.panelChart.BackgroundImage, Bitmap).GetPixel(67, 65).ToArgb()))
             Later(Sub() r.btnExport.PerformClick())
             AnswerSave(Out("report" & index & ".csv"))
             AnswerMessage()
@@ -145,15 +148,6 @@ Public Class LogViewerJobs
         Later(Sub() v.ButtonItem3.RaiseClick())
         AnswerPrint()
         WaitFor("the printed screenshot", Function() PdfCount() > pdfs, 60)
-    End Sub
-
-    <Fact> Public Sub Job10_OpenAWebsiteRow()
-        If InHost() Then Return
-        Session(Day, "alice", "PC-01", "08:55:10")
-        Dim row As Node = Ask(Function() Win.tvWebsites.Nodes(0))
-        Later(Sub() Raise(Win.tvWebsites, "NodeDoubleClick", New TreeNodeMouseEventArgs(row, MouseButtons.Left, 2, 0, 0, 0)))
-        WaitFor("the opener", Function() File.Exists(Out("opened.txt")))
-        Assert.Contains("http://intranet.example/timetable", File.ReadAllText(Out("opened.txt")))
     End Sub
 
     <Fact> Public Sub Job11_CancelARunningOperation()

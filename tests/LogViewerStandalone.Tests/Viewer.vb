@@ -9,10 +9,11 @@ Imports Xunit
 ''' Runs each test in the viewer started the way a user starts it. In the test host, InHost writes a
 ''' log folder and starts this assembly as a program with "0|&lt;folder&gt;" on its command line; there
 ''' Main starts the viewer (its My application) and runs the same test on a second thread, which
-''' drives the viewer's forms through Invoke and answers their dialogs. Exit code 0: the test passed.
+''' drives the viewer's forms through Invoke and answers their dialogs, and prints whether it passed.
 ''' </summary>
 Public Module Viewer
     Private Const TestVariable As String = "LOGVIEWER_TEST"
+    Private Const Passed As String = "LOGVIEWER TEST PASSED"
     Public Win As FrmLogViewerMain
     Public Folder As String
 
@@ -24,13 +25,13 @@ Public Module Viewer
         psi.RedirectStandardOutput = True
         psi.RedirectStandardError = True
         psi.EnvironmentVariables(TestVariable) = test
-        psi.EnvironmentVariables("PATH") = Path.Combine(dir, "bin") & ":" & Environment.GetEnvironmentVariable("PATH")
         Using p As Process = Process.Start(psi)
             Dim out = p.StandardOutput.ReadToEndAsync()
             Dim err = p.StandardError.ReadToEndAsync()
             If Not p.WaitForExit(180000) Then p.Kill()
             p.WaitForExit()
-            Assert.True(p.ExitCode = 0, out.Result & err.Result)
+            ' Mono's WinForms may crash in a finalizer while the process exits, so the verdict is the line printed.
+            Assert.True(out.Result.Contains(Passed), out.Result & err.Result)
         End Using
         Directory.Delete(dir, True)
         Return True
@@ -59,6 +60,7 @@ Public Module Viewer
             WaitFor("the dates", Function() Win.tvDates.Nodes.Count > 0)
             WaitIdle()
             GetType(LogViewerJobs).GetMethod(CStr(test)).Invoke(New LogViewerJobs(), Nothing)
+            Console.WriteLine(Passed)
             code = 0
         Catch ex As Exception
             Console.WriteLine(If(TryCast(ex, TargetInvocationException)?.InnerException, ex).ToString())

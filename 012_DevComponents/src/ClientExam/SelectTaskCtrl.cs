@@ -41,7 +41,12 @@ namespace ClientExam
             btnDeployExam.Visible = !_standAlone;
             btnShowFeedback.Visible = !_standAlone;
 
-            btnEditExam.Click += (s, e) => { if (evEditExam != null) evEditExam(this, EventArgs.Empty); };
+            btnEditExam.Click += (s, e) =>
+            {
+                if (evEditExam != null) evEditExam(this, EventArgs.Empty);
+                // With a server, the wizard waits for the store the shell fetches for it.
+                if (!_standAlone && _clientShell != null) _clientShell.StartDesigner(_wizard);
+            };
             btnDeployExam.Click += (s, e) => { if (evDeployExam != null) evDeployExam(this, EventArgs.Empty); };
             btnShowFeedback.Click += (s, e) => { if (evShowFeedback != null) evShowFeedback(this, EventArgs.Empty); };
             this.Resize += (s, e) => LayoutButtons();

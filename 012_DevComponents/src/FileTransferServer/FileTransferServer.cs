@@ -384,6 +384,12 @@ namespace FileTransferServer
             {
                if (!bListening)
                {
+                  // The port is taken before Listen returns, so a client told of it at once can connect.
+                  if (_tlsServer == null)
+                  {
+                     _tlsServer = new TcpListener (IPAddress.Any, _iPort);
+                  }
+                  _tlsServer.Start ();
                   Thread thread = new Thread (ListenThread);
                   thread.IsBackground = true;
                   thread.Start ();

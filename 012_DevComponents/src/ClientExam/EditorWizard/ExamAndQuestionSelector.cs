@@ -199,8 +199,8 @@ namespace ClientExam.EditorWizard
             // The new exam waits in the store as its temporary exam; the wizard adds it when its
             // properties are saved.
             ExamDetail exam = _store.AddTmpExam();
+            // Not marked changed: the wizard would ask to save the exam it is about to open.
             exam.Name = ClientShell.getLanguagePhrase("New Exam");
-            exam.updateMeInStore();
             uiExamProperties = uint.MaxValue;
             if (evEditExam != null)
                 evEditExam(this, EventArgs.Empty);

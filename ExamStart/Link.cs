@@ -1,0 +1,60 @@
+using System.IO;
+using System.Net.Sockets;
+using System.Text;
+
+namespace ExamStart
+{
+    /// <summary>
+    /// One teacher–student connection over loopback TCP. Each frame is a kind and a text:
+    /// 'H' the student's name (first frame), 'C' a command the student's shell sends,
+    /// 'R' the reply to it, 'P' a command the teacher pushes to the student's shell.
+    /// </summary>
+    public class Link
+    {
+        public const char Hello = 'H', Command = 'C', Reply = 'R', Push = 'P';
+
+        private readonly TcpClient client;
+        private readonly BinaryReader reader;
+        private readonly BinaryWriter writer;
+        public string Name;
+
+        public Link(TcpClient client)
+        {
+            this.client = client;
+            NetworkStream s = client.GetStream();
+            reader = new BinaryReader(s, Encoding.UTF8);
+            writer = new BinaryWriter(s, Encoding.UTF8);
+        }
+
+        public void Send(char kind, string text)
+        {
+            lock (writer)
+            {
+                writer.Write(kind);
+                writer.Write(text ?? "");
+                writer.Flush();
+            }
+        }
+
+        /// <summary>The next frame; false once the other side has gone.</summary>
+        public bool Read(out char kind, out string text)
+        {
+            try
+            {
+                kind = reader.ReadChar();
+                text = reader.ReadString();
+                return true;
+            }
+            catch (IOException) { }
+            catch (System.ObjectDisposedException) { }
+            kind = '\0';
+            text = null;
+            return false;
+        }
+
+        public void Close()
+        {
+            client.Close();
+        }
+    }
+}

@@ -1,0 +1,74 @@
+Imports System.IO.Pipes
+Imports System.Text
+Imports System.Threading
+
+''' <summary>
+''' Plays the service agent that 007 DorbeRo talks to (the agent is not in the tree).
+'''   send COMMAND [field ...]       sends COMMAND Chr(1) fields to the helper's pipe and prints the reply
+'''   serve FOLDER [USERS] [FILE]    serves the agent's pipe: prints what arrives; SENDFILE fetches the
+'''                                  file into FOLDER; COLLECTFILE ASK is accepted; GETTICKEDUSERS answers
+'''                                  USERS (default PC01) and each user then sends FILE as "USER - name"
+'''                                  (a user with no FILE declines: "USER - cancel")
+''' </summary>
+Module Program
+    ReadOnly Session As Integer = DorbeRo.clsUtils.GetSessionIDOfApplication()
+    Dim collectPort As Integer
+
+    Function Main(ByVal args() As String) As Integer
+        If args.Length >= 2 AndAlso args(0) = "send" Then
+            Dim message As String = args(1) & ChrW(1) & String.Join(ChrW(1), args.Skip(2))
+            Console.WriteLine(New DorbeRo.clsNamedPipes(Nothing, 1).SendMessageToPipeServer("TaltetraNPUtils" & Session, message, True))
+            Return 0
+        ElseIf args.Length >= 2 AndAlso args(0) = "serve" Then
+            Serve(args(1), If(args.Length > 2, args(2), "PC01"), If(args.Length > 3, args(3), ""))
+            Return 0
+        End If
+        Console.Error.WriteLine("usage: DorbeRoAgent send COMMAND [field ...] | serve FOLDER [USERS] [FILE]")
+        Return 2
+    End Function
+
+    Sub Serve(ByVal folder As String, ByVal users As String, ByVal file As String)
+        Dim name As String = "IMPERONPC" & Session
+        Console.WriteLine("agent serving pipe " & name)
+        Dim server As New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
+        Do
+            server.WaitForConnection()
+            Dim connected As NamedPipeServerStream = server
+            server = New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
+            ThreadPool.QueueUserWorkItem(Sub() Answer(connected, folder, users, file))
+        Loop
+    End Sub
+
+    ''' <summary>One message, one reply per connection; the transfer follows once the reply is out.</summary>
+    Sub Answer(ByVal pipe As NamedPipeServerStream, ByVal folder As String, ByVal users As String, ByVal file As String)
+        Using pipe
+            Dim buffer(65535) As Byte
+            Dim count As Integer = pipe.Read(buffer, 0, buffer.Length)
+            If count = 0 Then Return
+            Dim message As String = Encoding.UTF8.GetString(buffer, 0, count)
+            Console.WriteLine("agent got: " & message.Replace(ChrW(1), " | ").Replace(ChrW(2), " :: "))
+            Dim reply As String = "True"
+            Dim fields() As String = message.Split(ChrW(2), ChrW(1))
+            If fields(0) = "COLLECTFILE" Then collectPort = CInt(fields(2))
+            If fields(0) = "GETTICKEDUSERS" Then reply = users
+            Dim answer() As Byte = Encoding.UTF8.GetBytes(reply)
+            pipe.Write(answer, 0, answer.Length)
+            pipe.Dispose()
+            If fields(0) = "SENDFILE" Then
+                ' The port is the ninth field, or the last one in the Mac mode.
+                Dim client As New FileTransferClient.Client With {.RemoteIP = "127.0.0.1", .RemotePort = CInt(If(fields.Length > 9, fields(8), fields.Last())), .RecvFolder = folder & "/"}
+                client.TheFileCompleteDelegate = Sub(received) Console.WriteLine("agent received " & received)
+                client.Connect()
+            ElseIf fields(0) = "GETTICKEDUSERS" Then
+                For Each user In users.Split(","c)
+                    Dim client As New FileTransferClient.Client With {.RemoteIP = "127.0.0.1", .RemotePort = collectPort}
+                    client.FileName = If(file = "", Path.GetTempFileName(), file)
+                    client.FileNameForServer = user & " - " & If(file = "", "cancel", Path.GetFileName(file))
+                    client.Connect()
+                    client.Send()
+                    Console.WriteLine("agent sent " & client.FileNameForServer)
+                Next
+            End If
+        End Using
+    End Sub
+End Module

@@ -1,0 +1,174 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using ExamStart;
+using Xunit;
+
+// One ClientShell per process, one server store: the tests run one at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace ExamStart.Tests
+{
+    /// <summary>
+    /// A GUI thread (named "GUI", as the program's) running a message loop; the test thread works
+    /// its windows through it the way a user would: clicks, typing, answering dialogs.
+    /// </summary>
+    public static class Gui
+    {
+        private static readonly Form anchor = Start();
+
+        private static Form Start()
+        {
+            Form f = null;
+            ManualResetEvent ready = new ManualResetEvent(false);
+            Thread t = new Thread(() =>
+            {
+                Thread.CurrentThread.Name = "GUI";
+                Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException);
+                Application.ThreadException += (s, e) => { lock (Errors) Errors.Add(e.Exception); };
+                f = new Form();
+                IntPtr h = f.Handle;
+                ready.Set();
+                Application.Run();
+            });
+            t.SetApartmentState(ApartmentState.STA);
+            t.IsBackground = true;
+            t.Start();
+            ready.WaitOne();
+            return f;
+        }
+
+        /// <summary>What the windows threw on the GUI thread (the program would show it in a box).</summary>
+        public static readonly List<Exception> Errors = new List<Exception>();
+
+        public static T Get<T>(Func<T> f) { return (T)anchor.Invoke(f); }
+        public static void Do(Action a) { anchor.Invoke(a); }
+        /// <summary>Runs without waiting: for clicks that open a modal dialog.</summary>
+        public static void Post(Action a) { anchor.BeginInvoke(a); }
+
+        public static void Until(Func<bool> cond, string what, int ms = 30000)
+        {
+            DateTime end = DateTime.Now.AddMilliseconds(ms);
+            while (!Get(cond))
+            {
+                lock (Errors)
+                    if (Errors.Count > 0)
+                    {
+                        Exception ex = Errors[0];
+                        Errors.Clear();
+                        throw new Exception("the windows threw while waiting for: " + what, ex);
+                    }
+                if (DateTime.Now > end) throw new TimeoutException("waited for: " + what);
+                Thread.Sleep(100);
+            }
+        }
+
+        /// <summary>Every control under root, depth first.</summary>
+        public static IEnumerable<Control> All(Control root)
+        {
+            foreach (Control c in root.Controls)
+            {
+                yield return c;
+                foreach (Control d in All(c)) yield return d;
+            }
+        }
+
+        /// <summary>The visible control of type T named name (any name if null) under root, or null.</summary>
+        public static T Find<T>(Control root, string name = null) where T : Control
+        {
+            return All(root).OfType<T>().FirstOrDefault(c => (name == null || c.Name == name) && !c.IsDisposed);
+        }
+
+        /// <summary>Waits for the control, then clicks it on the GUI thread without waiting.</summary>
+        public static void Click(Form f, string name)
+        {
+            Button b = null;
+            Until(() => (b = Find<Button>(f, name)) != null && b.Visible && b.Enabled, "button " + name);
+            Post(() => b.PerformClick());
+        }
+
+        /// <summary>Waits for the button that reads text, then clicks it without waiting.</summary>
+        public static void ClickText(Control root, string text)
+        {
+            Button b = null;
+            Until(() => (b = All(root).OfType<Button>().FirstOrDefault(c => c.Text == text && c.Visible && c.Enabled)) != null, "button " + text);
+            Post(() => b.PerformClick());
+        }
+
+        /// <summary>Raises a control's mouse-up (the wizard's buttons act on it), without waiting.</summary>
+        public static void MouseUp(Control root, string name)
+        {
+            Control c = null;
+            Until(() => (c = Find<Control>(root, name)) != null && c.Visible && c.Enabled, "control " + name);
+            Post(() => Raise(c, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, 2, 2, 0)));
+        }
+
+        /// <summary>Calls a control's protected On… method, as its window would.</summary>
+        public static void Raise(Control c, string method, EventArgs e)
+        {
+            typeof(Control).GetMethod(method, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                .Invoke(c, new object[] { e });
+        }
+
+        /// <summary>The open form whose caption is caption (or contains it), once one shows.</summary>
+        public static Form Dialog(string caption)
+        {
+            Form d = null;
+            Until(() => (d = Application.OpenForms.Cast<Form>().LastOrDefault(
+                f => f.Visible && f.Text != null && f.Text.Contains(caption))) != null, "dialog " + caption);
+            return d;
+        }
+
+        /// <summary>A message box's text (Mono's box paints it rather than using a label).</summary>
+        public static string Message(Form box)
+        {
+            return string.Join("\n", All(box).Select(c => c.Text).Concat(box.GetType()
+                .GetFields(System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                .Where(f => f.FieldType == typeof(string)).Select(f => (string)f.GetValue(box))).Where(t => t != null));
+        }
+
+        /// <summary>Clicks the dialog's button that reads text.</summary>
+        public static void Answer(string caption, string text)
+        {
+            Form d = Dialog(caption);
+            Post(() => All(d).OfType<Button>().First(b => b.Text.Replace("&", "") == text).PerformClick());
+        }
+    }
+
+    /// <summary>The teacher's program on a data folder of the test's own, its wizard shown.</summary>
+    public abstract class TeacherTest : IDisposable
+    {
+        private static readonly Action<string> SystemOpener = ExamStart.Host.Opener;
+        protected readonly string Dir = Path.Combine(Path.GetTempPath(), "examstart-" + Guid.NewGuid().ToString("N"));
+        protected TeacherHost Host;
+        protected Form Wizard { get { return Host.Wizard; } }
+
+        protected TeacherTest()
+        {
+            Start();
+        }
+
+        protected void Start()
+        {
+            Host = Gui.Get(() => new TeacherHost(Dir, 0));
+            Gui.Do(() => Host.Wizard.Show());
+        }
+
+        /// <summary>Closes the program as the teacher does (the window), saving the store.</summary>
+        protected void Stop()
+        {
+            Gui.Do(() => { Host.Wizard.Dispose(); Host.Dispose(); });
+        }
+
+        public virtual void Dispose()
+        {
+            ExamStart.Host.Ask = null;
+            ExamStart.Host.Opener = SystemOpener;
+            Stop();
+            try { Directory.Delete(Dir, true); } catch (IOException) { }
+        }
+    }
+}

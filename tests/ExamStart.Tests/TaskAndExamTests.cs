@@ -1,0 +1,69 @@
+using System.Linq;
+using System.Windows.Forms;
+using ClientExam;
+using ClientExam.EditorWizard;
+using examdata.client.examProperties;
+using examlib;
+using examlib.UserControls;
+using serverstores;
+using Xunit;
+
+namespace ExamStart.Tests
+{
+    public class TaskAndExamTests : TeacherTest
+    {
+        ExamDetail StoredExam(string name)
+        {
+            return ServerExamMassStore.getServerExamMassStore().GetExamList().FirstOrDefault(x => x.Name == name);
+        }
+
+        /// <summary>Job 1: the task screen leads to the editor, the deploy screen and the feedback.</summary>
+        [Fact]
+        public void TheTaskScreenOpensEditDeployAndFeedback()
+        {
+            Gui.Click(Wizard, "btnEditExam");
+            Gui.Until(() => Gui.Find<ExamAndQuestionSelector>(Wizard) != null, "the exam editor with the server's store");
+            Gui.Click(Wizard, "btnBACK");
+            Gui.Click(Wizard, "btnDeployExam");
+            Gui.Until(() => Gui.Find<DeployExamCtrl>(Wizard) != null, "the deploy screen");
+            Gui.Click(Wizard, "btnBACK");
+            Gui.Click(Wizard, "btnShowFeedback");
+            Gui.Until(() => Gui.Find<FeedbackCtrl>(Wizard) != null, "the feedback screen");
+            Gui.Click(Wizard, "btnBACK");
+            Gui.Until(() => Gui.Find<SelectTaskCtrl>(Wizard) != null, "the task screen again");
+        }
+
+        /// <summary>Job 2: a new exam's properties are saved on the server and shown after a restart.</summary>
+        [Fact]
+        public void ANewExamsPropertiesAreStoredAndShownAfterARestart()
+        {
+            Gui.Click(Wizard, "btnEditExam");
+            Gui.Click(Wizard, "btnNewExam");
+            Gui.Until(() => Gui.Find<ExamEditPanel>(Wizard) != null, "the exam properties");
+            Gui.Do(() =>
+            {
+                Gui.Find<TextBox>(Wizard, "tbExamTitle").Text = "Algebra";
+                Gui.Find<CheckBox>(Wizard, "chkAllowedBack").Checked = true;
+                Gui.Find<CheckBox>(Wizard, "chkIsMarkLater").Checked = true;
+                Gui.Find<CheckBox>(Wizard, "chkRandomOrder").Checked = true;
+                Gui.Find<Button>(Wizard, "btnTiming").PerformClick();
+                Gui.Find<TimeBox>(Wizard, "numTimeAllowed").Value = 45 * 60;
+            });
+            Gui.Click(Wizard, "btnFinish");
+            Gui.Until(() => StoredExam("Algebra") != null, "the exam on the server");
+            ExamDetail stored = StoredExam("Algebra");
+            Assert.True(stored.IsAllowedToGoBack && stored.IsMarkLater);
+            Assert.Equal(ExamDetail.Order.Random, stored.QuestionOrder);
+            Assert.Equal(45 * 60, stored.TimeAllowed);
+
+            Stop();
+            Start();
+            Gui.Click(Wizard, "btnEditExam");
+            Gui.Until(() => Gui.Find<ListView>(Wizard, "lvExams")?.Items.Count == 1, "the stored exam listed");
+            Gui.Do(() => Gui.Find<ListView>(Wizard, "lvExams").Items[0].Selected = true);
+            Gui.Click(Wizard, "btnExamProperties");
+            Gui.Until(() => Gui.Find<TextBox>(Wizard, "tbExamTitle")?.Text == "Algebra", "the exam's properties");
+            Assert.Equal("00:45:00", Gui.Get(() => Gui.Find<TimeBox>(Wizard, "numTimeAllowed").Text));
+        }
+    }
+}
