@@ -24,7 +24,7 @@ namespace ExamStart
         /// <summary>The window that owns the dialogs.</summary>
         protected Form DialogOwner;
 
-        protected Host(string name, string dataDir)
+        protected Host(string name, string userName, string dataDir)
         {
             UseDataFolder(dataDir);
             // ClientShell refuses to send from a thread named "GUI", and replies are invoked onto it.
@@ -34,7 +34,7 @@ namespace ExamStart
             Parent.Text = "Taltetra - " + name;
             IntPtr handle = Parent.Handle;
             DialogOwner = Parent;
-            Shell = ClientShell.getClientShell(name, Parent, name, Environment.MachineName);
+            Shell = ClientShell.getClientShell(name, Parent, userName, Environment.MachineName);
             Shell.ImpersonateDialog += OnImpersonate;
         }
 
@@ -93,7 +93,7 @@ namespace ExamStart
     {
         public readonly ExamWizardWindow Wizard;
 
-        public EditorHost(string dataDir) : base("editor", dataDir)
+        public EditorHost(string dataDir) : base("editor", Environment.UserName, dataDir)
         {
             Wizard = new ExamWizardWindow(Parent, Shell, true);
             DialogOwner = Wizard;

@@ -6,7 +6,7 @@ namespace ExamStart
 {
     /// <summary>
     /// One teacher–student connection over loopback TCP. Each frame is a kind and a text:
-    /// 'H' the student's name (first frame), 'C' a command the student's shell sends,
+    /// 'H' the student (user~computer, first frame), 'C' a command the student's shell sends,
     /// 'R' the reply to it, 'P' a command the teacher pushes to the student's shell.
     /// </summary>
     public class Link

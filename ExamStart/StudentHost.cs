@@ -14,14 +14,15 @@ namespace ExamStart
     {
         private readonly Link link;
 
-        public StudentHost(string name, string dataDir, int port) : base(name, dataDir)
+        public StudentHost(string name, string dataDir, int port) : base(name, name, dataDir)
         {
             Parent.ClientSize = new Size(360, 80);
             Parent.Controls.Add(new Label { Dock = DockStyle.Fill, TextAlign = ContentAlignment.MiddleCenter,
                 Text = name + ": " + ClientExam.ClientShell.getLanguagePhrase("Waiting for the teacher's exam") });
 
             link = new Link(new TcpClient("127.0.0.1", port));
-            link.Send(Link.Hello, name);
+            // Named as the shell names the student in its status: user~computer.
+            link.Send(Link.Hello, Shell.strUserName + "~" + Shell.strComputerName);
             Shell.MessageToSend += (s, e) => { link.Send(Link.Command, e.Message); return "TRUE"; };
             Thread reader = new Thread(Receive);
             reader.IsBackground = true;

@@ -31,7 +31,7 @@ namespace ExamStart
         private readonly List<Link> students = new List<Link>();
         private readonly BlockingCollection<Action> queue = new BlockingCollection<Action>();
 
-        public TeacherHost(string dataDir, int port) : base("teacher", dataDir)
+        public TeacherHost(string dataDir, int port) : base("teacher", Environment.UserName, dataDir)
         {
             Server = new ServerShell();
             Server.SetStoreLocation(Path.Combine(Path.GetFullPath(dataDir), "Exam"));

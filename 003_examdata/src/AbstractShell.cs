@@ -55,7 +55,7 @@ namespace ExamData
                 FileReceived = false;
                 m_fileClient.TheProgressDelegate = new FileTransferClient.ProgressDelegate(ReceiveFileProgress);
                 m_fileClient.TheFileCompleteDelegate = new FileTransferClient.FileCompleteDelegate(FileComplete);
-                m_fileClient.SetExceptionHandlerDelegate(FileTransferException);
+                m_fileClient.SetExceptionHandlerDelegate(new ExceptionHandlerDelegate(FileTransferException));
                 
                 // set ip
                 utils.Log.LogMessage("exam.shell.transfer",

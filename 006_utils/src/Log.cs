@@ -325,7 +325,7 @@ namespace utils
             if (cat == null)
                 return;
             else
-                format = name + " " + level + " thread~" + Thread.CurrentThread.ManagedThreadId + "~" + "\t\t" + format;
+                format = name + " " + LevelName(level) + " thread~" + Thread.CurrentThread.ManagedThreadId + "~" + "\t\t" + format;
             
             lock (oQLock)
             {
@@ -337,6 +337,19 @@ namespace utils
                     Q.Enqueue(new Object[] { cat, level, format, args });
             }
         }
+
+        /// <summary>
+        /// The level's first declared name: LogLevel also carries the other names the parts log with,
+        /// and the enum's ToString may give any name of a value.
+        /// </summary>
+        private static string LevelName(LogLevel level)
+        {
+            foreach (System.Reflection.FieldInfo f in typeof(LogLevel).GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static))
+                if ((LogLevel)f.GetValue(null) == level)
+                    return f.Name;
+            return level.ToString();
+        }
+
         static bool bDisposing = false;
 
         private void thLogging()

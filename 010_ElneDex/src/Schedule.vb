@@ -76,7 +76,8 @@ Public Class Schedule
       Dim found As Boolean = False
 
       Dim miny As Integer = 0
-      For miny = 0 To HourDelimeter.Length - 2 Step 1
+      For miny = 0 To HourDelimeter.Length - 1 Step 1
+        If HourDelimeter(miny) = "" Then Continue For ' what a trailing ":" or an empty string leaves
 
         fromMin = CInt(Split(HourDelimeter(miny), ",")(0))
         ToMin = CInt(Split(HourDelimeter(miny), ",")(1))

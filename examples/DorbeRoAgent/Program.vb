@@ -3,32 +3,48 @@ Imports System.Text
 Imports System.Threading
 
 ''' <summary>
-''' Plays the service agent that 007 DorbeRo talks to (the agent is not in the tree).
-'''   send COMMAND [field ...]       sends COMMAND Chr(1) fields to the helper's pipe and prints the reply
-'''   serve FOLDER [USERS] [FILE]    serves the agent's pipe: prints what arrives; SENDFILE fetches the
-'''                                  file into FOLDER; COLLECTFILE ASK is accepted; GETTICKEDUSERS answers
-'''                                  USERS (default PC01) and each user then sends FILE as "USER - name"
-'''                                  (a user with no FILE declines: "USER - cancel")
+''' Plays the service agent that 007 DorbeRo and 004 MetroAppInterface talk to (not in the tree).
+'''   send COMMAND [field ...]       sends COMMAND Chr(1) fields to DorbeRo's pipe and prints the reply
+'''   metro COMMAND [field]          the same to MetroAppInterface's pipe
+'''   seed                           writes, in the (Mono) registry, the AppUserModelId NAME_PUBLISHER!App
+'''                                  of each package in the METRO_PACKAGES_FILE file, where 004 reads it
+'''   serve FOLDER [USERS] [FILE]    serves the agent's pipes IMPERONPC and IMPERONPC + session id: prints
+'''                                  what arrives; answers the Metro alive check TRUE; SENDFILE fetches
+'''                                  the file into FOLDER; COLLECTFILE ASK is accepted; GETTICKEDUSERS
+'''                                  answers USERS (default PC01) and each user then sends FILE as
+'''                                  "USER - name" (a user with no FILE declines: "USER - cancel")
 ''' </summary>
 Module Program
     ReadOnly Session As Integer = DorbeRo.clsUtils.GetSessionIDOfApplication()
     Dim collectPort As Integer
 
     Function Main(ByVal args() As String) As Integer
-        If args.Length >= 2 AndAlso args(0) = "send" Then
+        If args.Length >= 2 AndAlso (args(0) = "send" OrElse args(0) = "metro") Then
             Dim message As String = args(1) & ChrW(1) & String.Join(ChrW(1), args.Skip(2))
-            Console.WriteLine(New DorbeRo.clsNamedPipes(Nothing, 1).SendMessageToPipeServer("TaltetraNPUtils" & Session, message, True))
+            Console.WriteLine(New DorbeRo.clsNamedPipes(Nothing, 1).SendMessageToPipeServer(If(args(0) = "send", "TaltetraNPUtils", "TaltetraNPMet") & Session, message, True))
+            Return 0
+        ElseIf args.Length = 1 AndAlso args(0) = "seed" Then
+            Dim sid As String = MetroAppInterface.AccountSid.SidOf(New Security.Principal.NTAccount(Environment.UserDomainName, Environment.UserName)).ToString()
+            For Each package In New Windows.Management.Deployment.PackageManager().FindPackagesForUser("")
+                Microsoft.Win32.Registry.Users.CreateSubKey(sid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & package.Id.FullName & "\Server\App").SetValue("AppUserModelId", package.Id.FamilyName & "!App")
+                Console.WriteLine(package.Id.FullName & " -> " & package.Id.FamilyName & "!App")
+            Next
             Return 0
         ElseIf args.Length >= 2 AndAlso args(0) = "serve" Then
             Serve(args(1), If(args.Length > 2, args(2), "PC01"), If(args.Length > 3, args(3), ""))
             Return 0
         End If
-        Console.Error.WriteLine("usage: DorbeRoAgent send COMMAND [field ...] | serve FOLDER [USERS] [FILE]")
+        Console.Error.WriteLine("usage: DorbeRoAgent send|metro COMMAND [field ...] | seed | serve FOLDER [USERS] [FILE]")
         Return 2
     End Function
 
     Sub Serve(ByVal folder As String, ByVal users As String, ByVal file As String)
-        Dim name As String = "IMPERONPC" & Session
+        Dim service As New Thread(Sub() ServePipe("IMPERONPC", folder, users, file)) With {.IsBackground = True}
+        service.Start()
+        ServePipe("IMPERONPC" & Session, folder, users, file)
+    End Sub
+
+    Sub ServePipe(ByVal name As String, ByVal folder As String, ByVal users As String, ByVal file As String)
         Console.WriteLine("agent serving pipe " & name)
         Dim server As New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
         Do
@@ -51,6 +67,7 @@ Module Program
             Dim fields() As String = message.Split(ChrW(2), ChrW(1))
             If fields(0) = "COLLECTFILE" Then collectPort = CInt(fields(2))
             If fields(0) = "GETTICKEDUSERS" Then reply = users
+            If fields(0) = "RESPONSECHECKFORMETROINTERFACE" Then reply = "TRUE"
             Dim answer() As Byte = Encoding.UTF8.GetBytes(reply)
             pipe.Write(answer, 0, answer.Length)
             pipe.Dispose()

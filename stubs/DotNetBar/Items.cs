@@ -80,13 +80,11 @@ namespace DevComponents.DotNetBar
         public Image Image { get; set; }
         public eItemAlignment ItemAlignment { get; set; }
         public int SubItemsExpandWidth { get; set; }
-        /// <summary>The menu shown by the last Popup, while it is open.</summary>
-        public ContextMenuStrip PopupControl { get; private set; }
 
         /// <summary>Pops the sub-items up as a menu at a screen position.</summary>
         public void Popup(Point screenPosition)
         {
-            PopupControl = SubItems.ShowMenu(null, screenPosition);
+            SubItems.ShowMenu(null, screenPosition);
         }
         public void PopupMenu(int x, int y) => Popup(new Point(x, y));
 
@@ -97,7 +95,7 @@ namespace DevComponents.DotNetBar
             if (Image != null && ButtonStyle != eButtonStyle.ImageAndText) b.Text = "";
             b.Click += (s, e) =>
             {
-                if (SubItems.Count > 0 && (AutoExpandOnClick || string.IsNullOrEmpty(Text))) PopupControl = SubItems.ShowMenu(b, new Point(0, b.Height));
+                if (SubItems.Count > 0 && (AutoExpandOnClick || string.IsNullOrEmpty(Text))) SubItems.ShowMenu(b, new Point(0, b.Height));
                 else RaiseClick();
             };
             return b;

@@ -45,8 +45,6 @@ namespace DevComponents.DotNetBar
         public bool ShowTooltipForFocusedControl { get; set; }
         public bool ShowTooltipImmediately { get; set; }
 
-        /// <summary>The tip now showing, or null.</summary>
-        public SuperTooltipInfo VisibleTooltip { get; private set; }
         public bool IsTooltipVisible => _window != null && _window.Visible;
 
         public SuperTooltipInfo GetSuperTooltip(Control control) => control != null && _tips.TryGetValue(control, out var i) ? i : null;
@@ -104,13 +102,11 @@ namespace DevComponents.DotNetBar
                 at.Y = Math.Max(screen.Top, Math.Min(at.Y, screen.Bottom - _window.Height));
             }
             _window.Location = at;
-            VisibleTooltip = info;
             _window.Show();
         }
 
         public void HideTooltip()
         {
-            VisibleTooltip = null;
             if (_window == null) return;
             _window.Close();
             _window.Dispose();

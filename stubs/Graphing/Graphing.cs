@@ -89,7 +89,7 @@ namespace Graphing.V3
                         {
                             if (total <= 0 || slice.Value <= 0) continue;
                             float sweep = (float)(slice.Value / total * 360.0);
-                            Color c = depth == 0 ? slice.Color : ControlPaint.Dark(slice.Color);
+                            Color c = depth == 0 ? slice.Color : System.Windows.Forms.ControlPaint.Dark(slice.Color);
                             using (var brush = new SolidBrush(c))
                                 g.FillPie(brush, rect, start, sweep);
                             start += sweep;
@@ -116,14 +116,6 @@ namespace Graphing.V3
                 }
                 return bmp;
             }
-        }
-    }
-
-    internal static class ControlPaint
-    {
-        public static Color Dark(Color c)
-        {
-            return Color.FromArgb(c.A, c.R * 2 / 3, c.G * 2 / 3, c.B * 2 / 3);
         }
     }
 }

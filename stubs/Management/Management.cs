@@ -12,9 +12,9 @@
 //       <PROPERTY NAME="Availability" TYPE="uint16"><VALUE>3</VALUE></PROPERTY>
 //     </INSTANCE>
 //   </INSTANCES>
-// Each value comes back boxed as WMI's own type for its CIM TYPE (uint16 -> ushort, uint32 -> uint,
-// boolean -> bool, datetime -> its DMTF text, ...). A property without VALUE, or one the instance
-// does not list, reads as null. Class names match case-insensitively, as in WMI. Without the
+// Each value comes back boxed as WMI's own type for its CIM TYPE: uint16 -> ushort, uint32 -> uint,
+// boolean -> bool, string and datetime (DMTF) -> text; the inventory's classes use no other. A
+// property without VALUE, or one the instance does not list, reads as null. Class names match case-insensitively, as in WMI. Without the
 // setting, or with no instance of the class, a query finds nothing.
 using System;
 using System.Collections;
@@ -68,20 +68,10 @@ namespace System.Management
             switch (cimType.ToLowerInvariant())
             {
                 case "boolean": return bool.Parse(text);
-                case "char16": return text[0];
-                case "uint8": return byte.Parse(text, inv);
-                case "sint8": return sbyte.Parse(text, inv);
                 case "uint16": return ushort.Parse(text, inv);
-                case "sint16": return short.Parse(text, inv);
                 case "uint32": return uint.Parse(text, inv);
-                case "sint32": return int.Parse(text, inv);
-                case "uint64": return ulong.Parse(text, inv);
-                case "sint64": return long.Parse(text, inv);
-                case "real32": return float.Parse(text, inv);
-                case "real64": return double.Parse(text, inv);
                 case "string":
-                case "datetime":
-                case "reference": return text;
+                case "datetime": return text;
                 default: throw new FormatException("Unknown CIM type '" + cimType + "'");
             }
         }

@@ -12,14 +12,18 @@ Public Class FakeAgent
     Public ReadOnly Received As New BlockingCollection(Of String)
     Public Reply As Func(Of String, String) = Function(m) "True"
 
+    Private ReadOnly listening As New ManualResetEvent(False)
+
     Public Sub New()
         Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
         t.Start()
+        listening.WaitOne()
     End Sub
 
     Private Sub Serve()
         Dim name As String = "IMPERONPC" & DorbeRo.clsUtils.GetSessionIDOfApplication()
         Dim server As New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
+        listening.Set()
         Do
             server.WaitForConnection()
             Dim connected As NamedPipeServerStream = server

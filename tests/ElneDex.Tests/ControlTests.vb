@@ -262,12 +262,12 @@ Public Class ControlTests
         OnSta(Sub()
                   Dim c As New Schedule()
                   Using f As Form = Host(c)
-                      c._SetArrayValues("60,120:")
-                      Assert.Equal("60,120", c._CalcMins())
+                      c._SetArrayValues("60,120:480,965")
+                      Assert.Equal("60,120:480,965", c._CalcMins())
                       Click(Find(Of PictureBox)(c, "p0"))  ' Monday 00:00-01:00: the detail row shows all twelve slots on
                       Click(Find(Of PictureBox)(c, "m1"))  ' the first five minutes off
                       Press(Find(Of Control)(c, "BTNSet"))
-                      Assert.Equal("5,120", c._CalcMins())
+                      Assert.Equal("5,120:480,965", c._CalcMins())
                       Press(Find(Of Control)(c, "btnSetAll"))
                       Assert.Equal("0,10080", c._CalcMins())
                       Press(Find(Of Control)(c, "btnUnsetAll"))

@@ -47,7 +47,14 @@ namespace ExamStart.Tests
         public static T Get<T>(Func<T> f) { return (T)anchor.Invoke(f); }
         public static void Do(Action a) { anchor.Invoke(a); }
         /// <summary>Runs without waiting: for clicks that open a modal dialog.</summary>
-        public static void Post(Action a) { anchor.BeginInvoke(a); }
+        public static void Post(Action a)
+        {
+            anchor.BeginInvoke(new Action(() =>
+            {
+                try { a(); }
+                catch (Exception ex) { lock (Errors) Errors.Add(ex); }
+            }));
+        }
 
         public static void Until(Func<bool> cond, string what, int ms = 30000)
         {
@@ -130,6 +137,14 @@ namespace ExamStart.Tests
                 .Where(f => f.FieldType == typeof(string)).Select(f => (string)f.GetValue(box))).Where(t => t != null));
         }
 
+        /// <summary>Answers a file dialog (Mono's own form): the path typed in, then its button.</summary>
+        public static void FileDialog(string caption, string path, string button)
+        {
+            Form dialog = Dialog(caption);
+            Do(() => All(dialog).OfType<ComboBox>().First(c => c.Visible && c.DropDownStyle == ComboBoxStyle.DropDown).Text = path);
+            Answer(caption, button);
+        }
+
         /// <summary>Clicks the dialog's button that reads text.</summary>
         public static void Answer(string caption, string text)
         {
@@ -138,29 +153,36 @@ namespace ExamStart.Tests
         }
     }
 
-    /// <summary>The teacher's program on a data folder of the test's own, its wizard shown.</summary>
-    public abstract class TeacherTest : IDisposable
+    /// <summary>
+    /// The program on a data folder of the test's own, its wizard shown: the teacher's (server,
+    /// students' port) or the stand-alone editor's.
+    /// </summary>
+    public abstract class ProgramTest : IDisposable
     {
         private static readonly Action<string> SystemOpener = ExamStart.Host.Opener;
+        private readonly bool standAlone;
         protected readonly string Dir = Path.Combine(Path.GetTempPath(), "examstart-" + Guid.NewGuid().ToString("N"));
-        protected TeacherHost Host;
-        protected Form Wizard { get { return Host.Wizard; } }
+        protected ExamStart.Host Program;
+        protected Form Wizard;
+        protected TeacherHost Host { get { return (TeacherHost)Program; } }
 
-        protected TeacherTest()
+        protected ProgramTest(bool standAlone = false)
         {
+            this.standAlone = standAlone;
             Start();
         }
 
         protected void Start()
         {
-            Host = Gui.Get(() => new TeacherHost(Dir, 0));
-            Gui.Do(() => Host.Wizard.Show());
+            Program = Gui.Get<ExamStart.Host>(() => standAlone ? (ExamStart.Host)new EditorHost(Dir) : new TeacherHost(Dir, 0));
+            Wizard = standAlone ? (Form)((EditorHost)Program).Wizard : ((TeacherHost)Program).Wizard;
+            Gui.Do(() => Wizard.Show());
         }
 
-        /// <summary>Closes the program as the teacher does (the window), saving the store.</summary>
+        /// <summary>Closes the program (its window goes, the server's store is saved).</summary>
         protected void Stop()
         {
-            Gui.Do(() => { Host.Wizard.Dispose(); Host.Dispose(); });
+            Gui.Do(() => { Wizard.Dispose(); Program.Dispose(); });
         }
 
         public virtual void Dispose()

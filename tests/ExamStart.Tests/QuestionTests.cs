@@ -11,8 +11,10 @@ using Xunit;
 namespace ExamStart.Tests
 {
     /// <summary>The question editor, run from the program's start as the teacher uses it.</summary>
-    public abstract class EditorTest : TeacherTest
+    public abstract class EditorTest : ProgramTest
     {
+        protected EditorTest(bool standAlone = false) : base(standAlone) { }
+
         protected static readonly string[] Types = { "MultiChoice", "DragDrop", "DropDown", "Essay", "HotSpot", "Match", "OrderRank", "ColourPic", "Attach" };
 
         protected ListView Questions { get { return Gui.Find<ListView>(Wizard, "lvQuestions"); } }
@@ -187,7 +189,7 @@ namespace ExamStart.Tests
             Gui.MouseUp(editor, "btnPreview");
             Form preview = Gui.Dialog("Preview");
             Assert.IsType<QuestionPreviewAndMark>(preview);
-            System.Threading.Thread.Sleep(2000); Assert.Equal("", Gui.Get(() => string.Join("; ", Gui.All(preview).Select(c => c.GetType().Name + "=" + c.Name + ":" + c.Text))));
+            Gui.Until(() => Gui.Find<Control>(preview, "QuestionTextLabel")?.Text == "Which colour?", "the question text");
             Assert.Equal(new[] { "blue", "red" }, Gui.Get(() => Gui.All(preview).OfType<CheckBox>().Select(c => c.Text).OrderBy(t => t).ToArray()));
             Gui.Click(preview, "btnAccept");
             Gui.Until(() => !preview.Visible, "the preview closed");

@@ -10,7 +10,7 @@ using Xunit;
 
 namespace ExamStart.Tests
 {
-    public class TaskAndExamTests : TeacherTest
+    public class TaskAndExamTests : ProgramTest
     {
         ExamDetail StoredExam(string name)
         {

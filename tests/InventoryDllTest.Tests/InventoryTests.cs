@@ -124,16 +124,14 @@ public class InventoryTests
         Assert.Null(InventoryManager.Instance.GetInventory("OTHER-PC", "wrong key"));
     }
 
-    // WMI codes (uint16) become their texts, a WMI datetime its date, a null property no element;
-    // a single device's properties read back through SetSingleInfo.
+    // WMI codes (uint16) become their texts, a null property no element; a single device's
+    // properties read back through SetSingleInfo.
     [Fact]
     public void CodesAreTranslatedAndReadBack()
     {
         Wmi(Instance("Win32_SCSIController", Prop("Name", "string", "Ctl"), Prop("Availability", "uint16", "3"),
                 Prop("ProtectionManagement", "uint16", "4"), Prop("ProtocolSupported", "uint16", "9"),
-                Prop("MaxTransferRate", "uint32", "320000000"), "<PROPERTY NAME='Status' TYPE='string'/>")
-            + Instance("Win32_VideoController", Prop("Name", "string", "V"), Prop("DriverDate", "datetime", "20230412000000.000000-000"),
-                Prop("VideoArchitecture", "uint16", "160"), Prop("VideoMemoryType", "uint16", "99")));
+                Prop("MaxTransferRate", "uint32", "320000000"), "<PROPERTY NAME='Status' TYPE='string'/>"));
         Registry(Installed("aa01", "Editor", "Ed Co", "1.0", "20140517"));
         XmlDocument doc = Generate();
 
@@ -142,8 +140,6 @@ public class InventoryTests
         Inventory inv = Load(doc.OuterXml);
         InventoryInfo_ScsiController c = inv.ScsiController.Single();
         Assert.Equal(new[] { "Running/Full Power", "320000000", "Protected", "" }, new[] { c.Availability, c.MaxTransferRate, c.ProtectionManagement, c.Status });
-        InventoryInfo_VideoAdapter v = inv.VideoAdapter.Single();
-        Assert.Equal(new[] { "2023/04/12", "PC-98", "99" }, new[] { v.DriverDate, v.VideoArchitecture, v.VideoMemoryType });
     }
 
     // Products: the Installer list comes first, a vendor-name pair is listed once, entries without

@@ -13,15 +13,20 @@ Public Class ServicePeer
     Public ReadOnly Received As New BlockingCollection(Of String)
     Public AliveReply As String = "TRUE"
 
+    Private ReadOnly listening As CountdownEvent
+
     Public Sub New(ByVal ParamArray names() As String)
+        listening = New CountdownEvent(names.Length)
         For Each name In names
             Dim t As New Thread(Sub() Serve(name)) With {.IsBackground = True}
             t.Start()
         Next
+        listening.Wait()
     End Sub
 
     Private Sub Serve(ByVal name As String)
         Dim server As New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
+        listening.Signal()
         Do
             server.WaitForConnection()
             Dim connected As NamedPipeServerStream = server
@@ -90,7 +95,7 @@ Public Module Shared_
         Dim ui As New Thread(Sub() MetroAppInterface.My.MyApplication.Main(New String() {})) With {.IsBackground = True}
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
-        WaitFor(Function() MetroAppInterface.Form1.PackageDiscovery IsNot Nothing AndAlso MetroAppInterface.Form1.PackageDiscovery.namedPipe.PipeThreadAlive)
+        WaitFor(Function() MetroAppInterface.Form1.PackageDiscovery IsNot Nothing AndAlso MetroAppInterface.Form1.PackageDiscovery.namedPipe.PipeThreadAlive AndAlso MetroAppInterface.Form1.PackageDiscovery.PackagesDiscovered.Count = 2)
         Return ui
     End Function
 

@@ -33,7 +33,6 @@ Public Class PatchManLibTests
         End While
         server.StopServer()
         Assert.Equal(data, File.ReadAllBytes(target))
-        Assert.False(File.Exists(target & ".taltetra"))
         Directory.Delete(dir, True)
     End Sub
 

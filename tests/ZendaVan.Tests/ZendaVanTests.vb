@@ -166,6 +166,26 @@ Public Class ZendaVanTests
     End Sub
 
     <Fact>
+    Public Sub InstallNow_AServerPackageIsRefused()
+        RunJob(Sub(main)
+                   Tick(main, "localhost")
+                   Dim package As String = Path.Combine(Path.GetTempPath(), "imperoserver-" & Guid.NewGuid.ToString("N") & ".msi")
+                   File.WriteAllText(package, "")
+                   s_Packages.Add(package)
+                   WhenShown(Of frmChoosePackage)(Sub(f)
+                                                      f.TXTLocation.Text = package
+                                                      f.btnOK.PerformClick()
+                                                  End Sub)
+                   WhenShown(Of frmGenericPassword)(Sub(f) f.btnCancel.PerformClick()) ' reached only if the check lets it through
+                   Dim message As New List(Of String)
+                   WhenMessageBox(DialogResult.OK, message)
+                   main.btnInstallNow.PerformClick()
+                   Assert.Contains("which is not allowed", message.Single)
+                   Assert.Equal("Ready", main.AdvTree_InstallPCs.Nodes(0).Cells(1).Text)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub InstallNow_WithoutCredentialsNothingIsQueued()
         RunJob(Sub(main)
                    Tick(main, "localhost")

@@ -82,6 +82,7 @@ public class UtilsTests
             Assert.Single(files);
             Thread.Sleep(100);
             string text = File.ReadAllText(files[0]);
+            Assert.Contains(name + ".part Error thread~", text);
             Assert.Contains("failed 42", text);
             Assert.DoesNotContain("not logged", text);
             Assert.Contains("failed 42", File.ReadAllText(Log.ErrorLoggingFile));

@@ -210,6 +210,8 @@ namespace ClientExam
 
 	private void btnAccept_Click(object sender, EventArgs e)
 	{
+		// In preview there is no mark to take: Close, the form's CancelButton, only closes.
+		if (!markBox.Visible) return;
 		int val = 0;
 		// Only a whole number closes the dialog with Yes. Text typed into the box is accepted even
 		// if it is not one of the listed items.

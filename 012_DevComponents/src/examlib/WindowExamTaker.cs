@@ -22,7 +22,9 @@ namespace examlib
         public WindowExamTaker(examdata.client.examProperties.ExamDetail exam, ClientExam.ClientShell clientShell)
         {
             utils.Log.LogMessage("exam.client.examtaker", utils.LogLevel.UI, "Exam received id={0} name={1}", exam.GetID(), exam.Name);
-            System.Threading.Thread.CurrentThread.SetApartmentState(System.Threading.ApartmentState.STA);
+            // A running thread's apartment can't be changed (Mono throws even when it already is STA).
+            if (System.Threading.Thread.CurrentThread.GetApartmentState() != System.Threading.ApartmentState.STA)
+                System.Threading.Thread.CurrentThread.SetApartmentState(System.Threading.ApartmentState.STA);
 
             _clientShell = clientShell;
 

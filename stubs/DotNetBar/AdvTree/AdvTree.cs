@@ -208,7 +208,7 @@ namespace DevComponents.AdvTree
         // ---- selection ----
         private void SelectNode(Node node, eTreeAction action)
         {
-            if (node != null && (node.TreeControl != this || !node.Selectable)) return;
+            if (node != null && node.TreeControl != this) return;
             if (SelectedNodes.Count == (node == null ? 0 : 1) && (node == null || SelectedNodes[0] == node)) return;
             SelectedNodes.Clear();
             if (node != null) SelectedNodes.Add(node);
@@ -676,12 +676,6 @@ namespace DevComponents.AdvTree
             _editor.SelectAll();
             Invalidate();
         }
-
-        /// <summary>The cell being edited, or null.</summary>
-        public Cell EditingCell => _editCell;
-
-        /// <summary>Ends the edit in progress: when commit is true and the text changed, AfterCellEdit runs (the cell still holds its old text) and then the cell takes the new text unless cancelled.</summary>
-        public void EndCellEditing(bool commit) => EndEdit(commit);
 
         private void EndEdit(bool commit)
         {

@@ -58,7 +58,6 @@ namespace DevComponents.AdvTree
         public NodeConnector() { }
         public Color LineColor { get; set; } = SystemColors.ControlDark;
         public DashStyle DashStyle { get; set; } = DashStyle.Dot;
-        public int LineWidth { get; set; } = 1;
     }
 
     public class CellImages
@@ -170,7 +169,6 @@ namespace DevComponents.AdvTree
         public bool Visible { get => _visible; set { _visible = value; Changed(); } }
         public bool StretchToFill { get; set; }
         public ColumnWidth Width { get; }
-        public bool SortingEnabled { get; set; } = true;
         public eSortDirection SortDirection { get; set; } = eSortDirection.None;
         /// <summary>True while the mouse button is held down on this header.</summary>
         public bool IsMouseDown { get; internal set; }
@@ -182,7 +180,7 @@ namespace DevComponents.AdvTree
         /// <summary>A new header with this one's text, name and widths.</summary>
         public ColumnHeader Copy()
         {
-            var c = new ColumnHeader(_text) { Name = Name, Tag = Tag, Visible = _visible, StretchToFill = StretchToFill, SortingEnabled = SortingEnabled };
+            var c = new ColumnHeader(_text) { Name = Name, Tag = Tag, Visible = _visible, StretchToFill = StretchToFill };
             c.Width.Absolute = Width.Absolute; c.Width.Relative = Width.Relative;
             c.Width.AutoSize = Width.AutoSize; c.Width.AutoSizeMinHeader = Width.AutoSizeMinHeader;
             return c;
@@ -349,7 +347,6 @@ namespace DevComponents.AdvTree
         public object Tag { get; set; }
         public object DataKey { get; set; }
         public string TagString { get; set; } = "";
-        public bool Selectable { get; set; } = true;
         public eCellPartAlignment ImageAlignment { get; set; }
 
         public string Text { get => Cells[0].Text; set => Cells[0].Text = value; }

@@ -17,15 +17,6 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend Property Culture() As Global.System.Globalization.CultureInfo
-            Get
-                Return resourceCulture
-            End Get
-            Set(ByVal value As Global.System.Globalization.CultureInfo)
-                resourceCulture = value
-            End Set
-        End Property
-
         Friend ReadOnly Property Globe() As System.Drawing.Icon
             Get
                 Return CType(ResourceManager.GetObject("Globe", resourceCulture), System.Drawing.Icon)

@@ -1246,7 +1246,7 @@ namespace examlib.Usercontrols
                     {
                         // Opened attachments are saved under a TaltetraDownloads folder inside the
                         // user's Personal folder.
-                        tempPth = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + "\\TaltetraDownloads\\";
+                        tempPth = System.IO.Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.Personal), "TaltetraDownloads") + System.IO.Path.DirectorySeparatorChar;
 
                         tempPth = attachment.saveRawFileTo(tempPth);
 

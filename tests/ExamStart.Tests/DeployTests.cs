@@ -1,0 +1,150 @@
+using System;
+using System.Collections.Concurrent;
+using System.IO;
+using System.Linq;
+using System.Net.Sockets;
+using System.Threading;
+using System.Windows.Forms;
+using System.Xml;
+using ClientExam;
+using examdata.client.examProperties;
+using examdata.client.examProperties.answers;
+using ServerExam;
+using utils;
+using Xunit;
+
+namespace ExamStart.Tests
+{
+    /// <summary>Exams put straight into a server's store, as the editor would have left them.</summary>
+    public static class Exams
+    {
+        static string Xml(ITaltetraSerializer item)
+        {
+            StringWriter sw = new StringWriter();
+            using (XmlTextWriter xw = new XmlTextWriter(sw)) item.XmlSerialize(xw);
+            return sw.ToString();
+        }
+
+        static uint Add(ServerShell server, string command)
+        {
+            string reply = server.ExamCommand(command);
+            return uint.Parse(reply.Substring(reply.IndexOf('\x01') + 1));
+        }
+
+        public static uint Seed(ServerShell server, string name, string owner, int timeAllowed, params Func<uint, Question>[] questions)
+        {
+            ExamDetail exam = new ExamDetail(Add(server, "AddExam"), null) { Name = name, TeacherUserName = owner, TimeAllowed = timeAllowed, IsAllowedToGoBack = true };
+            foreach (Func<uint, Question> make in questions)
+            {
+                Question q = make(Add(server, "AddQuestion"));
+                server.ExamCommand("updateQuesion@" + q.GetID() + "@" + Xml(q));
+                exam.questionsStoreIndexIds.Add(q.GetID());
+            }
+            server.ExamCommand("updateExam@" + exam.GetID() + "@" + Xml(exam));
+            return exam.GetID();
+        }
+
+        public static Question Choice(uint id)
+        {
+            MultiChoice mc = new MultiChoice(null);
+            mc.addAnswer(new Item(null, "yes"), 0, true);
+            mc.addAnswer(new Item(null, "no"), 1, false);
+            return new Question(id, null) { questionDetail = new QuestionDetail(null, "Pick", null), answerDetail = mc };
+        }
+
+        public static Question Written(uint id)
+        {
+            return new Question(id, null) { questionDetail = new QuestionDetail(null, "Explain", null), answerDetail = new Essay(null) { MarkLater = true } };
+        }
+
+        public static Question FileAnswer(uint id)
+        {
+            return new Question(id, null) { questionDetail = new QuestionDetail(null, "Send your file", null), answerDetail = new Attachment(null) };
+        }
+    }
+
+    /// <summary>A student's host as the test plays it: joined on the port, it records what the teacher pushes.</summary>
+    public class PlayedStudent
+    {
+        public readonly Link Link;
+        public readonly BlockingCollection<string> Pushed = new BlockingCollection<string>();
+
+        public PlayedStudent(int port, string name)
+        {
+            Link = new Link(new TcpClient("127.0.0.1", port));
+            Link.Send(Link.Hello, name);
+            new Thread(() => { char k; string t; while (Link.Read(out k, out t)) if (k == Link.Push) Pushed.Add(t); }) { IsBackground = true }.Start();
+        }
+
+        public string Next()
+        {
+            string t;
+            Assert.True(Pushed.TryTake(out t, 30000), "nothing pushed");
+            return t;
+        }
+    }
+
+    /// <summary>Jobs 1 and 3 of [exam-deploy]: the teacher deploys to a joined student, follows and marks them, ends the exam.</summary>
+    public class DeployTests : ProgramTest
+    {
+        [Fact]
+        public void AnExamIsDeployedFollowedMarkedAndEnded()
+        {
+            uint id = Exams.Seed(Host.Server, "Deploy me", Environment.UserName, -1, Exams.Choice, Exams.Written);
+            Exams.Seed(Host.Server, "Someone else's", "someone", -1, Exams.Choice);
+            PlayedStudent bob = new PlayedStudent(Host.Port, "bob~pc1");
+            Gui.Until(() => Host.StudentNames.Contains("bob~pc1"), "bob joined");
+
+            // The deploy screen lists the teacher's own exams, all with "Show All Exams".
+            Gui.Click(Wizard, "btnDeployExam");
+            DevComponents.AdvTree.AdvTree tree = null;
+            Gui.Until(() => (tree = Gui.Find<DevComponents.AdvTree.AdvTree>(Wizard)) != null && tree.Nodes.Count == 1, "the teacher's exam listed");
+            Gui.Do(() => Gui.Find<CheckBox>(Wizard, "chkShowAllExam").Checked = true);
+            Assert.Equal(2, Gui.Get(() => tree.Nodes.Count));
+            Gui.Do(() => tree.SelectedNode = tree.Nodes.Cast<DevComponents.AdvTree.Node>().First(n => n.Text == "Deploy me"));
+            Gui.Click(Wizard, "btnExamTaker");
+
+            // The student gets the exam's store and where to pull its files from.
+            string[] sendExam = bob.Next().Split('@');
+            Assert.Equal("teacher\x01SendExam", sendExam[0]);
+            Assert.Equal("" + id, sendExam[1]);
+            Assert.Contains("Deploy me", sendExam[2]);
+            Assert.EndsWith("\x02" + "127.0.0.1", sendExam[2]);
+            string dat = Path.Combine(Dir, "bob", "exam.dat");
+            new Peer().FilePull(int.Parse(sendExam[3]), new[] { "127.0.0.1" }, dat);
+            Assert.True(File.Exists(dat));
+
+            // The feedback screen follows the student: on question 2, then finished with an answer.
+            FeedbackCtrl feedback = null;
+            Gui.Until(() => (feedback = Gui.Find<FeedbackCtrl>(Wizard)) != null && feedback.examInProgress, "the feedback screen");
+            ListView students = Gui.Find<ListView>(feedback, "lvStudents");
+            Question answered = Exams.Written(1);
+            ((Essay)answered.answerDetail).UserText = "because";
+            bob.Link.Send(Link.Command, string.Join("@", "SendToStatusClient", "", "bob~pc1", id, 0, 40, false, "", 0, 1, 5, AnswerUtils.generateXMLStrForStudent(Exams.Choice(0)), "", "", ""));
+            Gui.Until(() => students.Items.Count == 1 && students.Items[0].SubItems[1].Text == "2 / 2", "bob on question 2");
+            bob.Link.Send(Link.Command, string.Join("@", "SendToStatusClient", "", "bob~pc1", id, 0, 70, true, "", 1, -1, 9, AnswerUtils.generateXMLStrForStudent(answered), "", "", ""));
+            Gui.Until(() => students.Items[0].SubItems[3].Text == "Finished", "bob finished");
+
+            // The written answer is marked: 2.
+            Gui.Do(() => students.Items[0].Selected = true);
+            ListView answers = Gui.Find<ListView>(feedback, "lvAnswers");
+            Gui.Until(() => answers.Items.Count == 2 && answers.Items[1].SubItems[2].Text == "Needs Marking", "the answer to mark");
+            Gui.Do(() => answers.Items[1].Selected = true);
+            Gui.Post(() => Gui.Raise(answers, "OnDoubleClick", EventArgs.Empty));
+            Form mark = Gui.Dialog("Review / Mark");
+            Gui.Until(() => Gui.All(mark).Any(c => c.Text == "because"), "the student's answer");
+            Gui.Do(() => Gui.Find<ComboBox>(mark, "markBox").Text = "2");
+            Gui.Click(mark, "btnAccept");
+            Gui.Until(() => answers.Items[1].SubItems[2].Text == "2", "the mark given");
+
+            // End Exam stops it on the student's machine.
+            Gui.Click(Wizard, "btnEndExam");
+            Gui.Answer("End Exam", "Yes");
+            Assert.Equal("teacher\x01StopExam", bob.Next());
+            Gui.Until(() => Gui.Find<SelectTaskCtrl>(Wizard) != null, "the task screen");
+        }
+    }
+
+    /// <summary>Pulls files as a shell does.</summary>
+    public class Peer : ExamData.AbstractShell { }
+}
