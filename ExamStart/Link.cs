@@ -8,15 +8,19 @@ namespace ExamStart
     /// One teacher–student connection over loopback TCP. Each frame is a kind and a text:
     /// 'H' the student (user~computer, first frame), 'C' a command the student's shell sends,
     /// 'R' the reply to it, 'P' a command the teacher pushes to the student's shell.
+    /// A tablet joins with 'T' (its name) instead; it gets the exam as 'X' (the old ExamDll
+    /// exam XML) and sends its answers back as 'A' (the same XML, answered).
     /// </summary>
     public class Link
     {
         public const char Hello = 'H', Command = 'C', Reply = 'R', Push = 'P';
+        public const char TabletHello = 'T', TabletExam = 'X', TabletAnswers = 'A';
 
         private readonly TcpClient client;
         private readonly BinaryReader reader;
         private readonly BinaryWriter writer;
         public string Name;
+        public bool Tablet;
 
         public Link(TcpClient client)
         {

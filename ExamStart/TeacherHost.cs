@@ -2,6 +2,7 @@ using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
@@ -86,13 +87,20 @@ namespace ExamStart
             string text;
             while (link.Read(out kind, out text))
             {
-                if (kind == Link.Hello)
+                if (kind == Link.Hello || kind == Link.TabletHello)
                 {
                     link.Name = text;
+                    link.Tablet = kind == Link.TabletHello;
                     lock (students) students.Add(link);
                 }
                 else if (kind == Link.Command)
                     Post(link, text);
+                else if (kind == Link.TabletAnswers)
+                {
+                    // Off the reader thread: the shell reads them into the feedback screen.
+                    string answers = text;
+                    ThreadPool.QueueUserWorkItem(o => Shell.IPadResponse(ref answers, link.Name));
+                }
             }
             lock (students) students.Remove(link);
         }
@@ -148,14 +156,25 @@ namespace ExamStart
                 Wizard.Invoke(new Action(() => Wizard.ExamDeploySent(names)));
                 PushToStudents(sendExam);
                 Shell.CommandToClient("teacher\x01" + sendExam);
+                // Tablets take the exam in the old format, when it has only questions they show.
+                ThreadPool.QueueUserWorkItem(o =>
+                {
+                    if (!StudentLinks(true).Any() || !Shell.isExamIPADCompatable(id)) return;
+                    string xml = Shell.GetIPADxmlFromID(id);
+                    foreach (Link l in StudentLinks(true)) l.Send(Link.TabletExam, xml);
+                });
             });
+        }
+
+        private List<Link> StudentLinks(bool tablets)
+        {
+            lock (students) return students.Where(l => l.Tablet == tablets).ToList();
         }
 
         private void PushToStudents(string command)
         {
-            lock (students)
-                foreach (Link l in students)
-                    l.Send(Link.Push, "teacher\x01" + command);
+            foreach (Link l in StudentLinks(false))
+                l.Send(Link.Push, "teacher\x01" + command);
         }
 
         public override void Dispose()

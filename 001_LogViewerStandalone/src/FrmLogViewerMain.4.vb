@@ -489,6 +489,8 @@ Partial Public Class FrmLogViewerMain
             ' The address is wrapped in quotes so shell execute takes it as one target even with
             ' spaces. Cell 1 is the address, matching the "Time Viewed,Address" export header.
             oProcess.StartInfo.FileName = """" & e.Node.Cells(1).Text & """"
+            ' Elsewhere than Windows, this machine's opener (xdg-open) takes the address.
+            If IO.Path.DirectorySeparatorChar = "/"c Then oProcess.StartInfo.Arguments = oProcess.StartInfo.FileName : oProcess.StartInfo.FileName = "xdg-open"
             oProcess.Start()
 
             ' Dispose releases only this Process component; the browser it launched keeps running.

@@ -116,7 +116,7 @@ namespace ExamStart.Tests
 
             // The feedback screen follows the student: on question 2, then finished with an answer.
             FeedbackCtrl feedback = null;
-            Gui.Until(() => (feedback = Gui.Find<FeedbackCtrl>(Wizard)) != null && feedback.examInProgress, "the feedback screen");
+            Gui.Until(() => (feedback = Gui.Find<FeedbackCtrl>(Wizard)) != null && Gui.Find<Control>(Wizard, "lblInformation").Text.EndsWith("Deploy me"), "the feedback screen following the exam");
             ListView students = Gui.Find<ListView>(feedback, "lvStudents");
             Question answered = Exams.Written(1);
             ((Essay)answered.answerDetail).UserText = "because";
@@ -142,6 +142,43 @@ namespace ExamStart.Tests
             Gui.Answer("End Exam", "Yes");
             Assert.Equal("teacher\x01StopExam", bob.Next());
             Gui.Until(() => Gui.Find<SelectTaskCtrl>(Wizard) != null, "the task screen");
+        }
+    }
+
+    /// <summary>Job 4 of [exam-deploy]: a tablet gets the exam in the old format, and its answers reach the feedback screen.</summary>
+    public class TabletTests : ProgramTest
+    {
+        [Fact]
+        public void ATabletTakesTheExamInTheOldFormat()
+        {
+            Exams.Seed(Host.Server, "On a tablet", Environment.UserName, 120, Exams.Choice, Exams.Written);
+            Link tablet = new Link(new TcpClient("127.0.0.1", Host.Port));
+            tablet.Send(Link.TabletHello, "ipad1");
+            Gui.Until(() => Host.StudentNames.Contains("ipad1"), "the tablet joined");
+            Gui.Click(Wizard, "btnDeployExam");
+            DevComponents.AdvTree.AdvTree tree = null;
+            Gui.Until(() => (tree = Gui.Find<DevComponents.AdvTree.AdvTree>(Wizard)) != null && tree.Nodes.Count == 1, "the exam listed");
+            Assert.Equal("iPad Compatible", Gui.Get(() => tree.Nodes[0].Cells[2].Text));
+            Gui.Do(() => tree.SelectedNode = tree.Nodes[0]);
+            Gui.Click(Wizard, "btnExamTaker");
+
+            char kind;
+            string xml;
+            Assert.True(tablet.Read(out kind, out xml));
+            Assert.Equal(Link.TabletExam, kind);
+            ExamDll.Exam exam = new ExamDll.Exam();
+            exam.LoadSerialize(xml);
+            Assert.Equal(2, exam.ExamDuration);
+            Assert.Equal(new[] { ExamDll.EQuestionType.TYPE_MULTIPLECHOICE_MANY, ExamDll.EQuestionType.TYPE_WRITTEN }, exam.Questions.Select(q => q.QuestionType).ToArray());
+            Assert.Contains("Pick", exam.Questions[0].TheQuestion);
+
+            // Once the feedback screen follows the exam, the tablet answers "yes" and moves on.
+            Gui.Until(() => Gui.Find<Control>(Wizard, "lblInformation").Text.EndsWith("On a tablet"), "the exam followed");
+            exam.Questions[0].PossibleAnswers.Values.First(a => a.TheAnswer == "yes").Selected = true;
+            exam.CurrentQuestionArrayNumber = 1;
+            tablet.Send(Link.TabletAnswers, exam.GetSerialized());
+            ListView students = Gui.Get(() => Gui.Find<ListView>(Wizard, "lvStudents"));
+            Gui.Until(() => students.Items.Count == 1 && students.Items[0].SubItems[1].Text == "2 / 2" && students.Items[0].SubItems[4].Text == "1", "the tablet's answer marked");
         }
     }
 

@@ -68,7 +68,9 @@ namespace ExamStart.Tests
                         Errors.Clear();
                         throw new Exception("the windows threw while waiting for: " + what, ex);
                     }
-                if (DateTime.Now > end) throw new TimeoutException("waited for: " + what);
+                if (DateTime.Now > end)
+                    throw new TimeoutException("waited for: " + what + "; open: " + Get(() => string.Join(" | ",
+                        Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => f.Text + ": " + string.Join(",", All(f).Where(c => c.Visible && !string.IsNullOrEmpty(c.Text)).Select(c => c.Text).Take(12)))))));
                 Thread.Sleep(100);
             }
         }
@@ -120,12 +122,12 @@ namespace ExamStart.Tests
                 .Invoke(c, new object[] { e });
         }
 
-        /// <summary>The open form whose caption is caption (or contains it), once one shows.</summary>
+        /// <summary>The open form captioned caption (or "Taltetra - " caption), once one shows.</summary>
         public static Form Dialog(string caption)
         {
             Form d = null;
             Until(() => (d = Application.OpenForms.Cast<Form>().LastOrDefault(
-                f => f.Visible && f.Text != null && f.Text.Contains(caption))) != null, "dialog " + caption);
+                f => f.Visible && (f.Text == caption || f.Text == "Taltetra - " + caption))) != null, "dialog " + caption);
             return d;
         }
 

@@ -85,9 +85,11 @@ namespace ExamStart.Tests
             Gui.MouseUp(taker, "btnNext");
             string[] s = NextStatus();
             Assert.Equal(new[] { "0", "1" }, new[] { s[8], s[9] });
-            Assert.Contains("yes", s[11]);
-            Gui.Until(() => Gui.Find<TextBox>(taker, "EssayTextBox") != null, "the written question");
-            Gui.Do(() => Gui.Find<TextBox>(taker, "EssayTextBox").Text = "because");
+            examdata.client.examProperties.Question choice = Exams.Choice(0);
+            examdata.client.examProperties.answers.AnswerUtils.populateFromStudentXML(s[11], choice);
+            Assert.Equal(1, choice.answerDetail.mark());
+            Gui.Until(() => Gui.Find<TextBoxBase>(taker, "EssayTextBox") != null, "the written question");
+            Gui.Do(() => Gui.Find<TextBoxBase>(taker, "EssayTextBox").Text = "because");
             Gui.MouseUp(taker, "btnPrev");
             Assert.Contains("because", NextStatus()[11]);
             // Jump: a click on the third question's number.

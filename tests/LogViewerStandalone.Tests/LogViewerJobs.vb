@@ -150,6 +150,19 @@ Public Class LogViewerJobs
         WaitFor("the printed screenshot", Function() PdfCount() > pdfs, 60)
     End Sub
 
+    <Fact> Public Sub Job10_OpenAWebsiteRow()
+        If InHost() Then Return
+        ' This machine's opener, played by a script that writes down what it was handed.
+        Dim opener As String = Out("xdg-open")
+        File.WriteAllText(opener, "#!/bin/sh" & vbLf & "echo ""$@"" > """ & Out("opened.txt") & """" & vbLf)
+        Process.Start("chmod", "+x """ & opener & """").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", Path.GetDirectoryName(opener) & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Session(Day, "alice", "PC-01", "08:55:10")
+        ClickNode(Win.tvWebsites, Ask(Function() Win.tvWebsites.Nodes(0)), "NodeDoubleClick")
+        WaitFor("the opener", Function() File.Exists(Out("opened.txt")) AndAlso File.ReadAllText(Out("opened.txt")).Length > 0)
+        Assert.Equal("http://intranet.example/timetable", File.ReadAllText(Out("opened.txt")).Trim())
+    End Sub
+
     <Fact> Public Sub Job11_CancelARunningOperation()
         If InHost(bigDay:=True) Then Return
         ClickDate(Day)

@@ -25,6 +25,9 @@ Public Module Viewer
         psi.RedirectStandardOutput = True
         psi.RedirectStandardError = True
         psi.EnvironmentVariables(TestVariable) = test
+        ' A home of its own, so that no other run's Mono settings (a file dialog's last folder) get in.
+        psi.EnvironmentVariables("HOME") = Directory.CreateDirectory(Path.Combine(dir, "home")).FullName
+        psi.EnvironmentVariables("LOGVIEWER_PDF") = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Using p As Process = Process.Start(psi)
             Dim out = p.StandardOutput.ReadToEndAsync()
             Dim err = p.StandardError.ReadToEndAsync()
@@ -109,7 +112,7 @@ Public Module Viewer
     End Function
 
     Public Sub Press(d As Form, button As String)
-        Run(Sub() AllControls(d).OfType(Of Button)().First(Function(b) b.Text = button).PerformClick())
+        Later(Sub() AllControls(d).OfType(Of Button)().First(Function(b) b.Text = button).PerformClick())
         WaitFor("the dialog to close", Function() Not d.Visible)
     End Sub
 
@@ -132,7 +135,7 @@ Public Module Viewer
     End Sub
 
     Public Function PdfCount() As Integer
-        Dim dir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim dir As String = Environment.GetEnvironmentVariable("LOGVIEWER_PDF")
         Return If(Directory.Exists(dir), Directory.GetFiles(dir, "*.pdf").Length, 0)
     End Function
 

@@ -1422,7 +1422,8 @@ namespace ClientExam
             if (teacherClient != null)
                 bringteachertofront();
 
-            if (takerClient != null)
+            // A taker window that has closed stays referenced until the next exam replaces it.
+            if (takerClient != null && !takerClient.IsDisposed)
                 bringstudenttofront();
 
             if (_feedbackctl != null)
