@@ -30,14 +30,20 @@ namespace ExamStart
             writer = new BinaryWriter(s, Encoding.UTF8);
         }
 
+        /// <summary>Sends a frame; one to a side that has gone is dropped.</summary>
         public void Send(char kind, string text)
         {
-            lock (writer)
+            try
             {
-                writer.Write(kind);
-                writer.Write(text ?? "");
-                writer.Flush();
+                lock (writer)
+                {
+                    writer.Write(kind);
+                    writer.Write(text ?? "");
+                    writer.Flush();
+                }
             }
+            catch (IOException) { }
+            catch (System.ObjectDisposedException) { }
         }
 
         /// <summary>The next frame; false once the other side has gone.</summary>

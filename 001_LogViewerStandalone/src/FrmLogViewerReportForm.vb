@@ -138,9 +138,9 @@ Public Class FrmLogViewerReportForm
                 tvResults.Columns.Item(0).Text = myLanguageResources.GetPhrase("Logons", Nothing)
                 tvResults.Columns.Item(1).Text = myLanguageResources.GetPhrase("User", Nothing)
                 ' This report filters by PC, and UpdateSearchTerms relabels the first box as "PC
-                ' name" for it. So txtTerm1 goes in the second slot, where the other reports pass
+                ' name" for it. So txtTerm1 and its flag go in the second slot, where the other reports pass
                 ' the PC name from txtTerm2.
-                ExecuteReport(Enums.SearchOption.sUsernames, "", strTerm1, strStartDate, strEndDate, strStartTime, strEndTime, blnLikeLeft, blnLikeRight)
+                ExecuteReport(Enums.SearchOption.sUsernames, "", strTerm1, strStartDate, strEndDate, strStartTime, strEndTime, blnLikeRight, blnLikeLeft)
             Case 5
                 'Longest Time Used
                 tvResults.Columns.Item(0).Text = myLanguageResources.GetPhrase("Time", Nothing)

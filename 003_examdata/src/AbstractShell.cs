@@ -167,14 +167,8 @@ namespace ExamData
         {
             utils.Log.LogMessage("exam.shell.transfer", utils.LogLevel.FINE,
                 "ReceiveFileProgress a={0} b={1}", a, b);
-            // Progress reaching the total is treated as completion, in case the completion
-            // callback is late or never called.
-            if (a >= b)
-            {
-                utils.Log.LogMessage("exam.shell.transfer", utils.LogLevel.FINE,
-                    "ReceiveFileComplete filename=" + m_fileClient.FileName);
-                FileReceived = true;
-            }
+            // Completion is FileComplete's: the last progress comes before the file is closed,
+            // and a reader told of it then may find the file short or still locked.
         }
             #endregion
 
@@ -218,6 +212,12 @@ namespace ExamData
                     "Listen delegates added progress={0} complete={1}",
                     m_FileSvr.TheProgressDelegate, m_FileSvr.TheFileCompleteDelegate);
                 m_FileSvr.Listen("TaltetraFileTransfer");
+                // The port can be taken between the check and the bind: then the next spare one.
+                for (int i = 0; i < 10 && !m_FileSvr.Listening; i++)
+                {
+                    m_FileSvr.Port = GetSparePort(m_FileSvr.Port + 1);
+                    m_FileSvr.Listen("TaltetraFileTransfer");
+                }
                 utils.Log.LogMessage("exam.shell.transfer", utils.LogLevel.FINE,
                     "SendExamDatFile listen for client filename=" + m_FileSvr.FileName);
                 return new string[2] { 

@@ -39,7 +39,6 @@ namespace LogViewerDll
         private List<string> _dates;
         private readonly Dictionary<string, List<string>> _users = new Dictionary<string, List<string>>();
         // The entries of one user and date, by kind, filled by PopulateLogWithAllEntries.
-        private string _entriesKey;
         private Dictionary<string, List<string[]>> _entries;
 
         private delegate void Raise(ref string s);
@@ -71,7 +70,7 @@ namespace LogViewerDll
         /// <summary>Forgets every cached answer.</summary>
         public void ClearAll()
         {
-            lock (_lock) { _dates = null; _users.Clear(); _entriesKey = null; _entries = null; }
+            lock (_lock) { _dates = null; _users.Clear(); _entries = null; }
         }
 
         /// <summary>The log dates, newest first; with bUseCache the last answer is reused.</summary>
@@ -124,21 +123,15 @@ namespace LogViewerDll
                 { "PRINT", EventGetPrintedDocs }, { "DELETED", EventGetDeletedFiles }, { "VIOLATION", EventGetViolations } };
             foreach (var k in kinds)
                 all[k.Key] = Ask((ref string s) => { if (k.Value != null) k.Value(ref s, strUser, strDate); });
-            lock (_lock) { _entriesKey = strUser + "\n" + strDate; _entries = all; }
+            lock (_lock) _entries = all;
         }
 
-        /// <summary>The entries of one kind in the session (user, date, logon time, PC).
+        /// <summary>The entries of one kind in the session (logon time, PC) among those that
+        /// PopulateLogWithAllEntries fetched for its user and date, as the viewer calls it first.
         /// bShortName is not needed: the server matches a user by full or short name.</summary>
         private IEnumerable<string[]> Session(string kind, string strUser, string strDate, string strLogonTime, string strPC)
         {
-            Dictionary<string, List<string[]>> entries;
-            lock (_lock) entries = _entriesKey == strUser + "\n" + strDate ? _entries : null;
-            if (entries == null)
-            {
-                PopulateLogWithAllEntries(strUser, strDate);
-                lock (_lock) entries = _entries;
-            }
-            return entries[kind].Where(f => F(f, 2) == strPC && F(f, 3) == strLogonTime);
+            lock (_lock) return _entries[kind].Where(f => F(f, 2) == strPC && F(f, 3) == strLogonTime).ToList();
         }
 
         public List<Entry_WindowCaption> GetWindowCaptionEntries(string strUser, string strDate, string strLogonTime, string strPC, bool bShortName)

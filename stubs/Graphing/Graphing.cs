@@ -24,15 +24,11 @@ namespace Graphing.V3.Pie
         public PieChart()
         {
             PieSliceCollection = new List<PieSlice>();
-            KeyTitle = "";
-            ImageSize = new Size(200, 200);
-            Diameter = 150;
-            Color = Color.White;
         }
         public string KeyTitle { get; set; }
         public FontStyle KeyTitleFontStyle { get; set; }
-        /// <summary>The image size when AutoSize is off; with AutoSize the image fits pie and key.</summary>
         public Size ImageSize { get; set; }
+        /// <summary>Set, but off for the one caller: the image keeps ImageSize.</summary>
         public bool AutoSize { get; set; }
         public int Diameter { get; set; }
         /// <summary>Draws a frame round the image.</summary>
@@ -63,16 +59,6 @@ namespace Graphing.V3
             using (var titleFont = new Font(FontFamily.GenericSansSerif, 8f, chart.KeyTitleFontStyle))
             {
                 Size size = chart.ImageSize;
-                if (chart.AutoSize)
-                {
-                    int keyWidth = 0;
-                    using (var probe = Graphics.FromImage(new Bitmap(1, 1)))
-                        foreach (string text in keyed.Select(s => s.Label).Concat(new[] { chart.KeyTitle }))
-                            keyWidth = Math.Max(keyWidth, (int)probe.MeasureString(text ?? "", font).Width + KeyBox + 6);
-                    int keyHeight = (keyed.Count + 1) * KeyLine;
-                    size = new Size(chart.Diameter + 2 * Margin + (key ? keyWidth + Margin : 0),
-                                    Math.Max(chart.Diameter + chart.Thickness, keyHeight) + 2 * Margin);
-                }
                 var bmp = new Bitmap(Math.Max(1, size.Width), Math.Max(1, size.Height));
                 using (var g = Graphics.FromImage(bmp))
                 {

@@ -122,8 +122,14 @@ namespace ExamStart.Tests
             ((Essay)answered.answerDetail).UserText = "because";
             bob.Link.Send(Link.Command, string.Join("@", "SendToStatusClient", "", "bob~pc1", id, 0, 40, false, "", 0, 1, 5, AnswerUtils.generateXMLStrForStudent(Exams.Choice(0)), "", "", ""));
             Gui.Until(() => students.Items.Count == 1 && students.Items[0].SubItems[1].Text == "2 / 2", "bob on question 2");
-            bob.Link.Send(Link.Command, string.Join("@", "SendToStatusClient", "", "bob~pc1", id, 0, 70, true, "", 1, -1, 9, AnswerUtils.generateXMLStrForStudent(answered), "", "", ""));
+            // With it bob's machine offers a file answer, which the teacher's machine fetches.
+            Directory.CreateDirectory(Path.Combine(Dir, "bob"));
+            File.WriteAllBytes(Path.Combine(Dir, "bob", "answer-file"), new byte[] { 4, 2 });
+            string[] offer = new Peer().SendExamDatFile(Path.Combine(Dir, "bob", "answer-file"));
+            bob.Link.Send(Link.Command, string.Join("@", "SendToStatusClient", "", "bob~pc1", id, 0, 70, true, "", 1, -1, 9, AnswerUtils.generateXMLStrForStudent(answered), "answer-file", offer[0], offer[1]));
             Gui.Until(() => students.Items[0].SubItems[3].Text == "Finished", "bob finished");
+            string fetched = examdata.StaticValues.FileRecvPath + "answer-file";
+            Gui.Until(() => File.Exists(fetched) && File.ReadAllBytes(fetched).Length == 2, "the file answer fetched");
 
             // The written answer is marked: 2.
             Gui.Do(() => students.Items[0].Selected = true);

@@ -70,7 +70,8 @@ namespace ExamStart.Tests
                     }
                 if (DateTime.Now > end)
                     throw new TimeoutException("waited for: " + what + "; open: " + Get(() => string.Join(" | ",
-                        Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => f.Text + ": " + string.Join(",", All(f).Where(c => c.Visible && !string.IsNullOrEmpty(c.Text)).Select(c => c.Text).Take(12)))))));
+                        Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => f.Text + ": " +
+                            Message(f).Replace("\n", ",")))));
                 Thread.Sleep(100);
             }
         }
@@ -145,6 +146,12 @@ namespace ExamStart.Tests
             Form dialog = Dialog(caption);
             Do(() => All(dialog).OfType<ComboBox>().First(c => c.Visible && c.DropDownStyle == ComboBoxStyle.DropDown).Text = path);
             Answer(caption, button);
+        }
+
+        static Gui()
+        {
+            // Mono's file dialogs open on the desktop folder and refuse to work without one.
+            Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory));
         }
 
         /// <summary>Clicks the dialog's button that reads text.</summary>

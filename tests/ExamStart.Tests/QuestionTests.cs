@@ -88,6 +88,18 @@ namespace ExamStart.Tests
             }
         }
 
+        /// <summary>Preview (job 5): the question as the student sees it, its choices to tick; Close.</summary>
+        protected void Preview(QuestionEditWizard editor, string text, params string[] choices)
+        {
+            Gui.MouseUp(editor, "btnPreview");
+            Form preview = Gui.Dialog("Preview");
+            Assert.IsType<QuestionPreviewAndMark>(preview);
+            Gui.Until(() => Gui.Find<Control>(preview, "QuestionTextLabel")?.Text == text, "the previewed question");
+            Assert.Equal(choices.OrderBy(t => t), Gui.Get(() => Gui.All(preview).OfType<CheckBox>().Select(c => c.Text).OrderBy(t => t).ToArray()));
+            Gui.Click(preview, "btnAccept");
+            Gui.Until(() => !preview.Visible, "the preview closed");
+        }
+
         /// <summary>Save; a question that does not validate asks whether to leave anyway: Yes.</summary>
         protected void Save(QuestionEditWizard editor)
         {
@@ -128,17 +140,18 @@ namespace ExamStart.Tests
         }
 
         /// <summary>
-        /// Job 3: a multi-choice question's answers, correct answer, marks and time; saved
-        /// without a correct answer it says so; then it is moved and deleted.
+        /// Jobs 3 and 5: a multi-choice question's answers, correct answer, marks and time, its
+        /// preview; saved without a correct answer it says so; then it is moved and deleted.
         /// </summary>
         [Fact]
-        public void AMultiChoiceQuestionIsEditedValidatedReorderedAndDeleted()
+        public void AMultiChoiceQuestionIsEditedPreviewedValidatedReorderedAndDeleted()
         {
             NewExam("Choices");
             Save(AddQuestion("Essay", "First"));
             QuestionEditWizard editor = AddQuestion("MultiChoice", "Pick one");
             Gui.Do(() => Gui.Find<Button>(editor, "btnTiming").PerformClick());
             AddChoices(editor, "red", "blue");
+            Preview(editor, "Pick one", "red", "blue");
 
             // Saved without a correct answer: the check's message; No stays in the editor.
             Gui.MouseUp(editor, "btnSaveAndExit");
@@ -177,22 +190,6 @@ namespace ExamStart.Tests
             Gui.Click(Wizard, "btnDeleteQuestion");
             Gui.Answer("Delete Question", "Yes");
             Gui.Until(() => StoredQuestion("First") == null && StoredExam("Choices").GetNumberOfQuestions() == 1, "the question gone from the server");
-        }
-
-        /// <summary>Job 5: Preview shows the question as the student sees it.</summary>
-        [Fact]
-        public void PreviewShowsTheQuestionAsTheStudentSeesIt()
-        {
-            NewExam("Preview");
-            QuestionEditWizard editor = AddQuestion("MultiChoice", "Which colour?");
-            AddChoices(editor, "red", "blue");
-            Gui.MouseUp(editor, "btnPreview");
-            Form preview = Gui.Dialog("Preview");
-            Assert.IsType<QuestionPreviewAndMark>(preview);
-            Gui.Until(() => Gui.Find<Control>(preview, "QuestionTextLabel")?.Text == "Which colour?", "the question text");
-            Assert.Equal(new[] { "blue", "red" }, Gui.Get(() => Gui.All(preview).OfType<CheckBox>().Select(c => c.Text).OrderBy(t => t).ToArray()));
-            Gui.Click(preview, "btnAccept");
-            Gui.Until(() => !preview.Visible, "the preview closed");
         }
     }
 }

@@ -35,10 +35,7 @@ namespace ExamStart.Tests
 
             QuestionEditWizard editor = AddQuestion("MultiChoice", "Offline?");
             AddChoices(editor, "yes", "no");
-            Gui.MouseUp(editor, "btnPreview");
-            Form preview = Gui.Dialog("Preview");
-            Gui.Until(() => Gui.Find<Control>(preview, "QuestionTextLabel")?.Text == "Offline?", "the preview");
-            Gui.Click(preview, "btnAccept");
+            Preview(editor, "Offline?", "yes", "no");
             Save(editor);
             Gui.Until(() => File.Exists(store) && File.ReadAllText(store).Contains("Offline?"), "the question in the store file");
 

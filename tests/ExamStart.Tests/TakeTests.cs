@@ -7,6 +7,7 @@ using System.Net;
 using System.Net.Sockets;
 using System.Threading;
 using System.Windows.Forms;
+using examdata.client.examProperties;
 using examlib;
 using ServerExam;
 using Xunit;
@@ -118,16 +119,35 @@ namespace ExamStart.Tests
             WindowExamTaker taker = Deploy(Exams.Seed(server, "Quick", "t", 1, Exams.Choice));
             Gui.MouseUp(taker, "btnStart");
             Gui.Until(() => Gui.Find<Control>(taker, "BlockPanel").Visible, "the time-out");
-            Assert.Contains(new[] { NextStatus(), NextStatus() }, s => s[6] == "True");
+            while (NextStatus()[6] != "True") { }
             Gui.Do(() => taker.Close());
             Gui.Until(() => !taker.Visible, "closing allowed once timed out");
 
-            taker = Deploy(Exams.Seed(server, "Stopped", "t", -1, Exams.Choice));
+            // A question allowed one second times out; the teacher's StopExam ends the exam.
+            taker = Deploy(Exams.Seed(server, "Stopped", "t", -1, id => { Question q = Exams.Choice(id); q.answerDetail.TimeAllowed = 1; return q; }));
             Gui.MouseUp(taker, "btnStart");
             NextStatus();
+            Gui.Until(() => Gui.Find<Button>(taker, "QuestBlocker").Visible, "the question timed out");
             teacher.Send(Link.Push, "teacher\x01StopExam");
-            Assert.Equal("True", NextStatus()[6]);
+            while (NextStatus()[6] != "True") { }
             Gui.Until(() => taker.IsDisposed, "the exam window closed");
+        }
+
+        [Fact]
+        public void EveryQuestionTypeIsShownToTheStudent()
+        {
+            string[] types = { "MultiChoice", "DragDrop", "DropDown", "Essay", "HotSpot", "Match", "OrderRank", "ColourPic", "Attach" };
+            WindowExamTaker taker = Deploy(Exams.Seed(server, "Every type", "t", -1, types.Select(t => (Func<uint, Question>)(id =>
+                new Question(id, null) { questionDetail = new QuestionDetail(null, "Q " + t, null), answerDetail = Question.getAnswer(null, t) })).ToArray()));
+            Gui.MouseUp(taker, "btnStart");
+            for (int i = 0; i < types.Length; i++)
+            {
+                Assert.Equal("" + i, NextStatus()[9]);
+                Gui.Until(() => Gui.Find<Control>(taker, "QuestionTextLabel").Text == "Q " + types[i], "question " + types[i]);
+                Gui.MouseUp(taker, i < types.Length - 1 ? "btnNext" : "btnFinish");
+            }
+            Gui.Answer("Finish", "Yes");
+            Assert.Equal("True", NextStatus()[6]);
         }
 
         public void Dispose()

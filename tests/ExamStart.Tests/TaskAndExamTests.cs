@@ -5,18 +5,12 @@ using ClientExam.EditorWizard;
 using examdata.client.examProperties;
 using examlib;
 using examlib.UserControls;
-using serverstores;
 using Xunit;
 
 namespace ExamStart.Tests
 {
-    public class TaskAndExamTests : ProgramTest
+    public class TaskAndExamTests : EditorTest
     {
-        ExamDetail StoredExam(string name)
-        {
-            return ServerExamMassStore.getServerExamMassStore().GetExamList().FirstOrDefault(x => x.Name == name);
-        }
-
         /// <summary>Job 1: the task screen leads to the editor, the deploy screen and the feedback.</summary>
         [Fact]
         public void TheTaskScreenOpensEditDeployAndFeedback()
@@ -59,8 +53,7 @@ namespace ExamStart.Tests
             Stop();
             Start();
             Gui.Click(Wizard, "btnEditExam");
-            Gui.Until(() => Gui.Find<ListView>(Wizard, "lvExams")?.Items.Count == 1, "the stored exam listed");
-            Gui.Do(() => Gui.Find<ListView>(Wizard, "lvExams").Items[0].Selected = true);
+            ChooseExam("Algebra");
             Gui.Click(Wizard, "btnExamProperties");
             Gui.Until(() => Gui.Find<TextBox>(Wizard, "tbExamTitle")?.Text == "Algebra", "the exam's properties");
             Assert.Equal("00:45:00", Gui.Get(() => Gui.Find<TimeBox>(Wizard, "numTimeAllowed").Text));

@@ -32,6 +32,7 @@ public class LogFolderTests : IDisposable
     public void OnlyDayFilesAndWholeLinesAreRead()
     {
         Assert.Equal(new[] { "2024-05-02" }, _client.GetDates(false));
+        _client.PopulateLogWithAllEntries("ann", "2024-05-02");
         var url = Assert.Single(_client.GetURLEntries("ann", "2024-05-02", "2024-05-02 08:00:00", "PC1", true));
         Assert.Equal("", url.IpAddress);
     }

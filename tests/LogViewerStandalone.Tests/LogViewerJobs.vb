@@ -115,6 +115,8 @@ Public Class LogViewerJobs
             Dim index As Integer = report
             Run(Sub()
                     r.ComboBox_report1.SelectedIndex = index
+                    ' Report 4 filters by PC from the first box; "PC*" asks for a partial match.
+                    r.txtTerm1.Text = If(index = 4, "PC*", "")
                     r.RadioButton_allDates.Checked = True
                     r.Button_report.PerformClick()
                 End Sub)

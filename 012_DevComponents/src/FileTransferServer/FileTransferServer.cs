@@ -389,7 +389,17 @@ namespace FileTransferServer
                   {
                      _tlsServer = new TcpListener (IPAddress.Any, _iPort);
                   }
-                  _tlsServer.Start ();
+                  try
+                  {
+                     _tlsServer.Start ();
+                  }
+                  catch
+                  {
+                     // A port taken meanwhile: a later Listen binds afresh on the Port then set.
+                     _tlsServer = null;
+                     throw;
+                  }
+                  bListening = true;
                   Thread thread = new Thread (ListenThread);
                   thread.IsBackground = true;
                   thread.Start ();
