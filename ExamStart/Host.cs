@@ -41,7 +41,7 @@ namespace ExamStart
         /// <summary>
         /// Points the exam folders under dir, and the file transfers at this machine.
         /// </summary>
-        public static void UseDataFolder(string dir)
+        private static void UseDataFolder(string dir)
         {
             string sep = "" + Path.DirectorySeparatorChar;
             dir = Path.GetFullPath(dir);

@@ -75,6 +75,19 @@ namespace DevComponents.DotNetBar
                 SubItems.ShowMenu(this, new Point(0, Height));
         }
 
+        /// <summary>
+        /// Mono's Button leaves its text out when the button is under the font height plus 9
+        /// pixels (a 20-pixel list row); the text is drawn here then, as the button aligns it.
+        /// </summary>
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            if (Height >= Font.Height + 9 || Text.Length == 0 || Image != null || Type.GetType("Mono.Runtime") == null) return;
+            var flags = TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine | TextFormatFlags.EndEllipsis
+                | (((int)TextAlign & 0x111) != 0 ? TextFormatFlags.Left : ((int)TextAlign & 0x444) != 0 ? TextFormatFlags.Right : TextFormatFlags.HorizontalCenter);
+            TextRenderer.DrawText(e.Graphics, Text, Font, Rectangle.Inflate(ClientRectangle, -3, 0), Enabled ? ForeColor : SystemColors.GrayText, flags);
+        }
+
         protected override void Dispose(bool disposing)
         {
             if (disposing) _tip?.Dispose();
@@ -158,6 +171,23 @@ namespace DevComponents.DotNetBar
     public class Office2007Form : Form
     {
         public bool EnableGlass { get; set; } = true;
+
+        /// <summary>
+        /// Mono scales only the location of a user control (any ContainerControl) when the form
+        /// auto-scales; .NET scales its size too, so the size is scaled here under Mono.
+        /// </summary>
+        protected override void ScaleControl(SizeF factor, BoundsSpecified specified)
+        {
+            base.ScaleControl(factor, specified);
+            if ((specified & BoundsSpecified.Size) != 0 && Type.GetType("Mono.Runtime") != null) ScaleUserControls(Controls, factor);
+        }
+
+        private static void ScaleUserControls(Control.ControlCollection controls, SizeF factor)
+        {
+            foreach (Control c in controls)
+                if (c is ContainerControl) c.Size = new Size((int)Math.Round(c.Width * factor.Width), (int)Math.Round(c.Height * factor.Height));
+                else ScaleUserControls(c.Controls, factor);
+        }
     }
 
     /// <summary>A splitter that hides (collapses) or shows (expands) the control it is bound to.</summary>

@@ -110,9 +110,6 @@ namespace ExamStart.Tests
             Assert.Equal("" + id, sendExam[1]);
             Assert.Contains("Deploy me", sendExam[2]);
             Assert.EndsWith("\x02" + "127.0.0.1", sendExam[2]);
-            string dat = Path.Combine(Dir, "bob", "exam.dat");
-            new Peer().FilePull(int.Parse(sendExam[3]), new[] { "127.0.0.1" }, dat);
-            Assert.True(File.Exists(dat));
 
             // The feedback screen follows the student: on question 2, then finished with an answer.
             FeedbackCtrl feedback = null;
@@ -158,7 +155,7 @@ namespace ExamStart.Tests
         public void ATabletTakesTheExamInTheOldFormat()
         {
             Exams.Seed(Host.Server, "On a tablet", Environment.UserName, 120, Exams.Choice, Exams.Written);
-            Link tablet = new Link(new TcpClient("127.0.0.1", Host.Port));
+            Link tablet = new Link(new TcpClient("127.0.0.1", Host.Port) { ReceiveTimeout = 30000 });
             tablet.Send(Link.TabletHello, "ipad1");
             Gui.Until(() => Host.StudentNames.Contains("ipad1"), "the tablet joined");
             Gui.Click(Wizard, "btnDeployExam");

@@ -1,6 +1,3 @@
-using System;
-using System.Drawing;
-using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using examdata;
@@ -31,18 +28,12 @@ namespace ExamStart.Tests
             Assert.False(Directory.Exists(StaticValues.StandAloneMassStoreDir), "the export's working folder is removed");
         }
 
+        /// <summary>The conversion itself, its RTF pictures ripped, is ClientExam.Tests'.</summary>
         [Fact]
-        public void AnOldFormatExamFileIsImportedWithItsPictureRipped()
+        public void AnOldFormatExamFileIsImported()
         {
-            string pictureHex;
-            using (Bitmap bmp = new Bitmap(4, 4))
-            using (MemoryStream ms = new MemoryStream())
-            {
-                bmp.Save(ms, ImageFormat.Png);
-                pictureHex = BitConverter.ToString(ms.ToArray()).Replace("-", "");
-            }
             ExamDll.Exam old = new ExamDll.Exam();
-            ExamDll.Question pick = new ExamDll.Question("{\\rtf1\\ansi Which is even?\\par {\\pict\\pngblip\\picw60\\pich60 \r\n" + pictureHex + "}}", 1);
+            ExamDll.Question pick = new ExamDll.Question("Which is even?", 1);
             pick.QuestionType = ExamDll.EQuestionType.TYPE_MULTIPLECHOICE_1;
             pick.PossibleAnswers.Add('A', new ExamDll.Answer { TheAnswer = "3" });
             pick.PossibleAnswers.Add('B', new ExamDll.Answer { TheAnswer = "4", IsCorrect = true });
@@ -56,8 +47,7 @@ namespace ExamStart.Tests
             Gui.Click(Wizard, "btnImport");
             Gui.Until(() => Gui.Find<System.Windows.Forms.ListView>(Wizard, "lvExams").Items.Count == 1, "the imported exam listed");
             Question q = serverstores.ServerExamMassStore.getServerExamMassStore().GetExamList().Single().GetQuestionByIndexInThisExam(0);
-            Assert.StartsWith("Which is even?", q.questionDetail.text);
-            Assert.Equal(1, q.questionDetail.getNumOfAttachments());
+            Assert.Equal("Which is even?", q.questionDetail.text);
             Assert.Equal("4", ((examdata.client.examProperties.answers.MultiChoice)q.answerDetail).getAnswer(1).Text);
         }
     }

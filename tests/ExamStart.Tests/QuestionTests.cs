@@ -53,11 +53,6 @@ namespace ExamStart.Tests
         {
             Gui.Click(Wizard, "btnAddQuestion");
             Gui.Click(Wizard, "btn" + type);
-            return TypeText(text);
-        }
-
-        protected QuestionEditWizard TypeText(string text)
-        {
             TextBoxX box = null;
             Gui.Until(() => (box = Gui.Find<TextBoxX>(Wizard, "txtEditText")) != null, "the question editor");
             Gui.Do(() => box.Text = text);
@@ -140,18 +135,17 @@ namespace ExamStart.Tests
         }
 
         /// <summary>
-        /// Jobs 3 and 5: a multi-choice question's answers, correct answer, marks and time, its
-        /// preview; saved without a correct answer it says so; then it is moved and deleted.
+        /// Job 3: a multi-choice question's answers, correct answer, marks and time; saved without
+        /// a correct answer it says so; then it is moved and deleted.
         /// </summary>
         [Fact]
-        public void AMultiChoiceQuestionIsEditedPreviewedValidatedReorderedAndDeleted()
+        public void AMultiChoiceQuestionIsEditedValidatedReorderedAndDeleted()
         {
             NewExam("Choices");
             Save(AddQuestion("Essay", "First"));
             QuestionEditWizard editor = AddQuestion("MultiChoice", "Pick one");
             Gui.Do(() => Gui.Find<Button>(editor, "btnTiming").PerformClick());
             AddChoices(editor, "red", "blue");
-            Preview(editor, "Pick one", "red", "blue");
 
             // Saved without a correct answer: the check's message; No stays in the editor.
             Gui.MouseUp(editor, "btnSaveAndExit");

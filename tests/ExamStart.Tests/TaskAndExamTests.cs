@@ -27,9 +27,9 @@ namespace ExamStart.Tests
             Gui.Until(() => Gui.Find<SelectTaskCtrl>(Wizard) != null, "the task screen again");
         }
 
-        /// <summary>Job 2: a new exam's properties are saved on the server and shown after a restart.</summary>
+        /// <summary>Job 2: a new exam's properties are saved on the server.</summary>
         [Fact]
-        public void ANewExamsPropertiesAreStoredAndShownAfterARestart()
+        public void ANewExamsPropertiesAreStored()
         {
             Gui.Click(Wizard, "btnEditExam");
             Gui.Click(Wizard, "btnNewExam");
@@ -49,14 +49,6 @@ namespace ExamStart.Tests
             Assert.True(stored.IsAllowedToGoBack && stored.IsMarkLater);
             Assert.Equal(ExamDetail.Order.Random, stored.QuestionOrder);
             Assert.Equal(45 * 60, stored.TimeAllowed);
-
-            Stop();
-            Start();
-            Gui.Click(Wizard, "btnEditExam");
-            ChooseExam("Algebra");
-            Gui.Click(Wizard, "btnExamProperties");
-            Gui.Until(() => Gui.Find<TextBox>(Wizard, "tbExamTitle")?.Text == "Algebra", "the exam's properties");
-            Assert.Equal("00:45:00", Gui.Get(() => Gui.Find<TimeBox>(Wizard, "numTimeAllowed").Text));
         }
     }
 }

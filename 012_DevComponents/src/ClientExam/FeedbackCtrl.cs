@@ -43,7 +43,6 @@ namespace ClientExam
         private ClientExamMassStore _store;
         private uint _examID = uint.MaxValue;
         private bool _examInProgress;
-        private bool _loadingExam;
         private readonly Dictionary<string, StudentState> _students = new Dictionary<string, StudentState>();
 
         private ListView lvStudents;
@@ -109,6 +108,9 @@ namespace ClientExam
             ExamDetail exam = Exam;
             if (exam != null && _infoLabel != null)
                 _infoLabel.Text = ClientShell.getLanguagePhrase("Exam in Progress.") + " " + exam.Name;
+            // Status that came before the exam is counted and marked now.
+            foreach (StudentState st in _students.Values)
+                UpdateRow(st);
             RefreshAnswers();
         }
 
@@ -141,9 +143,6 @@ namespace ClientExam
             List<int> order = string.IsNullOrEmpty(args[6]) ? null : SerializeHelper.getIntListFromDelimitedString(args[6]);
             if (order != null && order.Count > 0) st.order = order;
             if (int.TryParse(args[8], out n)) st.curQuestion = n;
-            uint examID;
-            if (_store == null && uint.TryParse(args[2], out examID))
-                LoadExam(examID);
 
             int prevQ;
             if (int.TryParse(args[7], out prevQ) && prevQ >= 0 && !string.IsNullOrEmpty(args[10]))
@@ -158,30 +157,6 @@ namespace ClientExam
             UpdateRow(st);
             if (lvStudents.SelectedItems.Count == 1 && lvStudents.SelectedItems[0].Tag == st)
                 RefreshAnswers();
-        }
-
-        /// <summary>
-        /// Without the deployed exam (the teacher's shell was not sent it), the exam the students
-        /// report on is taken from the teacher's store, fetched off the UI thread.
-        /// </summary>
-        private void LoadExam(uint examID)
-        {
-            if (_clientShell == null || _loadingExam) return;
-            _loadingExam = true;
-            ThreadPool.QueueUserWorkItem(delegate
-            {
-                try
-                {
-                    ClientExamMassStore store = ClientExamMassStore.getClientExamMassStore(_clientShell, false);
-                    if (store != null && store.getExam(examID) != null)
-                        setDeployedExam(store, examID);
-                }
-                catch (Exception ex)
-                {
-                    Log.LogMessage("exam.client.feedback", LogLevel.Error, "exam {0} could not be loaded: {1}", examID, ex.ToString());
-                }
-                _loadingExam = false;
-            });
         }
 
         /// <summary>

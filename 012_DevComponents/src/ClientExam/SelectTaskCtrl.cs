@@ -49,7 +49,7 @@ namespace ClientExam
             };
             btnDeployExam.Click += (s, e) => { if (evDeployExam != null) evDeployExam(this, EventArgs.Empty); };
             btnShowFeedback.Click += (s, e) => { if (evShowFeedback != null) evShowFeedback(this, EventArgs.Empty); };
-            this.Resize += (s, e) => LayoutButtons();
+            this.Layout += (s, e) => LayoutButtons();
         }
 
         /// <summary>

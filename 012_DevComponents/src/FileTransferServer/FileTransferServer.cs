@@ -385,20 +385,8 @@ namespace FileTransferServer
                if (!bListening)
                {
                   // The port is taken before Listen returns, so a client told of it at once can connect.
-                  if (_tlsServer == null)
-                  {
-                     _tlsServer = new TcpListener (IPAddress.Any, _iPort);
-                  }
-                  try
-                  {
-                     _tlsServer.Start ();
-                  }
-                  catch
-                  {
-                     // A port taken meanwhile: a later Listen binds afresh on the Port then set.
-                     _tlsServer = null;
-                     throw;
-                  }
+                  _tlsServer = new TcpListener (IPAddress.Any, _iPort);
+                  _tlsServer.Start ();
                   bListening = true;
                   Thread thread = new Thread (ListenThread);
                   thread.IsBackground = true;

@@ -383,7 +383,7 @@ namespace ClientExam.EditorWizard
             MoveQuestion((int)dragged.Tag, target == null ? examCurrent.GetNumberOfQuestions() - 1 : (int)target.Tag);
         }
 
-        internal void MoveQuestion(int from, int to)
+        private void MoveQuestion(int from, int to)
         {
             if (from == to || from < 0 || to < 0) return;
             examCurrent.MoveQuestion(from, to);

@@ -20,7 +20,6 @@ namespace examlib.UserControls
     public class QuestionTypeSelector : UserControl
     {
         private ClientExamMassStore _store;
-        private ClientShell _clientShell;
         private ExamWizardWindow _wizard;
         private FlowLayoutPanel pnlTypes;
         private Panel pnlExisting;
@@ -34,7 +33,6 @@ namespace examlib.UserControls
         public QuestionTypeSelector(ClientExamMassStore massStore, ClientShell clientShell, ExamWizardWindow wizard)
         {
             _store = massStore;
-            _clientShell = clientShell;
             _wizard = wizard;
             InitializeComponent();
         }

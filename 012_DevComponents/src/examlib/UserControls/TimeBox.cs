@@ -5,8 +5,7 @@ namespace examlib.UserControls
 {
     /// <summary>
     /// A time entry in hh:mm:ss whose Value is the number of seconds. Typed text is taken when
-    /// the box loses focus or Enter is pressed; text that does not read as a time puts the last
-    /// value back. Values are kept between 0 and Maximum, and ValueChanged is raised whenever
+    /// the box loses focus; text that does not read as a time puts the last value back. Values are kept between 0 and Maximum, and ValueChanged is raised whenever
     /// Value changes, whether typed or set.
     /// </summary>
     public class TimeBox : TextBox
@@ -84,16 +83,6 @@ namespace examlib.UserControls
         {
             Commit();
             base.OnLeave(e);
-        }
-
-        protected override void OnKeyDown(KeyEventArgs e)
-        {
-            if (e.KeyCode == Keys.Enter)
-            {
-                Commit();
-                e.SuppressKeyPress = true;
-            }
-            base.OnKeyDown(e);
         }
     }
 }
