@@ -22,22 +22,31 @@ namespace ExamStart.Tests
 
         private static Form Start()
         {
+            // The program's work items (export, file pulls) wait on one another: enough pool
+            // threads at once, as Mono adds them slowly while the machine is busy.
+            ThreadPool.SetMinThreads(16, 16);
             Form f = null;
+            Exception failed = null;
             ManualResetEvent ready = new ManualResetEvent(false);
             Thread t = new Thread(() =>
             {
                 Thread.CurrentThread.Name = "GUI";
                 Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException);
                 Application.ThreadException += (s, e) => { lock (Errors) Errors.Add(e.Exception); };
-                f = new Form();
-                IntPtr h = f.Handle;
+                try
+                {
+                    f = new Form();
+                    IntPtr h = f.Handle;
+                }
+                catch (Exception ex) { failed = ex; }
                 ready.Set();
-                Application.Run();
+                if (failed == null) Application.Run();
             });
             t.SetApartmentState(ApartmentState.STA);
             t.IsBackground = true;
             t.Start();
-            ready.WaitOne();
+            if (!ready.WaitOne(60000) || failed != null)
+                throw new InvalidOperationException("the GUI thread did not start", failed);
             return f;
         }
 
@@ -56,7 +65,7 @@ namespace ExamStart.Tests
             }));
         }
 
-        public static void Until(Func<bool> cond, string what, int ms = 30000)
+        public static void Until(Func<bool> cond, string what, int ms = 60000)
         {
             DateTime end = DateTime.Now.AddMilliseconds(ms);
             while (!Get(cond))

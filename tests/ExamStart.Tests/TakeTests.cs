@@ -5,9 +5,14 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using examdata.client.examProperties;
+using examdata.client.examProperties.answers;
+using examlib.UserControls.Draggable;
+using examlib.UserControls.HotSpotUI;
+using examlib.UserControls.PaintControls;
 using examlib;
 using ServerExam;
 using Xunit;
@@ -133,21 +138,82 @@ namespace ExamStart.Tests
             Gui.Until(() => taker.IsDisposed, "the exam window closed");
         }
 
+        /// <summary>A question of the type, with an item and a box, an area, a pair, an order to answer.</summary>
+        static Question Make(uint id, string type)
+        {
+            ItemLocation At(int x, string text) => new ItemLocation(null, new Point(x, 10), new Size(60, 30), text, uint.MaxValue);
+            AnswerDetail a = Question.getAnswer(null, type);
+            switch (a)
+            {
+                case DragDrop d: d.addAnswer(At(10, "cat"), 0); d.UserAnswers.Add(At(150, null)); d.addCorrectAnswer(At(150, "cat")); break;
+                case HotSpot h: h.addAnswer(new ItemArea(null, new[] { PointF.Empty, new PointF(40, 0), new PointF(0, 40) }, Color.Red, null, uint.MaxValue), 0, true); break;
+                case Match m: m.addAnswer(At(10, "dog"), 0); m.addAnswer(At(150, "bone"), 1); m.addCorrectAnswer(0, 1); break;
+                case OrderRank o: o.addAnswer(new Item(null, "2nd")); o.addAnswer(new Item(null, "1st")); o.setCorrArray(new[] { 1, 0 }); o.setUserArray(new[] { 0, 1 }); break;
+            }
+            return new Question(id, null) { questionDetail = new QuestionDetail(null, "Q " + type, null), answerDetail = a };
+        }
+
         [Fact]
-        public void EveryQuestionTypeIsShownToTheStudent()
+        public void EveryQuestionTypeIsShownAndAnsweredThroughTheStudentsWindow()
         {
             string[] types = { "MultiChoice", "DragDrop", "DropDown", "Essay", "HotSpot", "Match", "OrderRank", "ColourPic", "Attach" };
-            WindowExamTaker taker = Deploy(Exams.Seed(server, "Every type", "t", -1, types.Select(t => (Func<uint, Question>)(id =>
-                new Question(id, null) { questionDetail = new QuestionDetail(null, "Q " + t, null), answerDetail = Question.getAnswer(null, t) })).ToArray()));
+            WindowExamTaker taker = Deploy(Exams.Seed(server, "Every type", "t", -1, types.Select(t => (Func<uint, Question>)(id => Make(id, t))).ToArray()));
+            Func<int, int, MouseEventArgs> left = (x, y) => new MouseEventArgs(MouseButtons.Left, 1, x, y, 0);
             Gui.MouseUp(taker, "btnStart");
+            string[] s = NextStatus();
             for (int i = 0; i < types.Length; i++)
             {
-                Assert.Equal("" + i, NextStatus()[9]);
-                Gui.Until(() => Gui.Find<Control>(taker, "QuestionTextLabel").Text == "Q " + types[i], "question " + types[i]);
+                Assert.Equal("" + i, s[9]);
+                Gui.Until(() => Gui.Find<Control>(taker, "QuestionTextLabel").Text == "Q " + types[i] && (types[i] != "ColourPic" || Gui.Find<PictureBox>(taker, "pictureBox1").Image != null), "question " + types[i]);
+                Control[] c = Gui.Get(() => Gui.All(taker).ToArray());
+                bool entered = false;
+                Gui.Post(() =>
+                {
+                    switch (types[i])
+                    {
+                        case "DragDrop":  // "cat" dragged onto the empty box, "dog" onto "bone"
+                        case "Match":
+                            Control[] ends = c.Where(x => x is DraggableItemControl || x is PictureBox && x.Tag is int).OrderBy(x => x.Left).ToArray();
+                            Cursor.Position = ends[1].PointToScreen(new Point(5, 5));
+                            foreach (string on in new[] { "OnMouseDown", "OnMouseMove", "OnMouseUp" })
+                                Gui.Raise(ends[0], on, left(on == "OnMouseDown" ? 5 : 5 + ends[1].Left - ends[0].Left, 5));
+                            break;
+                        case "HotSpot":  // a click inside the area
+                            Cursor.Position = c.OfType<HotSpotCtrl>().Single().PointToScreen(new Point(10, 5));
+                            Gui.Raise(Gui.Find<MyPanel>(c.OfType<HotSpotCtrl>().Single()), "OnMouseClick", left(10, 5));
+                            break;
+                        case "OrderRank":  // "2nd" pressed (its drag loop runs), dropped on "1st", the button released
+                            CheckBox[] o = c.OfType<CheckBox>().Where(b => b.Tag is int).OrderBy(b => b.Top).ToArray();
+                            Cursor.Position = o[1].PointToScreen(new Point(20, 20));
+                            Gui.Post(() =>
+                            {
+                                foreach (string on in new[] { "OnDragEnter", "OnDragDrop" }) Gui.Raise(o[1], on, new DragEventArgs(null, 1, 0, 0, DragDropEffects.Move, 0));
+                                MethodInfo post = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(BindingFlags.NonPublic | BindingFlags.Static).First(m => m.Name == "PostMessage" && m.GetParameters().Length == 4);
+                                post.Invoke(null, new object[] { o[0].Handle, Enum.ToObject(post.GetParameters()[1].ParameterType, 0x202), IntPtr.Zero, IntPtr.Zero });  // WM_LBUTTONUP
+                            });
+                            Gui.Raise(o[0], "OnMouseDown", left(5, 5));
+                            break;
+                        case "ColourPic":  // red picked from the palette, a line drawn
+                            Gui.Raise(c.OfType<ColorBlock>().First(b => b.color.ToArgb() == Color.Red.ToArgb()), "OnMouseUp", left(2, 2));
+                            Gui.Raise(c.First(p => p.Name == "pictureBox1"), "OnMouseDown", left(5, 5));
+                            Gui.Raise(c.First(p => p.Name == "pictureBox1"), "OnMouseMove", left(30, 5));
+                            break;
+                    }
+                    entered = true;
+                });
+                Gui.Until(() => entered, "the answer entered");
                 Gui.MouseUp(taker, i < types.Length - 1 ? "btnNext" : "btnFinish");
+                if (i == types.Length - 1) Gui.Answer("Finish", "Yes");
+                s = NextStatus();
+                // The teacher's copy: the marks of the placed, clicked, matched, ordered items; the red line.
+                Question q = Make(0, types[i]);
+                AnswerUtils.populateFromStudentXML(s[11], q);
+                if (q.answerDetail is ColourPic drawn)
+                    Assert.Equal(Color.Red.ToArgb(), ((Bitmap)drawn.resultingImg).GetPixel(15, 5).ToArgb());
+                else if (new[] { "DragDrop", "HotSpot", "Match", "OrderRank" }.Contains(types[i]))
+                    Assert.Equal(types[i] + " 1", types[i] + " " + q.answerDetail.mark());
             }
-            Gui.Answer("Finish", "Yes");
-            Assert.Equal("True", NextStatus()[6]);
+            Assert.Equal("True", s[6]);
         }
 
         public void Dispose()

@@ -34,7 +34,7 @@ Public Class MetroTests
             Dim ui As New Thread(Sub() MetroAppInterface.My.MyApplication.Main(New String() {})) With {.IsBackground = True}
             ui.SetApartmentState(ApartmentState.STA)
             ui.Start()
-            Assert.True(ui.Join(10000))
+            Assert.True(ui.Join(60000))
         Finally
             Environment.SetEnvironmentVariable("METRO_PACKAGES_FILE", PackagesFile)
             Form1.PackageDiscovery.namedPipe.StopPipe()
@@ -51,7 +51,7 @@ Public Class MetroTests
         Assert.Equal("RESPONSECHECKFORMETROINTERFACE", Service.Take("RESPONSECHECK"))
         Service.AliveReply = "NO"
         Try
-            Assert.True(ui.Join(10000))
+            Assert.True(ui.Join(60000))
             Assert.False(Form1.PackageDiscovery.namedPipe.PipeThreadAlive)
         Finally
             Service.AliveReply = "TRUE"

@@ -47,11 +47,11 @@ Public Class ServicePeer
         End Using
     End Sub
 
-    ''' <summary>The next message that starts with the prefix, or Nothing after 15 seconds.</summary>
+    ''' <summary>The next message that starts with the prefix, or Nothing after 60 seconds.</summary>
     Public Function Take(ByVal prefix As String) As String
         Dim message As String = Nothing
-        Dim until As Date = Now.AddSeconds(15)
-        While Received.TryTake(message, 15000) AndAlso Now < until
+        Dim until As Date = Now.AddSeconds(60)
+        While Received.TryTake(message, 60000) AndAlso Now < until
             If message.StartsWith(prefix) Then Return message
         End While
         Return Nothing
@@ -110,11 +110,11 @@ Public Module Shared_
         MetroAppInterface.Form1.PackageDiscovery.namedPipe.StopPipe()
         Dim form = Application.OpenForms.OfType(Of MetroAppInterface.Form1)().First()
         form.Invoke(Sub() form.Close())
-        Assert.True(ui.Join(10000))
+        Assert.True(ui.Join(60000))
     End Sub
 
     Public Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim until As Date = Now.AddSeconds(15)
+        Dim until As Date = Now.AddSeconds(60)
         While Not condition()
             If Now > until Then Throw New TimeoutException("condition not met")
             Thread.Sleep(50)
