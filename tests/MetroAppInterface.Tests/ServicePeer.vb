@@ -31,7 +31,8 @@ Public Class ServicePeer
             server.WaitForConnection()
             Dim connected As NamedPipeServerStream = server
             server = New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
-            ThreadPool.QueueUserWorkItem(Sub() Answer(connected))
+            Dim answering As New Thread(Sub() Answer(connected)) With {.IsBackground = True}
+            answering.Start()
         Loop
     End Sub
 
