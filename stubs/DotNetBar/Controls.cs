@@ -136,6 +136,21 @@ namespace DevComponents.DotNetBar
         public Color DisabledBackColor { get; set; } = Color.Empty;
         public ItemStyle Style { get; } = new ItemStyle();
 
+        /// <summary>
+        /// A child whose window was made before the panel's (the exam window's question view makes
+        /// its own in its constructor) stays, under Mono, in Mono's hidden parking window, unseen:
+        /// it is moved into the panel's window once that exists, as Windows does.
+        /// </summary>
+        protected override void OnHandleCreated(EventArgs e)
+        {
+            base.OnHandleCreated(e);
+            var setParent = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI")?.GetMethod("SetParent",
+                System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static, null, new[] { typeof(IntPtr), typeof(IntPtr) }, null);
+            if (setParent == null) return;
+            foreach (Control c in Controls)
+                if (c.IsHandleCreated) setParent.Invoke(null, new object[] { c.Handle, Handle });
+        }
+
         protected override void OnPaintBackground(PaintEventArgs e)
         {
             Color back = Style.BackColor1.Color;

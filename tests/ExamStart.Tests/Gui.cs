@@ -85,6 +85,20 @@ namespace ExamStart.Tests
             }
         }
 
+        /// <summary>
+        /// Whether the control's window lies inside the form's on screen, following Mono's own
+        /// window parents (a window can be left in Mono's hidden parking window).
+        /// </summary>
+        public static bool OnScreen(Control c, Form f)
+        {
+            Type hwnd = typeof(Control).Assembly.GetType("System.Windows.Forms.Hwnd");
+            Func<IntPtr, object> of = h => hwnd.GetMethod("ObjectFromHandle").Invoke(null, new object[] { h });
+            object top = of(f.Handle);
+            for (object w = of(c.Handle); w != null; w = hwnd.GetProperty("Parent").GetValue(w))
+                if (w == top) return true;
+            return false;
+        }
+
         /// <summary>Every control under root, depth first.</summary>
         public static IEnumerable<Control> All(Control root)
         {

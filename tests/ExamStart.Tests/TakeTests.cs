@@ -87,6 +87,7 @@ namespace ExamStart.Tests
             Gui.Do(() => taker.Close());
             Assert.True(Gui.Get(() => taker.Visible), "closing is refused while the exam runs");
 
+            Assert.True(Gui.Get(() => Gui.OnScreen(Gui.All(taker).OfType<CheckBox>().First(c => c.Text == "yes"), taker)), "the question is on screen");
             Gui.Do(() => Gui.All(taker).OfType<CheckBox>().First(c => c.Text == "yes").Checked = true);
             Gui.MouseUp(taker, "btnNext");
             string[] s = NextStatus();
