@@ -31,8 +31,7 @@ Public Class ServicePeer
             server.WaitForConnection()
             Dim connected As NamedPipeServerStream = server
             server = New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
-            Dim answering As New Thread(Sub() Answer(connected)) With {.IsBackground = True}
-            answering.Start()
+            ThreadPool.QueueUserWorkItem(Sub() Answer(connected))
         Loop
     End Sub
 
