@@ -144,12 +144,14 @@ namespace DevComponents.DotNetBar
         protected override void OnHandleCreated(EventArgs e)
         {
             base.OnHandleCreated(e);
-            var setParent = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI")?.GetMethod("SetParent",
-                System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static, null, new[] { typeof(IntPtr), typeof(IntPtr) }, null);
-            if (setParent == null) return;
+            if (MonoSetParent == null) return;
             foreach (Control c in Controls)
-                if (c.IsHandleCreated) setParent.Invoke(null, new object[] { c.Handle, Handle });
+                if (c.IsHandleCreated) MonoSetParent.Invoke(null, new object[] { c.Handle, Handle });
         }
+
+        /// <summary>Mono's XplatUI.SetParent(window, parent); null off Mono.</summary>
+        private static readonly System.Reflection.MethodInfo MonoSetParent = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI")?.GetMethod("SetParent",
+            System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static, null, new[] { typeof(IntPtr), typeof(IntPtr) }, null);
 
         protected override void OnPaintBackground(PaintEventArgs e)
         {

@@ -87,8 +87,9 @@ namespace ExamStart.Tests
             Gui.Do(() => taker.Close());
             Assert.True(Gui.Get(() => taker.Visible), "closing is refused while the exam runs");
 
-            Assert.True(Gui.Get(() => Gui.OnScreen(Gui.All(taker).OfType<CheckBox>().First(c => c.Text == "yes"), taker)), "the question is on screen");
-            Gui.Do(() => Gui.All(taker).OfType<CheckBox>().First(c => c.Text == "yes").Checked = true);
+            CheckBox yes = Gui.Get(() => Gui.All(taker).OfType<CheckBox>().First(c => c.Text == "yes"));
+            Assert.True(Gui.Get(() => Gui.OnScreen(yes, taker)), "the question is on screen");
+            Gui.Do(() => yes.Checked = true);
             Gui.MouseUp(taker, "btnNext");
             string[] s = NextStatus();
             Assert.Equal(new[] { "0", "1" }, new[] { s[8], s[9] });
