@@ -292,6 +292,7 @@ Public Class IconListbox
             Me.myPanel.Controls.Remove(Items(pIndex).myBtn)
             Me.myPanel.Controls.Remove(Items(pIndex).myPictureBox)
             Me.myPanel.Controls.Remove(Items(pIndex).myCheckBox)
+            Me.myPanel.Controls.Remove(Items(pIndex).myLabel)
             RemoveHandler Items(pIndex).ItemClick, AddressOf HandleItemClick
             RemoveHandler Items(pIndex).ItemCheck, AddressOf HandleItemCheck
             ' Later items shift down one slot and are renumbered. For example, removing index 1 of
@@ -411,6 +412,7 @@ Public Class IconListbox
             Items(i).myBtn.Top = 2 + (i * Items(i).myBtn.Size.Height)
             Items(i).myPictureBox.Top = 4 + (i * Items(i).myBtn.Size.Height)
             Items(i).myCheckBox.Top = 4 + (i * Items(i).myBtn.Size.Height)
+            Items(i).myLabel.Top = 2 + (i * Items(i).myLabel.Size.Height)
         Next
         myPanel.AutoScroll = True
         myPanel.ResumeLayout(True)

@@ -69,6 +69,7 @@ Public Class ControlTests
                       c.Add("Group", Nothing, Nothing, True)
                       c.Add("Maths", "m", Nothing)
                       c.Add("Art", "a", Nothing)
+                      c.Add("Old", Nothing, Nothing, True)
                       Assert.True(c.Items(0).myLabel.Font.Bold)
                       Assert.Null(c.Items(0).myBtn.Parent) ' a header is its label only
 
@@ -80,10 +81,15 @@ Public Class ControlTests
                       Assert.Equal({"1MathsTrue"}, checks)
 
                       c.Remove("Maths")
-                      Assert.Equal({"Group", "Art"}, c.Items.Select(Function(i) i.ItemText))
+                      Assert.Equal({"Group", "Art", "Old"}, c.Items.Select(Function(i) i.ItemText))
                       Assert.Equal(1, CInt(c.Items(1).ItemIndex))
                       Assert.True(c.Items(1).ItemChecked)
                       Assert.Equal(-1, c.SelectedItemIndex)
+                      ' A header moves up with its row, and leaves the panel when removed.
+                      Dim header As Label = c.Items(2).myLabel
+                      Assert.Equal(42, header.Top)
+                      c.Remove("Old")
+                      Assert.Null(header.Parent)
                   End Using
               End Sub)
     End Sub
