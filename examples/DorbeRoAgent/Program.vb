@@ -9,7 +9,9 @@ Imports System.Threading
 '''   seed                           writes, in the (Mono) registry, the AppUserModelId NAME_PUBLISHER!App
 '''                                  of each package in the METRO_PACKAGES_FILE file, where 004 reads it
 '''   serve FOLDER [USERS] [FILE]    serves the agent's pipes IMPERONPC and IMPERONPC + session id: prints
-'''                                  what arrives; answers the Metro alive check TRUE; SENDFILE fetches
+'''                                  what arrives; starts the session helper DorbeRo.exe beside it, and on
+'''                                  UTILSDONE ends it and starts a fresh one; answers the Metro alive
+'''                                  check TRUE; SENDFILE fetches
 '''                                  the file into FOLDER; COLLECTFILE ASK is accepted; GETTICKEDUSERS
 '''                                  answers USERS (default PC01) and each user then sends FILE as
 '''                                  "USER - name" (a user with no FILE declines: "USER - cancel")
@@ -17,6 +19,7 @@ Imports System.Threading
 Module Program
     ReadOnly Session As Integer = DorbeRo.clsUtils.GetSessionIDOfApplication()
     Dim collectPort As Integer
+    Dim helper As Process
 
     Function Main(ByVal args() As String) As Integer
         If args.Length >= 2 AndAlso (args(0) = "send" OrElse args(0) = "metro") Then
@@ -39,6 +42,7 @@ Module Program
     End Function
 
     Sub Serve(ByVal folder As String, ByVal users As String, ByVal file As String)
+        StartHelper()
         Dim service As New Thread(Sub() ServePipe("IMPERONPC", folder, users, file)) With {.IsBackground = True}
         service.Start()
         ServePipe("IMPERONPC" & Session, folder, users, file)
@@ -53,6 +57,12 @@ Module Program
             server = New NamedPipeServerStream(name, PipeDirection.InOut, -1, PipeTransmissionMode.Byte)
             ThreadPool.QueueUserWorkItem(Sub() Answer(connected, folder, users, file))
         Loop
+    End Sub
+
+    ''' <summary>Starts the session helper, as the service does in the user's session.</summary>
+    Sub StartHelper()
+        helper = Process.Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DorbeRo.exe"))
+        Console.WriteLine("agent started the helper, process " & helper.Id)
     End Sub
 
     ''' <summary>One message, one reply per connection; the transfer follows once the reply is out.</summary>
@@ -71,7 +81,12 @@ Module Program
             Dim answer() As Byte = Encoding.UTF8.GetBytes(reply)
             pipe.Write(answer, 0, answer.Length)
             pipe.Dispose()
-            If fields(0) = "SENDFILE" Then
+            If fields(0) = "UTILSDONE" Then
+                ' The last util ended: the helper is left for the agent to end.
+                helper.Kill()
+                helper.WaitForExit()
+                StartHelper()
+            ElseIf fields(0) = "SENDFILE" Then
                 ' The port is the ninth field, or the last one in the Mac mode.
                 Dim client As New FileTransferClient.Client With {.RemoteIP = "127.0.0.1", .RemotePort = CInt(If(fields.Length > 9, fields(8), fields.Last())), .RecvFolder = folder & "/"}
                 client.TheFileCompleteDelegate = Sub(received) Console.WriteLine("agent received " & received)

@@ -69,6 +69,41 @@ Public Class HelperTests
                          FormsOf(Of frmLock)(helper).ForEach(Sub(f) f.Dispose())
                          helper.m_lock = Nothing
                      End Sub)
+
+        ' The agent of the README (DorbeRoAgent serve, its pipes in a folder of their own) then ends
+        ' the helper process it started, lock window and all, and starts a fresh one for the next LOCK.
+        Dim pipes As String = NewFolder()
+        Dim agentRun = Function(args As String) As Process
+                           Dim info As New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DorbeRoAgent.exe"), args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+                           info.EnvironmentVariables("TMPDIR") = pipes
+                           Return Process.Start(info)
+                       End Function
+        Dim sendLock = Function(command As String) agentRun("send " & command & " """" """" """" """" """"").StandardOutput.ReadToEnd().Trim()
+        Dim agentOut As New Concurrent.BlockingCollection(Of String)
+        Dim processes As New List(Of Process)
+        Dim nextHelper = Function() As Process
+                             Dim line As String = ""
+                             While Not line.StartsWith("agent started the helper")
+                                 Assert.True(agentOut.TryTake(line, 15000), "no helper started")
+                             End While
+                             processes.Add(Process.GetProcessById(CInt(line.Split(" "c).Last())))
+                             Return processes.Last()
+                         End Function
+        Dim agentServe As Process = agentRun("serve " & pipes)
+        AddHandler agentServe.OutputDataReceived, Sub(s, e) agentOut.Add(If(e.Data, ""))
+        agentServe.BeginOutputReadLine()
+        Try
+            Dim first As Process = nextHelper()
+            WaitFor(Function() sendLock("LOCK") = "True")
+            Assert.Equal("True", sendLock("UNLOCK"))
+            Dim second As Process = nextHelper()
+            Assert.True(first.WaitForExit(10000))
+            WaitFor(Function() sendLock("LOCK") = "True")
+            Assert.False(second.HasExited)
+        Finally
+            processes.Add(agentServe)
+            processes.Where(Function(p) Not p.HasExited).ToList().ForEach(Sub(p) p.Kill())
+        End Try
     End Sub
 
     <Fact>
