@@ -273,15 +273,16 @@ namespace DevComponents.AdvTree
         }
 
         /// <summary>Widths of the columns (0 for hidden ones); one full-width column when none are defined.</summary>
-        private int[] ColumnWidths()
+        private int[] ColumnWidths() => ColumnWidths(Columns);
+        private int[] ColumnWidths(ColumnHeaderCollection columns)
         {
             int client = Math.Max(0, ClientSize.Width);
-            if (Columns.Count == 0) return new[] { client };
-            var widths = new int[Columns.Count];
+            if (columns.Count == 0) return new[] { client };
+            var widths = new int[columns.Count];
             int total = 0, stretch = -1;
-            for (int i = 0; i < Columns.Count; i++)
+            for (int i = 0; i < columns.Count; i++)
             {
-                var c = Columns[i];
+                var c = columns[i];
                 if (!c.Visible) continue;
                 int w;
                 if (c.Width.Relative > 0) w = client * c.Width.Relative / 100;
@@ -301,7 +302,7 @@ namespace DevComponents.AdvTree
             using (var g = CreateGraphics())
             {
                 if (includeHeader) w = Math.Max(w, TextRenderer.MeasureText(g, column.Text, Font).Width + 16);
-                MeasureNodes(g, Nodes, index, ref w);
+                MeasureNodes(g, column.Collection?.OwnerNode?.Nodes ?? Nodes, index, ref w);
             }
             return w;
         }
@@ -330,6 +331,20 @@ namespace DevComponents.AdvTree
             int w = IndentOf(n) + _expandWidth;
             if (n.CheckBoxVisible) w += 16;
             if (n.Image != null) w += n.Image.Width + 3;
+            return w;
+        }
+
+        /// <summary>A row's cell widths: its parent's NodesColumns where it has them; with no columns at all, each cell as wide as it needs, side by side.</summary>
+        private int[] CellWidths(Graphics g, Node n, int[] widths)
+        {
+            if (n.Parent != null && n.Parent.NodesColumns.Count > 0) return ColumnWidths(n.Parent.NodesColumns);
+            if (Columns.Count > 0 || n.Cells.Count < 2) return widths;
+            var w = new int[n.Cells.Count];
+            for (int i = 0; i < w.Length; i++)
+            {
+                var c = n.Cells[i];
+                w[i] = TextRenderer.MeasureText(g, c.Text, Font).Width + 8 + (i == 0 ? CellLeadWidth(n) : (c.CheckBoxVisible ? 18 : 0) + (c.Images.Image == null ? 0 : c.Images.Image.Width + 4));
+            }
             return w;
         }
 
@@ -448,6 +463,7 @@ namespace DevComponents.AdvTree
                 fore = SystemColors.HighlightText;
             }
             int left = rb.X;
+            widths = CellWidths(g, n, widths);
             for (int i = 0; i < widths.Length; i++)
             {
                 if (widths[i] == 0) continue;
