@@ -71,6 +71,19 @@ namespace ExamStart
             }
         }
 
+        /// <summary>
+        /// Handles one frame that came in from another machine. A frame whose handling throws is
+        /// logged and the host goes on serving, as the console and agent it stands for do.
+        /// </summary>
+        protected static void HandleFrame(string from, char kind, Action handle)
+        {
+            try { handle(); }
+            catch (Exception ex)
+            {
+                utils.Log.LogMessage("exam.start", utils.LogLevel.Error, "frame {0} from {1} failed: {2}", kind, from, ex);
+            }
+        }
+
         private static void OpenWithSystem(string path)
         {
             if (Environment.OSVersion.Platform == PlatformID.Unix)

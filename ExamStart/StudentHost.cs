@@ -34,12 +34,13 @@ namespace ExamStart
             char kind;
             string text;
             while (link.Read(out kind, out text))
-            {
-                if (kind == Link.Reply)
-                    Shell.CommandResponse(ref text);
-                else if (kind == Link.Push)
-                    Shell.CommandToClient(text);
-            }
+                HandleFrame("the teacher", kind, () =>
+                {
+                    if (kind == Link.Reply)
+                        Shell.CommandResponse(ref text);
+                    else if (kind == Link.Push)
+                        Shell.CommandToClient(text);
+                });
         }
 
         public override void Dispose()

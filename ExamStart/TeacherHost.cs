@@ -99,7 +99,7 @@ namespace ExamStart
                 {
                     // Off the reader thread: the shell reads them into the feedback screen.
                     string answers = text;
-                    ThreadPool.QueueUserWorkItem(o => Shell.IPadResponse(ref answers, link.Name));
+                    ThreadPool.QueueUserWorkItem(o => HandleFrame(link.Name, Link.TabletAnswers, () => Shell.IPadResponse(ref answers, link.Name)));
                 }
             }
             lock (students) students.Remove(link);
@@ -117,7 +117,7 @@ namespace ExamStart
                 Server.ExamCommand(message);
                 return;
             }
-            queue.Add(() => Run(from, command, message));
+            queue.Add(() => HandleFrame(from == null ? "the teacher" : from.Name, Link.Command, () => Run(from, command, message)));
         }
 
         private void Run(Link from, string command, string message)

@@ -177,6 +177,10 @@ namespace ExamStart.Tests
 
             // Once the feedback screen follows the exam, the tablet answers "yes" and moves on.
             Gui.Until(() => Gui.Find<Control>(Wizard, "lblInformation").Text.EndsWith("On a tablet"), "the exam followed");
+            // Sent back as it came, nothing answered: that frame's failure is logged, the teacher goes on.
+            int failures = Gui.Logged("frame A from ipad1 failed");
+            tablet.Send(Link.TabletAnswers, xml);
+            Gui.Until(() => Gui.Logged("frame A from ipad1 failed") > failures, "the unanswered frame's failure logged");
             exam.Questions[0].PossibleAnswers.Values.First(a => a.TheAnswer == "yes").Selected = true;
             exam.CurrentQuestionArrayNumber = 1;
             tablet.Send(Link.TabletAnswers, exam.GetSerialized());

@@ -99,6 +99,13 @@ namespace ExamStart.Tests
             return false;
         }
 
+        /// <summary>How often the text stands in the errors the program logged (utils Log).</summary>
+        public static int Logged(string text)
+        {
+            string file = utils.Log.ErrorLoggingFile;
+            return File.Exists(file) ? File.ReadAllText(file).Split(new[] { text }, StringSplitOptions.None).Length - 1 : 0;
+        }
+
         /// <summary>Every control under root, depth first.</summary>
         public static IEnumerable<Control> All(Control root)
         {
