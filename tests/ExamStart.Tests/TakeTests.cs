@@ -129,9 +129,13 @@ namespace ExamStart.Tests
             while (NextStatus()[6] != "True") { }
             Gui.Do(() => taker.Close());
             Gui.Until(() => !taker.Visible, "closing allowed once timed out");
+            // End Exam reaches the closed window too: there is no exam left to stop, and nothing fails.
+            int failures = Gui.Logged("frame P from the teacher failed");
+            teacher.Send(Link.Push, "teacher\x01StopExam");
 
             // A question allowed one second times out; the teacher's StopExam ends the exam.
             taker = Deploy(Exams.Seed(server, "Stopped", "t", -1, id => { Question q = Exams.Choice(id); q.answerDetail.TimeAllowed = 1; return q; }));
+            Assert.Equal(failures, Gui.Logged("frame P from the teacher failed"));
             Gui.MouseUp(taker, "btnStart");
             NextStatus();
             Gui.Until(() => Gui.Find<Button>(taker, "QuestBlocker").Visible, "the question timed out");

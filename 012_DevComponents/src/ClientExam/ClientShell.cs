@@ -555,7 +555,8 @@ namespace ClientExam
                         feedbackctl.UpdateMessage(args);
                     break;
                 case "StopExam":
-                    if (takerClient != null)
+                    // A taker window that has closed has no exam left to stop.
+                    if (takerClient != null && !takerClient.IsDisposed)
                         takerClient.stopExam();                    
                     break;
             }
