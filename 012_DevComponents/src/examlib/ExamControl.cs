@@ -117,13 +117,16 @@ namespace examlib
         private delegate void delEmpty();
 
         /// <summary>
-        /// Invoke blocks the timer thread until the panel is shown on the UI thread.
+        /// Invoke blocks the timer thread until the panel is shown on the UI thread. The control
+        /// is asked, not the hidden panel: under Mono a control whose window is not made yet
+        /// never requires an invoke, and the panel's window would be made on the timer thread,
+        /// where nothing draws it.
         /// </summary>
         private void LockExam()
         {
-            if (BlockPanel.InvokeRequired)
+            if (this.InvokeRequired)
             {
-                BlockPanel.Invoke(new delEmpty(LockExam));
+                this.Invoke(new delEmpty(LockExam));
             }
             else
             {
@@ -1195,9 +1198,7 @@ namespace examlib
             // BlockPanel
             // 
             this.BlockPanel.AccessibleRole = System.Windows.Forms.AccessibleRole.PushButton;
-            this.BlockPanel.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom)
-                        | System.Windows.Forms.AnchorStyles.Left)
-                        | System.Windows.Forms.AnchorStyles.Right)));
+            this.BlockPanel.Dock = System.Windows.Forms.DockStyle.Fill;
             this.BlockPanel.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(163)))), ((int)(((byte)(170)))), ((int)(((byte)(174)))));
             this.BlockPanel.FlatAppearance.BorderSize = 0;
             this.BlockPanel.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(163)))), ((int)(((byte)(170)))), ((int)(((byte)(174)))));
