@@ -132,6 +132,8 @@ namespace ExamStart.Tests
             Gui.Do(() => students.Items[0].Selected = true);
             ListView answers = Gui.Find<ListView>(feedback, "lvAnswers");
             Gui.Until(() => answers.Items.Count == 2 && answers.Items[1].SubItems[2].Text == "Needs Marking", "the answer to mark");
+            // Each answer shows the time spent on its question, as bob's row shows his.
+            Assert.Equal(new[] { "00:00:05", "00:00:09" }, Gui.Get(() => answers.Items.Cast<ListViewItem>().Select(i => i.SubItems[1].Text).ToArray()));
             Gui.Do(() => answers.Items[1].Selected = true);
             Gui.Post(() => Gui.Raise(answers, "OnDoubleClick", EventArgs.Empty));
             Form mark = Gui.Dialog("Review / Mark");

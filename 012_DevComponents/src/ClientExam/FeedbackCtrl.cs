@@ -35,6 +35,7 @@ namespace ClientExam
             public List<int> order;
             public Dictionary<int, string> answers = new Dictionary<int, string>();
             public Dictionary<int, int> marks = new Dictionary<int, int>();
+            public Dictionary<int, int> times = new Dictionary<int, int>();
             public Dictionary<int, string> files = new Dictionary<int, string>();
         }
 
@@ -150,6 +151,7 @@ namespace ClientExam
                 int questIndex = ExamPosition(st, prevQ);
                 st.answers[questIndex] = args[10];
                 st.marks.Remove(questIndex);
+                if (int.TryParse(args[9], out n)) st.times[questIndex] = n;
                 int port;
                 if (args.Length > 13 && !string.IsNullOrEmpty(args[11]) && int.TryParse(args[13], out port))
                     PullAnswerFile(st, questIndex, args[11], args[12], port);
@@ -289,7 +291,9 @@ namespace ClientExam
                     int m = MarkOf(st, i);
                     mark = m >= 0 ? "" + m : ClientShell.getLanguagePhrase("Needs Marking");
                 }
-                ListViewItem item = new ListViewItem(new string[] { (i + 1) + ". " + text, "", mark });
+                int time;
+                ListViewItem item = new ListViewItem(new string[] { (i + 1) + ". " + text, st.times.TryGetValue(i, out time) ?
+                    examlib.Usercontrols.DrawingUtils.GetFormattedTimeSpanString(TimeSpan.FromSeconds(time)) : "", mark });
                 item.Tag = i;
                 lvAnswers.Items.Add(item);
             }
