@@ -63,12 +63,16 @@ namespace ExamStart.Tests
         protected void StepThroughPanels(QuestionEditWizard editor)
         {
             while (Gui.Get(() => Gui.Find<Button>(editor, "btnNext").Visible))
-            {
-                string before = Gui.Get(() => Gui.Find<Control>(editor, "pnlEdit").Controls[0].GetType().Name);
-                Gui.MouseUp(editor, "btnNext");
-                Gui.Until(() => Gui.Find<Control>(editor, "pnlEdit").Controls.Count == 1 &&
-                    Gui.Find<Control>(editor, "pnlEdit").Controls[0].GetType().Name != before, "the panel after " + before);
-            }
+                NextPanel(editor);
+        }
+
+        /// <summary>Next, and wait for the next answer panel.</summary>
+        protected void NextPanel(QuestionEditWizard editor)
+        {
+            string before = Gui.Get(() => Gui.Find<Control>(editor, "pnlEdit").Controls[0].GetType().Name);
+            Gui.MouseUp(editor, "btnNext");
+            Gui.Until(() => Gui.Find<Control>(editor, "pnlEdit").Controls.Count == 1 &&
+                Gui.Find<Control>(editor, "pnlEdit").Controls[0].GetType().Name != before, "the panel after " + before);
         }
 
         /// <summary>On a multi-choice question's question panel: Next, then Add Choice for each.</summary>
@@ -119,6 +123,19 @@ namespace ExamStart.Tests
             foreach (string type in Types)
             {
                 QuestionEditWizard editor = AddQuestion(type, "Q " + type);
+                if (type == "DragDrop")
+                    // Three answers, then three fixed items, lie in two rows: no text box lies under another control.
+                    foreach (string add in new[] { "Add Answer Option", "Add Fixed Item" })
+                    {
+                        while (!Gui.Get(() => Gui.All(editor).OfType<Button>().Any(b => b.Visible && b.Text == add)))
+                            NextPanel(editor);
+                        string[] names = Enumerable.Range(0, 3).SelectMany(i => new[] { "btnImage" + i, "txt" + i, "rem" + i }).ToArray();
+                        Control[] rows = null;
+                        for (int i = 0; i < 3; i++)
+                            Gui.ClickText(editor, add);
+                        Gui.Until(() => (rows = Gui.All(editor).Where(c => names.Contains(c.Name)).ToArray()).Length == 9, "three rows of " + add);
+                        Assert.Empty(Gui.Get(() => rows.OfType<TextBox>().SelectMany(a => rows.Where(b => a != b && a.Bounds.IntersectsWith(b.Bounds)).Select(b => a.Name + " over " + b.Name)).ToArray()));
+                    }
                 StepThroughPanels(editor);
                 Save(editor);
             }

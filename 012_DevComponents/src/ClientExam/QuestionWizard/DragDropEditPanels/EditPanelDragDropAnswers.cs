@@ -140,9 +140,9 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
             int ulX = 0;
             int ulY = 0;
             if (iListIndex % 2 == 1)
-                ulX = 35;
+                ulY = 35;
 
-            ulY = iListIndex / 2 * 206;
+            ulX = iListIndex / 2 * 206;
             btn.Location = new Point(ulX + 8 + scrollPnl.AutoScrollPosition.X, ulY + 3 + scrollPnl.AutoScrollPosition.Y);
             btn.Size = new Size(42, 32);
             btn.TabStop = false;

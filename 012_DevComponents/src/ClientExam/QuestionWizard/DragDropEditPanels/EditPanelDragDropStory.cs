@@ -153,12 +153,12 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
             btn.Name = "btnImage" + iListIndex;
             int ulX = 0;
             int ulY = 0;
-            // Odd rows are shifted 35 px to the right, and each pair of items moves down 206 px:
-            // index 3 goes to x = 43, y = 209, before the scroll offset.
+            // Odd items go to the lower row, 35 px down, and each pair of items moves right 206 px:
+            // index 3 goes to x = 214, y = 38, before the scroll offset.
             if (iListIndex % 2 == 1)
-                ulX = 35;
+                ulY = 35;
 
-            ulY = iListIndex / 2 * 206;
+            ulX = iListIndex / 2 * 206;
             // AutoScrollPosition is zero or negative when scrolled, so adding it places the
             // control correctly inside a panel that has already been scrolled.
             btn.Location = new Point(ulX + 8 + scrollPnl.AutoScrollPosition.X, ulY + 3 + scrollPnl.AutoScrollPosition.Y);
