@@ -1,3 +1,6 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using examdata;
@@ -32,8 +35,17 @@ namespace ExamStart.Tests
         [Fact]
         public void AnOldFormatExamFileIsImported()
         {
+            // Its question holds a picture in RTF.
+            string picture;
+            using (Bitmap bmp = new Bitmap(4, 4))
+            using (MemoryStream ms = new MemoryStream())
+            {
+                using (Graphics g = Graphics.FromImage(bmp)) g.Clear(Color.Red);
+                bmp.Save(ms, ImageFormat.Png);
+                picture = BitConverter.ToString(ms.ToArray()).Replace("-", "");
+            }
             ExamDll.Exam old = new ExamDll.Exam();
-            ExamDll.Question pick = new ExamDll.Question("Which is even?", 1);
+            ExamDll.Question pick = new ExamDll.Question("{\\rtf1\\ansi Which is even?\\par {\\pict\\pngblip\\picw4\\pich4\\picwgoal60\\pichgoal60 \r\n" + picture + "}}", 1);
             pick.QuestionType = ExamDll.EQuestionType.TYPE_MULTIPLECHOICE_1;
             pick.PossibleAnswers.Add('A', new ExamDll.Answer { TheAnswer = "3" });
             pick.PossibleAnswers.Add('B', new ExamDll.Answer { TheAnswer = "4", IsCorrect = true });
@@ -47,8 +59,18 @@ namespace ExamStart.Tests
             Gui.Click(Wizard, "btnImport");
             Gui.Until(() => Gui.Find<System.Windows.Forms.ListView>(Wizard, "lvExams").Items.Count == 1, "the imported exam listed");
             Question q = serverstores.ServerExamMassStore.getServerExamMassStore().GetExamList().Single().GetQuestionByIndexInThisExam(0);
-            Assert.Equal("Which is even?", q.questionDetail.text);
+            Assert.StartsWith("Which is even?", q.questionDetail.text);
             Assert.Equal("4", ((examdata.client.examProperties.answers.MultiChoice)q.answerDetail).getAnswer(1).Text);
+
+            // The picture is the question's own, in the teacher's store, after a restart too.
+            for (int run = 0; run < 2; run++)
+            {
+                if (run == 1) { Stop(); Start(); }
+                AttachmentItem attached = serverstores.ServerExamMassStore.getServerExamMassStore().GetExamList().Single().GetQuestionByIndexInThisExam(0).questionDetail.getAttachment(0);
+                Assert.Equal(AttachmentType.IMAGE, attached.AttachType);
+                using (Bitmap shown = new Bitmap(attached.getImageObject()))
+                    Assert.Equal(Color.Red.ToArgb(), shown.GetPixel(1, 1).ToArgb());
+            }
         }
     }
 }

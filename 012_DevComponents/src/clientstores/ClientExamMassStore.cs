@@ -1038,9 +1038,8 @@ namespace clientstores
                 // would point at the IDs from the source machine.
                 importExam.questionsStoreIndexIds[j] = id;
 
-                // Exams in the old format have no attachments in the file store to carry over.
-                // Their attachments were already added during conversion.
-                if (!isOldExam)
+                // An old-format exam's pictures were ripped into the file store of the store that
+                // converted it, so its attachments are copied here like any other exam's.
                 {
                     //because we populate from the serialisation, things dont get setup properly in our local objects,
                     //so we need to re add the attachments into our file store if they arent already there.
