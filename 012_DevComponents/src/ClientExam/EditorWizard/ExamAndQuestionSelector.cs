@@ -481,7 +481,8 @@ namespace ClientExam.EditorWizard
             this.Controls.Add(this.split);
             this.Name = "ExamAndQuestionSelector";
             this.Size = new Size(947, 537);
-            this.split.SplitterDistance = 400;
+            this.split.Size = this.Size;
+            this.split.SplitterDistance = 470;
             this.ResumeLayout(false);
         }
     }
