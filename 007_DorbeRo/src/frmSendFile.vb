@@ -200,8 +200,11 @@ Public Class FRMSendFile
                     txtSaveto.WatermarkText = LanguageResources.GetPhrase("e.g - H:\ (the users Home Drive)", Nothing)
                 End If
             End If
-            ' The form opens at the minimum size chosen for its mode.
+            ' The form opens at the minimum size chosen for its mode. Mono moves only visible anchored
+            ' controls, so the progress label and bar are shown while the size is set.
+            PBSend.Visible = True : lblSendProgress.Visible = True
             Me.Size = Me.MinimumSize
+            PBSend.Visible = False : lblSendProgress.Visible = False
 
             Me.FileFolderBrowser1.Anchor = AnchorStyles.Bottom + AnchorStyles.Top + AnchorStyles.Left + AnchorStyles.Right
 
