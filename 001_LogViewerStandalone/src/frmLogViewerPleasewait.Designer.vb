@@ -72,11 +72,12 @@ Partial Class frmLogViewerPleasewait
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(218, 99)
-        Me.ControlBox = False
         Me.Controls.Add(Me.PanelEx1)
         Me.DoubleBuffered = True
         Me.EnableGlass = False
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
+        ' After the border style: Mono sizes a tool window that has no control box without its caption.
+        Me.ControlBox = False
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmLogViewerPleasewait"
