@@ -97,6 +97,9 @@ namespace ClientExam
                     {
                         ansCtrl.ReDisplayEntireQuestion -= new EventHandler(ansCtrl_ReDisplayEntireQuestion);
                         ansCtrl.setInfoLabelText -= new EventHandler(setInfoLabelText);
+                        // Hidden first, so its VisibleChanged handler leaves the step (Windows
+                        // raises it as the window is destroyed, Mono does not).
+                        ansCtrl.Hide();
                         ansCtrl.Dispose();
                     }
                 }
