@@ -5,6 +5,7 @@ using ClientExam;
 using DevComponents.DotNetBar.Controls;
 using examdata.client.examProperties;
 using examdata.client.examProperties.answers;
+using examlib.UserControls.DropDownUI;
 using serverstores;
 using Xunit;
 
@@ -19,6 +20,12 @@ namespace ExamStart.Tests
 
         protected ListView Questions { get { return Gui.Find<ListView>(Wizard, "lvQuestions"); } }
 
+        /// <summary>The exam list's Deployable column for the exam, or null while it is not listed.</summary>
+        protected string Deployable(string exam)
+        {
+            return Gui.Find<ListView>(Wizard, "lvExams")?.Items.Cast<ListViewItem>().FirstOrDefault(i => i.Text == exam)?.SubItems[2].Text;
+        }
+
         protected static ExamDetail StoredExam(string name)
         {
             return ServerExamMassStore.getServerExamMassStore().GetExamList().FirstOrDefault(x => x.Name == name);
@@ -30,10 +37,11 @@ namespace ExamStart.Tests
             return Enumerable.Range(0, 100).Select(id => s.getQuestion((uint)id)).FirstOrDefault(q => q != null && q.questionDetail.text == text);
         }
 
-        /// <summary>Edit exams → Add Exam → title → Save; the exam is left chosen.</summary>
+        /// <summary>Edit exams (unless the exam list shows) → Add Exam → title → Save; the exam is left chosen.</summary>
         protected void NewExam(string name)
         {
-            Gui.Click(Wizard, "btnEditExam");
+            if (Gui.Get(() => Gui.Find<ListView>(Wizard, "lvExams") == null))
+                Gui.Click(Wizard, "btnEditExam");
             Gui.Click(Wizard, "btnNewExam");
             Gui.Until(() => Gui.Find<TextBox>(Wizard, "tbExamTitle") != null, "the exam properties");
             Gui.Do(() => Gui.Find<TextBox>(Wizard, "tbExamTitle").Text = name);
@@ -114,11 +122,28 @@ namespace ExamStart.Tests
     {
         /// <summary>
         /// Job 3: a question of every type is added with the question wizard, each answer panel
-        /// shown, and saved; the server's store holds them and a restart lists them.
+        /// shown, and saved; the server's store holds them and a restart lists them. A drop-down
+        /// question defined as the teacher does (a word of its text double-clicked into a drop-down)
+        /// makes its exam deployable: the exam list says so at once, as after the restart.
         /// </summary>
         [Fact]
         public void EveryTypeIsAddedSavedOnTheServerAndListedAfterARestart()
         {
+            NewExam("Drop down");
+            QuestionEditWizard dropDown = AddQuestion("DropDown", "Fill the gap");
+            NextPanel(dropDown);
+            TextBoxX text = null;
+            Gui.Until(() => (text = Gui.All(dropDown).OfType<EditDropDownCtrl>().SelectMany(Gui.All).OfType<TextBoxX>().FirstOrDefault()) != null, "the drop-down's text box");
+            Gui.Do(() =>
+            {
+                text.Text = "The sky is blue today";
+                text.Select(11, 4);
+                Gui.Raise(text, "OnMouseDoubleClick", new MouseEventArgs(MouseButtons.Left, 2, 2, 2, 0));
+            });
+            Save(dropDown);
+            Gui.Until(() => StoredExam("Drop down").validate() == ValidateResult.OK, "the server's exam deployable");
+            Gui.Until(() => Deployable("Drop down") == "Yes", "the exam listed as deployable");
+
             NewExam("All types");
             foreach (string type in Types)
             {
@@ -149,6 +174,7 @@ namespace ExamStart.Tests
             ChooseExam("All types");
             Gui.Until(() => Questions.Items.Count == Types.Length, "the questions listed after the restart");
             Assert.Equal(Types.Select(t => "Q " + t), Gui.Get(() => Questions.Items.Cast<ListViewItem>().Select(i => i.SubItems[2].Text).ToArray()));
+            Assert.Equal("Yes", Gui.Get(() => Deployable("Drop down")));
         }
 
         /// <summary>

@@ -113,6 +113,10 @@ namespace ClientExam.EditorWizard
             lvQuestions.Items.Clear();
             if (examCurrent != null)
             {
+                // Its questions decide whether the exam is deployable: its row says so again.
+                foreach (ListViewItem exam in lvExams.Items)
+                    if ((uint)exam.Tag == examCurrent.GetID())
+                        exam.SubItems[2].Text = examCurrent.validate() == ValidateResult.OK ? ClientShell.getLanguagePhrase("Yes") : ClientShell.getLanguagePhrase("No");
                 for (int i = 0; i < examCurrent.GetNumberOfQuestions(); i++)
                 {
                     Question q = examCurrent.GetQuestionByIndexInThisExam(i);
