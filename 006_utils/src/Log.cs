@@ -137,24 +137,28 @@ namespace utils
         /// </summary>
         private static void checkAndLoadloggingdetail()
         {
-            if (File.Exists(LogFileLocation))
+            // getFromListByName reads the list under this lock, and any thread may log at any time.
+            lock (cats)
             {
-                DateTime fileLastChanged = new FileInfo(LogFileLocation).LastWriteTimeUtc;
-                DateTime lastread = LogFileLastReadin;
-                int resultOfCompare = fileLastChanged.CompareTo(lastread);
+                if (File.Exists(LogFileLocation))
+                {
+                    DateTime fileLastChanged = new FileInfo(LogFileLocation).LastWriteTimeUtc;
+                    DateTime lastread = LogFileLastReadin;
+                    int resultOfCompare = fileLastChanged.CompareTo(lastread);
 
-                // fileLastChanged is after we last read in the config.
-                if (resultOfCompare > 0)
+                    // fileLastChanged is after we last read in the config.
+                    if (resultOfCompare > 0)
+                    {
+                        cats.Clear();
+
+                        readLogCfgFile(LogFileLocation);
+                    }
+                }
+                else
                 {
                     cats.Clear();
-
-                    readLogCfgFile(LogFileLocation);
-                }
-            }
-            else
-            {
-                cats.Clear();
                 
+                }
             }
         }
 
@@ -280,7 +284,6 @@ namespace utils
             if (String.IsNullOrEmpty(szCat))
                 return null;
 
-            // The list is cleared and refilled elsewhere without this lock.
             lock (cats)
             {
                 int maxMatch = -1;
