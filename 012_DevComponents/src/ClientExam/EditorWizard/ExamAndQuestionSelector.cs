@@ -80,10 +80,8 @@ namespace ClientExam.EditorWizard
                 {
                     ExamDetail exam = _store.getExam(id);
                     if (exam == null) continue;
-                    bool deployable = exam.validate() == ValidateResult.OK;
                     ListViewItem item = new ListViewItem(new string[] {
-                        exam.Name ?? "", "" + exam.GetNumberOfQuestions(),
-                        deployable ? ClientShell.getLanguagePhrase("Yes") : ClientShell.getLanguagePhrase("No") });
+                        exam.Name ?? "", "" + exam.GetNumberOfQuestions(), Deployable(exam) });
                     item.Tag = id;
                     lvExams.Items.Add(item);
                     if (examCurrent != null && examCurrent.GetID() == id)
@@ -95,6 +93,12 @@ namespace ClientExam.EditorWizard
             }
             lvExams.EndUpdate();
             UpdateQuestionDisplay();
+        }
+
+        /// <summary>The Deployable column's text: "Yes" when the exam validates.</summary>
+        private static string Deployable(ExamDetail exam)
+        {
+            return exam.validate() == ValidateResult.OK ? ClientShell.getLanguagePhrase("Yes") : ClientShell.getLanguagePhrase("No");
         }
 
         /// <summary>
@@ -116,7 +120,7 @@ namespace ClientExam.EditorWizard
                 // Its questions decide whether the exam is deployable: its row says so again.
                 foreach (ListViewItem exam in lvExams.Items)
                     if ((uint)exam.Tag == examCurrent.GetID())
-                        exam.SubItems[2].Text = examCurrent.validate() == ValidateResult.OK ? ClientShell.getLanguagePhrase("Yes") : ClientShell.getLanguagePhrase("No");
+                        exam.SubItems[2].Text = Deployable(examCurrent);
                 for (int i = 0; i < examCurrent.GetNumberOfQuestions(); i++)
                 {
                     Question q = examCurrent.GetQuestionByIndexInThisExam(i);
