@@ -159,6 +159,20 @@ namespace ExamStart.Tests
             return new Question(id, null) { questionDetail = new QuestionDetail(null, "Q " + type, null), answerDetail = a };
         }
 
+        /// <summary>Whether the controls that the test works for this type are all there.</summary>
+        static bool Made(Control[] c, string type)
+        {
+            switch (type)
+            {
+                case "DragDrop":
+                case "Match": return c.Count(x => x is DraggableItemControl || x is PictureBox && x.Tag is int) >= 2;
+                case "HotSpot": return c.OfType<HotSpotCtrl>().Count() == 1;
+                case "OrderRank": return c.OfType<CheckBox>().Count(b => b.Tag is int) >= 2;
+                case "ColourPic": return c.OfType<ColorBlock>().Any(b => b.color.ToArgb() == Color.Red.ToArgb());
+                default: return true;
+            }
+        }
+
         [Fact]
         public void EveryQuestionTypeIsShownAndAnsweredThroughTheStudentsWindow()
         {
@@ -170,8 +184,9 @@ namespace ExamStart.Tests
             for (int i = 0; i < types.Length; i++)
             {
                 Assert.Equal("" + i, s[9]);
-                Gui.Until(() => Gui.Find<Control>(taker, "QuestionTextLabel").Text == "Q " + types[i] && (types[i] != "ColourPic" || Gui.Find<PictureBox>(taker, "pictureBox1").Image != null), "question " + types[i]);
-                Control[] c = Gui.Get(() => Gui.All(taker).ToArray());
+                // The answer's controls are made after the question's text, in later messages.
+                Control[] c = null;
+                Gui.Until(() => Gui.Find<Control>(taker, "QuestionTextLabel").Text == "Q " + types[i] && (types[i] != "ColourPic" || Gui.Find<PictureBox>(taker, "pictureBox1").Image != null) && Made(c = Gui.All(taker).ToArray(), types[i]), "question " + types[i]);
                 bool entered = false;
                 Gui.Post(() =>
                 {

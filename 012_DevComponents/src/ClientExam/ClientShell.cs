@@ -1336,8 +1336,11 @@ namespace ClientExam
                     PopulateFromXMLStr(this,
                         xmlExamandDownLoad[0], false);
 
-            FilePull(port, ips, StaticValues.FileSendPath + "exam.dat");
-            store.getFileStore().PopulateFromBinFile(StaticValues.FileSendPath + "exam.dat");
+            // Pulled into the receive folder, as the other pulls are: the teacher's own server
+            // sends exam.dat from the send folder, and the receiver can't open that file for
+            // writing while the server reads it, so the pull would wait out its whole time.
+            FilePull(port, ips, StaticValues.FileRecvPath + "exam.dat");
+            store.getFileStore().PopulateFromBinFile(StaticValues.FileRecvPath + "exam.dat");
 
             // The export folder is wiped each time, so only the latest export remains.
             if (Directory.Exists(StaticValues.StandAloneMassStoreDir))
