@@ -105,9 +105,9 @@ namespace ClientExam.QuestionWizard.MatchEditPanels
                 /// adds a new item with defualt values
                 _answer.addAnswer(newItem, idx);
                 
-                // Queued before the position is corrected below, so this background recalculation
-                // can run at the same time as that UI-thread work.
-                ThreadPool.QueueUserWorkItem(new WaitCallback(ThreadedCorrectRecalcSaveRedraw));
+                // Sizes are recalculated on this thread before the position is corrected below,
+                // so the two never run at the same time.
+                ThreadedCorrectRecalcSaveRedraw(null);
 
                 /// recalculate question editor size to work out the minimum size to apply
                 /// the item for this
