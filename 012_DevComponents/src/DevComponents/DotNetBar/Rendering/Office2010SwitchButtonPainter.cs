@@ -181,9 +181,9 @@ namespace DevComponents.DotNetBar.Rendering
             Color switchBorderColor = !item.SwitchBorderColor.IsEmpty && enabled ? item.SwitchBorderColor : colorTable.SwitchBorderColor;
             Color switchBackColor = !item.SwitchBackColor.IsEmpty && enabled ? item.SwitchBackColor : colorTable.SwitchBackColor;
 
-            // In this style the theme's on colour is applied to the knob while the switch is off,
+            // In this style the theme's on colour is applied to the knob while the switch is on,
             // and only if the item sets no knob colour.
-            if (!colorTable.SwitchOnBackColor.IsEmpty && !item.Value)
+            if (!colorTable.SwitchOnBackColor.IsEmpty && item.Value)
             {
                 if (item.SwitchBackColor.IsEmpty)
                     switchBackColor = colorTable.SwitchOnBackColor;
