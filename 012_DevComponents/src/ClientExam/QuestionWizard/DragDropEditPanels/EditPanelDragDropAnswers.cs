@@ -84,7 +84,8 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
                 // Answer labels start at 1 ("Answer 1"), whereas background items start at 0.
                 ItemLocation itLoc = new ItemLocation(_answer.massStore, new Point(0, 0), StaticValues.ItemMinSize, String.Format("{0} {1}", ClientShell.getLanguagePhrase("Answer"), (cnt + 1)), uint.MaxValue);
                 _answer.addAnswer(itLoc, cnt);
-                System.Threading.ThreadPool.QueueUserWorkItem(new System.Threading.WaitCallback(this.ThreadCorrectSizesRecalcSaveRedraw));
+                // Sizes are recalculated on this thread before the position is corrected below.
+                ThreadCorrectSizesRecalcSaveRedraw(null);
 
                 List<ItemLocation> lstDontConflict = new List<ItemLocation>(_answer.Answers);
                 lstDontConflict.AddRange(_answer.UserAnswers);

@@ -86,7 +86,8 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
                 // first one is "Fixed Item0".
                 ItemLocation itLoc = new ItemLocation(_answer.massStore, new Point(0, 0), StaticValues.ItemMinSize, String.Format("{0}{1}", ClientShell.getLanguagePhrase("Fixed Item"), cnt), uint.MaxValue);
                 _answer.addStoryboard(itLoc, cnt);
-                System.Threading.ThreadPool.QueueUserWorkItem(new System.Threading.WaitCallback(ThreadedCorrectStoryRecalcSaveRedraw));
+                // Sizes are recalculated on this thread before the position is corrected below.
+                ThreadedCorrectStoryRecalcSaveRedraw(null);
 
                 // Every existing item of every kind goes into the avoid list, so the new item is
                 // moved clear of all of them and not only other background items.
