@@ -35,7 +35,7 @@ namespace ExamStart.Tests
         }
 
         /// <summary>
-        /// Job 4: a file attached to a question and a background image, each uploaded to the
+        /// A file attached to a question and a background image, each uploaded to the
         /// server's file store through the attachment dialog.
         /// </summary>
         [Fact]
@@ -58,7 +58,7 @@ namespace ExamStart.Tests
             Assert.Contains("pic.png", files);
         }
 
-        /// <summary>Job 7: an attachment of a question is opened (this machine's opener) or saved.</summary>
+        /// <summary>An attachment of a question is opened (this machine's opener) or saved.</summary>
         [Fact]
         public void AnAttachmentIsOpenedOrSaved()
         {

@@ -84,7 +84,7 @@ namespace ExamStart.Tests
         }
     }
 
-    /// <summary>Jobs 1 and 3 of [exam-deploy]: the teacher deploys to a joined student, follows and marks them, ends the exam.</summary>
+    /// <summary>The teacher deploys to a joined student, follows and marks them, ends the exam.</summary>
     public class DeployTests : ProgramTest
     {
         [Fact]
@@ -150,7 +150,7 @@ namespace ExamStart.Tests
         }
     }
 
-    /// <summary>Job 4 of [exam-deploy]: a tablet gets the exam in the old format, and its answers reach the feedback screen.</summary>
+    /// <summary>A tablet gets the exam in the old format, and its answers reach the feedback screen.</summary>
     public class TabletTests : ProgramTest
     {
         [Fact]

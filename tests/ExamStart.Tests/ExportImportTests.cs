@@ -10,7 +10,7 @@ using Xunit;
 
 namespace ExamStart.Tests
 {
-    /// <summary>Job 6: export an exam to a folder, import an old-format .exam file.</summary>
+    /// <summary>Export an exam to a folder, import an old-format .exam file.</summary>
     public class ExportImportTests : EditorTest
     {
         [Fact]

@@ -95,7 +95,7 @@ namespace ExamStart.Tests
             }
         }
 
-        /// <summary>Preview (job 5): the question as the student sees it, its choices to tick; Close.</summary>
+        /// <summary>Preview: the question as the student sees it, its choices to tick; Close.</summary>
         protected void Preview(QuestionEditWizard editor, string text, params string[] choices)
         {
             Gui.MouseUp(editor, "btnPreview");
@@ -121,7 +121,7 @@ namespace ExamStart.Tests
     public class QuestionTests : EditorTest
     {
         /// <summary>
-        /// Job 3: a question of every type is added with the question wizard, each answer panel
+        /// A question of every type is added with the question wizard, each answer panel
         /// shown, and saved; the server's store holds them and a restart lists them. A drop-down
         /// question defined as the teacher does (a word of its text double-clicked into a drop-down)
         /// makes its exam deployable: the exam list says so at once, as after the restart.
@@ -178,7 +178,7 @@ namespace ExamStart.Tests
         }
 
         /// <summary>
-        /// Job 3: a multi-choice question's answers, correct answer, marks and time; saved without
+        /// A multi-choice question's answers, correct answer, marks and time; saved without
         /// a correct answer it says so; then it is moved and deleted.
         /// </summary>
         [Fact]

@@ -11,7 +11,7 @@ namespace ExamStart.Tests
         public StandAloneTests() : base(true) { }
 
         /// <summary>
-        /// Job 8: the stand-alone editor makes an exam store on disk, edits an exam's properties
+        /// The stand-alone editor makes an exam store on disk, edits an exam's properties
         /// and a question, previews it, and opens the store again after a restart.
         /// </summary>
         [Fact]

@@ -20,7 +20,7 @@ using Xunit;
 namespace ExamStart.Tests
 {
     /// <summary>
-    /// Job 2 of [exam-deploy]: this process is a student's program (StudentHost, its ClientShell,
+    /// This process is a student's program (StudentHost, its ClientShell,
     /// the exam window); the test plays the teacher's host: it answers the student's commands
     /// from a ServerShell, pushes SendExam and StopExam, and records the student's status.
     /// </summary>

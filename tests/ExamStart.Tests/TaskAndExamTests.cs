@@ -11,7 +11,7 @@ namespace ExamStart.Tests
 {
     public class TaskAndExamTests : EditorTest
     {
-        /// <summary>Job 1: the task screen leads to the editor, the deploy screen and the feedback.</summary>
+        /// <summary>The task screen leads to the editor, the deploy screen and the feedback.</summary>
         [Fact]
         public void TheTaskScreenOpensEditDeployAndFeedback()
         {
@@ -27,7 +27,7 @@ namespace ExamStart.Tests
             Gui.Until(() => Gui.Find<SelectTaskCtrl>(Wizard) != null, "the task screen again");
         }
 
-        /// <summary>Job 2: a new exam's properties are saved on the server.</summary>
+        /// <summary>A new exam's properties are saved on the server.</summary>
         [Fact]
         public void ANewExamsPropertiesAreStored()
         {

@@ -86,7 +86,7 @@ public class InventoryTests
             new object[] { @"Uninstall\Viewer", "DisplayName", "Viewer", "Publisher", "View Co" });
     }
 
-    // Job 1: the local inventory: metadata, one device per category found (several as ELEMENTs),
+    // The local inventory: metadata, one device per category found (several as ELEMENTs),
     // and the installed products from the registry.
     [Fact]
     public void GenerateLocalWritesHardwareAndSoftware()
@@ -103,7 +103,7 @@ public class InventoryTests
         Assert.Equal(new[] { "Editor", "Player", "Viewer" }, Texts(doc, "/Root/SOFTWARE/ITEM[@name='PRODUCT']/ELEMENT/NAME"));
     }
 
-    // Job 2: inventories load back from XML, a device is found by its key property, and
+    // Inventories load back from XML, a device is found by its key property, and
     // GetInventory refuses a wrong key.
     [Fact]
     public void LoadedInventoryFindsDevicesAndRefusesWrongKey()

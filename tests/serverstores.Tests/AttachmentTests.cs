@@ -39,7 +39,7 @@ namespace serverstores.Tests
         }
     }
 
-    /// <summary>Job 3: attachments pulled from the client and served back.</summary>
+    /// <summary>Attachments pulled from the client and served back.</summary>
     public class AttachmentTests : StoreTest
     {
         readonly Peer peer = new Peer();

@@ -3,7 +3,7 @@ using Xunit;
 
 namespace serverstores.Tests
 {
-    /// <summary>Job 1: exams, questions and grading schemes through ExamCommand.</summary>
+    /// <summary>Exams, questions and grading schemes through ExamCommand.</summary>
     public class CatalogueTests : StoreTest
     {
         [Fact]

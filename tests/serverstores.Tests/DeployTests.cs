@@ -9,7 +9,7 @@ using Xunit;
 
 namespace serverstores.Tests
 {
-    /// <summary>Job 4: an exam is deployed as a one-exam store and exam.dat.</summary>
+    /// <summary>An exam is deployed as a one-exam store and exam.dat.</summary>
     public class DeployTests : StoreTest
     {
         readonly Peer peer = new Peer();

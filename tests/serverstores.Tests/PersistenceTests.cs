@@ -4,7 +4,7 @@ using Xunit;
 
 namespace serverstores.Tests
 {
-    /// <summary>Job 2: the store persists in its folder.</summary>
+    /// <summary>The store persists in its folder.</summary>
     public class PersistenceTests : StoreTest
     {
         string Store { get { return Dir + "store" + Path.DirectorySeparatorChar; } }

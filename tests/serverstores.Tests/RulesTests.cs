@@ -10,7 +10,7 @@ using V = examdata.client.examProperties.ValidateResult;
 
 namespace serverstores.Tests
 {
-    /// <summary>Job 5: each answer type's validation and marking, and the attachment packing.</summary>
+    /// <summary>Each answer type's validation and marking, and the attachment packing.</summary>
     public class RulesTests : StoreTest
     {
         static V Validate(AnswerDetail answer, string text = "Question")
