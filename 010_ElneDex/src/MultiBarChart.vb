@@ -896,16 +896,16 @@ Public Class MultiBarChart
     Private Sub DrawOpeningHours(ByVal gInstance As Graphics, ByVal iPixelScale As Double, ByVal iYAxisSize As Double, ByVal ibarHeight As Double)
 
         'STORE CURRENT DAYS SECONDS FROM MIDNIGHT
-        Dim iBarwidth As Long
+        Dim iEndTime As Long
         ' This is always 0, so the first band starts at the left axis.
         Dim iStartTime As Long = DistanceFromMidnight(Now.ToShortDateString + " 00:00:00")
 
-        ' iBarwidth holds the band's end in seconds, not a width: 09:00 gives 32400.
-        iBarwidth = dSchoolOpenTime.TimeOfDay.TotalSeconds
+        ' The band's end in seconds: 09:00 gives 32400.
+        iEndTime = dSchoolOpenTime.TimeOfDay.TotalSeconds
 
 
         'GENERATES RECTF AREAS BETWEEN MIDNIGHT AND OPENING TIME AND CLOSING TIME AND MIDNIGHT
-        Dim rectSelect As New RectangleF(iAxisOffsetFromTopAndBottom + CDbl(iStartTime / iPixelScale), iAxisOffsetFromTopAndBottom, CDbl(iBarwidth / iPixelScale) - CDbl(iStartTime / iPixelScale), ibarHeight)
+        Dim rectSelect As New RectangleF(iAxisOffsetFromTopAndBottom + CDbl(iStartTime / iPixelScale), iAxisOffsetFromTopAndBottom, CDbl(iEndTime / iPixelScale) - CDbl(iStartTime / iPixelScale), ibarHeight)
         bGradientBrush = New LinearGradientBrush(rectSelect, nightShadeltColor, nightShadedrkColor, LinearGradientMode.Vertical)
         Me.DrawRoundRect(gInstance, Me.iRectangleArc, rectSelect.X, rectSelect.Y, rectSelect.X + rectSelect.Width, rectSelect.Y + rectSelect.Height, bGradientBrush, pAxiscolour)
 
@@ -918,9 +918,9 @@ Public Class MultiBarChart
         iStartTime = dSchoolCloseTime.TimeOfDay.TotalSeconds
 
         ' Always 86399, the last second of the day.
-        iBarwidth = DistanceFromMidnight(Now.ToShortDateString + " 23:59:59")
+        iEndTime = DistanceFromMidnight(Now.ToShortDateString + " 23:59:59")
 
-        rectSelect = New RectangleF(iAxisOffsetFromTopAndBottom + CDbl(iStartTime / iPixelScale), iAxisOffsetFromTopAndBottom, CDbl(iBarwidth / iPixelScale) - CDbl(iStartTime / iPixelScale), ibarHeight)
+        rectSelect = New RectangleF(iAxisOffsetFromTopAndBottom + CDbl(iStartTime / iPixelScale), iAxisOffsetFromTopAndBottom, CDbl(iEndTime / iPixelScale) - CDbl(iStartTime / iPixelScale), ibarHeight)
         bGradientBrush = New LinearGradientBrush(rectSelect, nightShadeltColor, nightShadedrkColor, LinearGradientMode.Vertical)
         Me.DrawRoundRect(gInstance, Me.iRectangleArc, rectSelect.X, rectSelect.Y, rectSelect.X + rectSelect.Width, rectSelect.Y + rectSelect.Height, bGradientBrush, pAxiscolour)
 
@@ -1359,7 +1359,7 @@ Public Class MultiBarChart
         Overloads Function CompareTo(ByVal obj As clsKeyData) As Integer Implements IComparable(Of clsKeyData).CompareTo
 
             If obj Is Nothing Then Return 1
-            Dim Text As String = CType(obj, clsKeyData).m_keyname
+            Dim Text As String = obj.m_keyname
 
             If Me.m_keyname = Text Then Return 0
             If Text Is Nothing Then Return Nothing

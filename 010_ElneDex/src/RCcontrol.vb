@@ -436,18 +436,18 @@ Public Class RCcontrol
             End Try
             Dim lastFreePort As Integer = pStartPort
 
-            Dim freePorts As New List(Of Integer) 'A list of all the used ports
+            Dim usedPorts As New List(Of Integer) 'A list of all the used ports
             Dim IsFreePort As Boolean = False
-            For Each tcpListener As Net.IPEndPoint In tcpListeners 'Add all used TCP ports to freePorts
-                freePorts.Add(tcpListener.Port)
+            For Each tcpListener As Net.IPEndPoint In tcpListeners 'Add all used TCP ports to usedPorts
+                usedPorts.Add(tcpListener.Port)
             Next
-            For Each udpListener As Net.IPEndPoint In udpListeners 'Add all used UDP ports to freePorts
-                freePorts.Add(udpListener.Port)
+            For Each udpListener As Net.IPEndPoint In udpListeners 'Add all used UDP ports to usedPorts
+                usedPorts.Add(udpListener.Port)
             Next
             'check if lastFreePort is free
             Do
                 IsFreePort = True
-                For Each port As Integer In freePorts 'Check if lastFreePort is a port that already is is use
+                For Each port As Integer In usedPorts 'Check if lastFreePort is a port that already is is use
                     If port = lastFreePort Then 'If lastFreePort is used then
                         IsFreePort = False 'Change IsFreePort to false
                         Exit For

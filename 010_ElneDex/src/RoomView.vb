@@ -195,23 +195,23 @@ Public Class RoomView
         Try
 
             If Not m_MouseDown Then Exit Sub
-            Dim OldPos, NewPos As Point
-            OldPos = New Point
+            Dim Delta, NewPos As Point
+            Delta = New Point
 
             m_EndPosition = Control.MousePosition
-            OldPos.X = m_EndPosition.X - m_StartPosition.X
-            OldPos.Y = m_EndPosition.Y - m_StartPosition.Y
+            Delta.X = m_EndPosition.X - m_StartPosition.X
+            Delta.Y = m_EndPosition.Y - m_StartPosition.Y
             ' Moving the start point up makes the next tick measure only new motion. Without this
             ' the delta would add up and items would speed away from the cursor.
             m_StartPosition = m_EndPosition
 
-            If OldPos.X <> 0 Or OldPos.Y <> 0 Then
+            If Delta.X <> 0 Or Delta.Y <> 0 Then
                 m_UserPositionsChanged = True
                 m_MadeRoomLayoutChanges = True
             End If
 
             For Each Sel As ListViewItem In lvRoomView.SelectedItems
-                NewPos = New Point(Sel.Position.X + OldPos.X, Sel.Position.Y + OldPos.Y)
+                NewPos = New Point(Sel.Position.X + Delta.X, Sel.Position.Y + Delta.Y)
 
                 ' Items are never placed above or left of the origin. Dragging past the top or
                 ' left edge pins them there.
@@ -531,24 +531,23 @@ Public Class RoomView
                 useOldScrollY = True
             End If
             If useOldScrollY Then
-                ' Bar 1 is vertical and bar 0 is horizontal, the same as SB_VERT and SB_HORZ.
-                SetScrollRange(lvRoomView.Handle, 1, -m_ScrollY, 0, True)
+                SetScrollRange(lvRoomView.Handle, SB_VERT, -m_ScrollY, 0, True)
             Else
-                SetScrollRange(lvRoomView.Handle, 1, 0, ScrollHeight, True)
+                SetScrollRange(lvRoomView.Handle, SB_VERT, 0, ScrollHeight, True)
             End If
             If useOldScrollX Then
-                SetScrollRange(lvRoomView.Handle, 0, -m_ScrollX, 0, True)
+                SetScrollRange(lvRoomView.Handle, SB_HORZ, -m_ScrollX, 0, True)
             Else
-                SetScrollRange(lvRoomView.Handle, 0, 0, ScrollWidth, True)
+                SetScrollRange(lvRoomView.Handle, SB_HORZ, 0, ScrollWidth, True)
             End If
             m_ScrollX = ScrollWidth
             m_ScrollY = ScrollHeight
             ' Bars are only ever shown here, never hidden.
             If ScrollWidth <> 0 Then
-                ShowScrollBar(lvRoomView.Handle, 0, True)
+                ShowScrollBar(lvRoomView.Handle, SB_HORZ, True)
             End If
             If ScrollHeight <> 0 Then
-                ShowScrollBar(lvRoomView.Handle, 1, True)
+                ShowScrollBar(lvRoomView.Handle, SB_VERT, True)
             End If
         Catch ex As EntryPointNotFoundException ' no user32 scroll-bar calls here (Mono): the bars are left as they are
         Catch ex As Exception
@@ -573,10 +572,7 @@ Public Class RoomView
         End Try
     End Sub
 
-    ''' <summary>
-    ''' p_UserID is an index into m_UsersList, not a TaltetraID.
-    ''' </summary>
-    Private Sub SetSuperTipInfo(ByVal p_UserID As Integer)
+    Private Sub SetSuperTipInfo(ByVal p_UserIndex As Integer)
         Try
             m_SuperTip.LicenseKey = "YOUR-DOTNETBAR-LICENSE-KEY"
             m_SuperTip.PositionBelowControl = False
@@ -585,19 +581,19 @@ Public Class RoomView
             m_SuperTip.DefaultFont = Me.Font
 
             Dim Gr As Graphics = Graphics.FromHwnd(Me.Handle)
-            Dim IPsize, Namesize, Usersize, DisplaySize As SizeF
+            Dim IPsize, Namesize, ComputerNameSize, UserNameSize As SizeF
             Dim Labelsize As Integer = 0
 
-            IPsize = Gr.MeasureString(m_UsersList(p_UserID).IPAddress, m_SuperTip.DefaultFont)
-            Namesize = Gr.MeasureString(m_UsersList(p_UserID).FullName, m_SuperTip.DefaultFont)
-            Usersize = Gr.MeasureString(m_UsersList(p_UserID).ComputerName, m_SuperTip.DefaultFont)
-            DisplaySize = Gr.MeasureString(m_UsersList(p_UserID).UserName, m_SuperTip.DefaultFont)
+            IPsize = Gr.MeasureString(m_UsersList(p_UserIndex).IPAddress, m_SuperTip.DefaultFont)
+            Namesize = Gr.MeasureString(m_UsersList(p_UserIndex).FullName, m_SuperTip.DefaultFont)
+            ComputerNameSize = Gr.MeasureString(m_UsersList(p_UserIndex).ComputerName, m_SuperTip.DefaultFont)
+            UserNameSize = Gr.MeasureString(m_UsersList(p_UserIndex).UserName, m_SuperTip.DefaultFont)
 
             'Now I need to check which text is the longest so I can determin what size the Tooltip can be..
             Labelsize = IPsize.Width
             Labelsize = Math.Max(Labelsize, Namesize.Width)
-            Labelsize = Math.Max(Labelsize, Usersize.Width)
-            Labelsize = Math.Max(Labelsize, DisplaySize.Width)
+            Labelsize = Math.Max(Labelsize, ComputerNameSize.Width)
+            Labelsize = Math.Max(Labelsize, UserNameSize.Width)
 
             m_SuperTip.CheckTooltipPosition = False
             ' The minimum width is four times the widest measured field. For example, a longest
@@ -606,11 +602,11 @@ Public Class RoomView
 
             Dim stt As New DevComponents.DotNetBar.SuperTooltipInfo
 
-            stt.HeaderText = m_UsersList(p_UserID).ComputerName
-            stt.BodyText = "<b>" + TEXT_Username + ":</b> " + m_UsersList(p_UserID).UserName + "<br />" + _
-                       "<b>" + TEXT_FullName + ":</b> " + m_UsersList(p_UserID).FullName + "<br />" + _
-                       "<b>" + TEXT_IPAddress + ":</b> " + m_UsersList(p_UserID).IPAddress + "<br />" + _
-                       "<b>" + TEXT_Displays + ":</b> " + CStr(m_UsersList(p_UserID).Displays) + "<br />"
+            stt.HeaderText = m_UsersList(p_UserIndex).ComputerName
+            stt.BodyText = "<b>" + TEXT_Username + ":</b> " + m_UsersList(p_UserIndex).UserName + "<br />" + _
+                       "<b>" + TEXT_FullName + ":</b> " + m_UsersList(p_UserIndex).FullName + "<br />" + _
+                       "<b>" + TEXT_IPAddress + ":</b> " + m_UsersList(p_UserIndex).IPAddress + "<br />" + _
+                       "<b>" + TEXT_Displays + ":</b> " + CStr(m_UsersList(p_UserIndex).Displays) + "<br />"
             stt.FooterText = ""
 
             stt.BodyImage = My.Resources.view_client

@@ -193,7 +193,7 @@ Public Class RunFileOrWebsiteContent
             tmp.m_FavouriteExData = "LaunchAsMetroApp"
             tmp.m_FavouriteType = FavouritesData.Favourite_Type.Personal_SpecifiedFilename_Launcher
             tmp.m_FavouriteData = cbometrolist.SelectedItem.ToString
-            tmp.m_BrowserSelection = 5
+            tmp.m_BrowserSelection = FavouritesData.Browser_Type.Filename_Cmdline
             name.Text = treeNodeText_Win8App & " - " & tmp.m_FavouriteData
             'Check if user selected a metro app, and if so, auto set to LOGGED ON USER
             userParams = {"", ""}
@@ -201,7 +201,7 @@ Public Class RunFileOrWebsiteContent
             tmp.m_FavouriteExData = txtExtra.Text
             tmp.m_FavouriteType = FavouritesData.Favourite_Type.Personal_SpecifiedFilename_Launcher
             tmp.m_FavouriteData = cbofilename.Text
-            tmp.m_BrowserSelection = 5
+            tmp.m_BrowserSelection = FavouritesData.Browser_Type.Filename_Cmdline
             name.Text = tmp.m_FavouriteData
             userParams = {txtUsername.Text, txtPassword.Text}
         End If
@@ -290,7 +290,7 @@ Public Class RunFileOrWebsiteContent
             End If
 
             tmp.m_FavouriteData = cbometrolist.SelectedItem.ToString
-            tmp.m_BrowserSelection = 5
+            tmp.m_BrowserSelection = FavouritesData.Browser_Type.Filename_Cmdline
         Else
             tmp.m_FavouriteExData = txtExtra.Text
             If IsServer Then
@@ -300,7 +300,7 @@ Public Class RunFileOrWebsiteContent
             End If
 
             tmp.m_FavouriteData = cbofilename.Text
-            tmp.m_BrowserSelection = 5
+            tmp.m_BrowserSelection = FavouritesData.Browser_Type.Filename_Cmdline
         End If
 
         Dim inputFriendlyName As New FRMInputBox
@@ -633,18 +633,16 @@ Public Class RunFileOrWebsiteContent
     End Sub
 
     Public Sub RepopulateFavouritesList(ByRef favourites As List(Of FavouritesData.Favourite_Data))
-        ' WebList collects the Global favourites and AppList the Personal ones. Each feeds the
-        ' root of that name below.
-        Dim AppList As New List(Of FavouritesData.Favourite_Data)
-        Dim WebList As New List(Of FavouritesData.Favourite_Data)
+        Dim PersonalList As New List(Of FavouritesData.Favourite_Data)
+        Dim GlobalList As New List(Of FavouritesData.Favourite_Data)
 
         For Each itm As FavouritesData.Favourite_Data In favourites
 
             Select Case itm.m_FavouriteType
                 Case FavouritesData.Favourite_Type.Global_SpecifiedFilename_Launcher, FavouritesData.Favourite_Type.Global_Website_Launcher
-                    WebList.Add(itm)
+                    GlobalList.Add(itm)
                 Case FavouritesData.Favourite_Type.Personal_SpecifiedFilename_Launcher, FavouritesData.Favourite_Type.Personal_Website_Launcher
-                    AppList.Add(itm)
+                    PersonalList.Add(itm)
             End Select
 
         Next
@@ -680,7 +678,7 @@ Public Class RunFileOrWebsiteContent
             globalNode.Name = "Global"
             globalNode.Expanded = True
             tvFavouritesView.Nodes.Add(globalNode)
-            PopulateFavouriteSubNodes("Global", WebList, globalAppIsExpanded, globalWebIsExpanded)
+            PopulateFavouriteSubNodes("Global", GlobalList, globalAppIsExpanded, globalWebIsExpanded)
         End If
 
         If FavouriteAccessRights = FavouritesData.Favourite_Access_Level.Global_And_Personal Then
@@ -688,7 +686,7 @@ Public Class RunFileOrWebsiteContent
             personal.Name = "Personal"
             personal.Expanded = True
             tvFavouritesView.Nodes.Add(personal)
-            PopulateFavouriteSubNodes("Personal", AppList, personalAppIsExpanded, personalWebIsExpanded)
+            PopulateFavouriteSubNodes("Personal", PersonalList, personalAppIsExpanded, personalWebIsExpanded)
 
             butAddFileToFavourites.Visible = True
             butAddWebsiteToFav.Visible = True
