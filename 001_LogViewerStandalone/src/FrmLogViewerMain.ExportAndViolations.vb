@@ -9,31 +9,31 @@ Partial Public Class FrmLogViewerMain
     Private Sub PrintDocument_violations_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument_violations.PrintPage
         LogFunctionCall("PrintDocument_violations_PrintPage")
         Dim i_YPosition As Integer
-        Dim i_XPosition As Integer
+        Dim i_DocumentYPosition As Integer
         Dim strLineArray() As String
         Dim strDate As String
         i_YPosition = 40
-        i_XPosition = 40
+        i_DocumentYPosition = 40
 
 
         ' PrintText's return value is added to the Y position, so each call draws below the
         ' previous one, starting 40 from the top.
-        i_YPosition = i_YPosition + Me.PrintText("*******************************************", 10, i_XPosition, 16, i_YPosition, e.Graphics)
-        i_YPosition = i_YPosition + Me.PrintText("Taltetra Violation Log Report", 14, i_XPosition, 24, i_YPosition, e.Graphics)
-        i_YPosition = i_YPosition + Me.PrintText("*******************************************", 10, i_XPosition, 40, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("*******************************************", 10, i_DocumentYPosition, 16, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("Taltetra Violation Log Report", 14, i_DocumentYPosition, 24, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("*******************************************", 10, i_DocumentYPosition, 40, i_YPosition, e.Graphics)
 
         ' FullPath joins node texts from the root down with the tree's path separator, and this
         ' split only works if that separator is ";". Part 0 is the date node's text, so a node
         ' must be selected before printing.
         strLineArray = Me.tvDates.SelectedNode.FullPath.Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
         strDate = strLineArray(0)
-        i_YPosition = i_YPosition + Me.PrintText("Printed :        " & DateTime.Now.ToString(), 10, i_XPosition, 20, i_YPosition, e.Graphics)
-        i_YPosition = i_YPosition + Me.PrintText("Date of log :    " & strDate, 10, i_XPosition, 20, i_YPosition, e.Graphics)
-        i_YPosition = i_YPosition + Me.PrintText("*******************************************", 10, i_XPosition, 40, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("Printed :        " & DateTime.Now.ToString(), 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("Date of log :    " & strDate, 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("*******************************************", 10, i_DocumentYPosition, 40, i_YPosition, e.Graphics)
 
-        i_YPosition = i_YPosition + Me.PrintText(Me.tvViolations.Nodes.Count.ToString() & " violations logged", 10, i_XPosition, 20, i_YPosition, e.Graphics)
-        i_YPosition = i_YPosition + Me.PrintText(Me.tvPrintouts.Nodes.Count.ToString() & " print outs logged", 10, i_XPosition, 20, i_YPosition, e.Graphics)
-        i_YPosition = i_YPosition + Me.PrintText("", 10, i_XPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText(Me.tvViolations.Nodes.Count.ToString() & " violations logged", 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText(Me.tvPrintouts.Nodes.Count.ToString() & " print outs logged", 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("", 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
 
         ' The header joins column titles with "/", leaving a trailing slash; columns "Time" and
         ' "Type" print as "    Time/Type/".
@@ -45,7 +45,7 @@ Partial Public Class FrmLogViewerMain
         For Each oCol In Me.tvViolations.Columns
             strLine = strLine & oCol.Text & "/"
         Next
-        i_YPosition = i_YPosition + Me.PrintText(strLine, 10, i_XPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText(strLine, 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
         For Each oNode In Me.tvViolations.Nodes
             strLine = ""
             For Each oCell In oNode.Cells
@@ -53,14 +53,14 @@ Partial Public Class FrmLogViewerMain
                 ' cells "a" and "b" print as "        a    b".
                 strLine = strLine & "    " & oCell.Text
             Next
-            i_YPosition = i_YPosition + Me.PrintText("    " & strLine, 10, i_XPosition, 20, i_YPosition, e.Graphics)
+            i_YPosition = i_YPosition + Me.PrintText("    " & strLine, 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
             ' Printing of this page stops as soon as NeedNewPage returns True, which checks the Y
             ' position after each row.
             If Me.NeedNewPage(i_YPosition, e) = True Then Return
 
         Next
 
-        i_YPosition = i_YPosition + Me.PrintText("", 10, i_XPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText("", 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
 
         strLine = "    "
 
@@ -72,13 +72,13 @@ Partial Public Class FrmLogViewerMain
         For Each oColDel In Me.tvPrintouts.Columns
             strLine = strLine & oColDel.Text & "/"
         Next
-        i_YPosition = i_YPosition + Me.PrintText(strLine, 10, i_XPosition, 20, i_YPosition, e.Graphics)
+        i_YPosition = i_YPosition + Me.PrintText(strLine, 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
         For Each oNodeDel In Me.tvPrintouts.Nodes
             strLine = ""
             For Each oCellDel In oNodeDel.Cells
                 strLine = strLine & "    " & oCellDel.Text
             Next
-            i_YPosition = i_YPosition + Me.PrintText("    " & strLine, 10, i_XPosition, 20, i_YPosition, e.Graphics)
+            i_YPosition = i_YPosition + Me.PrintText("    " & strLine, 10, i_DocumentYPosition, 20, i_YPosition, e.Graphics)
             If Me.NeedNewPage(i_YPosition, e) = True Then Return
 
         Next

@@ -190,11 +190,11 @@ Partial Public Class FrmLogViewerMain
     Private Sub PrintDocument_entries_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument_entries.PrintPage
         LogFunctionCall("PrintDocument_entries_PrintPage")
         Dim iCurrentYPos As Integer = 40
-        Dim iLeftOffset As Integer = 40
+        Dim iDocumentYPos As Integer = 40
 
-        iCurrentYPos += PrintText("*******************************************", 10, iLeftOffset, 16, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("Taltetra Active Log Report", 14, iLeftOffset, 24, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("*******************************************", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("*******************************************", 10, iDocumentYPos, 16, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("Taltetra Active Log Report", 14, iDocumentYPos, 24, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("*******************************************", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
 
         'Break node path into bits
         Dim strTemp As String = tvDates.SelectedNode.FullPath
@@ -208,24 +208,24 @@ Partial Public Class FrmLogViewerMain
         Dim strUsername As String = strArr(1)
         Dim strComputer As String = strArr(2)
 
-        iCurrentYPos += PrintText("Printed :        " & Date.Now.ToString, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("Date of log :    " & strDate, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("Username :       " & strUsername, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("Computer :       " & strComputer, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("Date of log :    " & strDateOfPrintedLog, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        iCurrentYPos += PrintText("*******************************************", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("Printed :        " & Date.Now.ToString, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("Date of log :    " & strDate, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("Username :       " & strUsername, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("Computer :       " & strComputer, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("Date of log :    " & strDateOfPrintedLog, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        iCurrentYPos += PrintText("*******************************************", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
 
         'Print how many entries logged in summary
-        If _bPrintWindowCaps Then iCurrentYPos += PrintText(tvWindows.Nodes.Count.ToString & " windows logged", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        If _bPrintDeletedFiles Then iCurrentYPos += PrintText(tvDeletedFiles.Nodes.Count.ToString & " deleted files logged", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        If _bPrintPrintedDocs Then iCurrentYPos += PrintText(tvPrintouts.Nodes.Count.ToString & " printed docs logged", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
-        If _bPrintApps Then iCurrentYPos += PrintText(tvApplications.Nodes.Count.ToString & " applications logged", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
-        If _bPrintViolations Then iCurrentYPos += PrintText(tvViolations.Nodes.Count.ToString & " violations logged", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+        If _bPrintWindowCaps Then iCurrentYPos += PrintText(tvWindows.Nodes.Count.ToString & " windows logged", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        If _bPrintDeletedFiles Then iCurrentYPos += PrintText(tvDeletedFiles.Nodes.Count.ToString & " deleted files logged", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        If _bPrintPrintedDocs Then iCurrentYPos += PrintText(tvPrintouts.Nodes.Count.ToString & " printed docs logged", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
+        If _bPrintApps Then iCurrentYPos += PrintText(tvApplications.Nodes.Count.ToString & " applications logged", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
+        If _bPrintViolations Then iCurrentYPos += PrintText(tvViolations.Nodes.Count.ToString & " violations logged", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
 
         'Print tabs entries
         If _bPrintWindowCaps Then
-            iCurrentYPos += PrintText("    Windows Captions Log", 14, iLeftOffset, 40, iCurrentYPos, e.Graphics)
-            iCurrentYPos += PrintText("    [Time / Window Caption / Handle / Open|Closed / Time Open]", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    Windows Captions Log", 14, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    [Time / Window Caption / Handle / Open|Closed / Time Open]", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
             ' Each printed row is the cell texts joined with four-space gaps, plus an extra
             ' four-space indent.
             For Each windowCaption As DevComponents.AdvTree.Node In tvWindows.Nodes
@@ -233,87 +233,87 @@ Partial Public Class FrmLogViewerMain
                 For Each windowCaptionCell As DevComponents.AdvTree.Cell In windowCaption.Cells
                     strEntry &= "    " & windowCaptionCell.Text
                 Next
-                iCurrentYPos += PrintText("    " & strEntry, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+                iCurrentYPos += PrintText("    " & strEntry, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
                 If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             Next
         End If
         If _bPrintURLs Then
-            iCurrentYPos += PrintText(" ", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText(" ", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    Website Log", 14, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    Website Log", 14, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    [Time Viewed / Address]", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    [Time Viewed / Address]", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             For Each websiteCaption As DevComponents.AdvTree.Node In tvWebsites.Nodes
                 Dim strEntry As String = ""
                 For Each websiteCaptionCell As DevComponents.AdvTree.Cell In websiteCaption.Cells
                     strEntry &= "    " & websiteCaptionCell.Text
                 Next
-                iCurrentYPos += PrintText("    " & strEntry, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+                iCurrentYPos += PrintText("    " & strEntry, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
                 If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             Next
         End If
         If _bPrintApps Then
-            iCurrentYPos += PrintText(" ", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText(" ", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    Application Log", 14, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    Application Log", 14, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    [Time Used / Program Name / Process Id / Open|Closed / Time Open]", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    [Time Used / Program Name / Process Id / Open|Closed / Time Open]", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             For Each applicationCaption As DevComponents.AdvTree.Node In tvApplications.Nodes
                 Dim strEntry As String = ""
                 For Each applicationCaptionCell As DevComponents.AdvTree.Cell In applicationCaption.Cells
                     strEntry &= "    " & applicationCaptionCell.Text
                 Next
-                iCurrentYPos += PrintText("    " & strEntry, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+                iCurrentYPos += PrintText("    " & strEntry, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
                 If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             Next
         End If
         If _bPrintPrintedDocs Then
-            iCurrentYPos += PrintText(" ", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText(" ", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    Printed Documents Log", 14, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    Printed Documents Log", 14, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    [Time Printed / Printer Name / Document Name / Pages / Copies]", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    [Time Printed / Printer Name / Document Name / Pages / Copies]", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             For Each printCaption As DevComponents.AdvTree.Node In tvPrintouts.Nodes
                 Dim strEntry As String = ""
                 For Each printCaptionCell As DevComponents.AdvTree.Cell In printCaption.Cells
                     strEntry &= "    " & printCaptionCell.Text
                 Next
-                iCurrentYPos += PrintText("    " & strEntry, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+                iCurrentYPos += PrintText("    " & strEntry, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
                 If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             Next
         End If
         If _bPrintDeletedFiles Then
-            iCurrentYPos += PrintText(" ", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText(" ", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    Deleted Files Log", 14, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    Deleted Files Log", 14, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    [Time Deleted / File Name]", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    [Time Deleted / File Name]", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             For Each filesDeletedCaption As DevComponents.AdvTree.Node In tvDeletedFiles.Nodes
                 Dim strEntry As String = ""
                 For Each filesDeletedCaptionCell As DevComponents.AdvTree.Cell In filesDeletedCaption.Cells
                     strEntry &= "    " & filesDeletedCaptionCell.Text
                 Next
-                iCurrentYPos += PrintText("    " & strEntry, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+                iCurrentYPos += PrintText("    " & strEntry, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
                 If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             Next
         End If
         If _bPrintViolations Then
-            iCurrentYPos += PrintText(" ", 10, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText(" ", 10, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    Violations Log", 14, iLeftOffset, 40, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    Violations Log", 14, iDocumentYPos, 40, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
-            iCurrentYPos += PrintText("    [Time / Type / Reason / Image]", 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+            iCurrentYPos += PrintText("    [Time / Type / Reason / Image]", 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
             If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             For Each violationsCaption As DevComponents.AdvTree.Node In tvViolations.Nodes
                 Dim strEntry As String = ""
                 For Each violationsCaptionCell As DevComponents.AdvTree.Cell In violationsCaption.Cells
                     strEntry &= "    " & violationsCaptionCell.Text
                 Next
-                iCurrentYPos += PrintText("    " & strEntry, 10, iLeftOffset, 20, iCurrentYPos, e.Graphics)
+                iCurrentYPos += PrintText("    " & strEntry, 10, iDocumentYPos, 20, iCurrentYPos, e.Graphics)
                 If NeedNewPage(iCurrentYPos, e) Then Exit Sub
             Next
         End If

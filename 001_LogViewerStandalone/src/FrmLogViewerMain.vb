@@ -245,45 +245,45 @@ Partial Public Class FrmLogViewerMain
             Case EnumOperation.ShowUserSummaryAndLogs
                 Dim _Node As DevComponents.AdvTree.Node = p_ThreadParams(1)
                 Dim _Date As String = _Node.Parent.Parent.Parent.Text
-                Dim _PCName As String = _Node.Parent.Parent.Text
-                Dim _Username As String = _Node.Parent.Text
+                Dim _Username As String = _Node.Parent.Parent.Text
+                Dim _PCName As String = _Node.Parent.Text
                 Dim _LogonTime As String = _Node.Name 'Logon time is stored in the Name of the Logon time node
-                ' Entries are loaded for the whole PC and date. The user and logon time are
+                ' Entries are loaded for the whole user and date. The PC and logon time are
                 ' applied later, when ShowUserSummaryAndLogsUI displays them.
-                LogViewerClient.PopulateLogWithAllEntries(_PCName, _Date)
+                LogViewerClient.PopulateLogWithAllEntries(_Username, _Date)
                 ShowUserSummaryAndLogsUI(_Node)
 
             Case EnumOperation.Search
                 'search thread
                 Dim searchForm As frmLogViewerSearchForm = p_ThreadParams(1)
                 Dim pQuery As String = p_ThreadParams(2)
-                Dim pSearchInThisDate As Enums.SearchOption = p_ThreadParams(3)
-                Dim pSearchInThisComputer As String = p_ThreadParams(4)
-                Dim pSearchInThisUser As String = p_ThreadParams(5)
-                Dim pSearchInThisTimeRangeBeginning As String = p_ThreadParams(6)
-                Dim pSearchInThisTimeRangeRange As String = p_ThreadParams(7)
+                Dim pWhere As Enums.SearchOption = p_ThreadParams(3)
+                Dim pDateFrom As String = p_ThreadParams(4)
+                Dim pDateTo As String = p_ThreadParams(5)
+                Dim pTimeFrom As String = p_ThreadParams(6)
+                Dim pTimeTo As String = p_ThreadParams(7)
                 Dim pSearchType As Enums.SearchType = p_ThreadParams(8)
 
                 Dim searchResults As List(Of Entry_SearchResult)
-                searchResults = LogViewerClient.Search(pQuery, pSearchInThisDate, pSearchInThisComputer, pSearchInThisUser, pSearchInThisTimeRangeBeginning, pSearchInThisTimeRangeRange, pSearchType)
+                searchResults = LogViewerClient.Search(pQuery, pWhere, pDateFrom, pDateTo, pTimeFrom, pTimeTo, pSearchType)
                 searchForm.AppendSearchResultsToUI(searchResults)
 
             Case EnumOperation.Report
                 Dim reportForm As FrmLogViewerReportForm = p_ThreadParams(1)
-                Dim pMaxResults As Integer = p_ThreadParams(2)
-                Dim pSearchInThisDate As Enums.SearchOption = p_ThreadParams(3)
-                Dim pSearchInThisComputer As String = p_ThreadParams(4)
-                Dim pSearchInThisUser As String = p_ThreadParams(5)
-                Dim pSearchInThisTimeRange As String = p_ThreadParams(6)
-                Dim pSearchInThisTimeRangeRange As String = p_ThreadParams(7)
-                Dim pSortColumn As String = p_ThreadParams(8)
-                Dim pBooleanSize As String = p_ThreadParams(9)
-                Dim pSortDescending As Boolean = p_ThreadParams(10)
-                Dim pConvertStartTimeToData As Boolean = p_ThreadParams(11)
+                Dim pClientID As Integer = p_ThreadParams(2)
+                Dim pWhat As Enums.SearchOption = p_ThreadParams(3)
+                Dim pStartDate As String = p_ThreadParams(4)
+                Dim pEndDate As String = p_ThreadParams(5)
+                Dim pStartTime As String = p_ThreadParams(6)
+                Dim pEndTime As String = p_ThreadParams(7)
+                Dim pTerm1 As String = p_ThreadParams(8)
+                Dim pTerm2 As String = p_ThreadParams(9)
+                Dim pExact1 As Boolean = p_ThreadParams(10)
+                Dim pExact2 As Boolean = p_ThreadParams(11)
 
                 'Fetch the report
                 Dim reportResults As List(Of ReportResult)
-                reportResults = LogViewerClient.Report(pMaxResults, pSearchInThisDate, pSearchInThisComputer, pSearchInThisUser, pSearchInThisTimeRange, pSearchInThisTimeRangeRange, pSortColumn, pBooleanSize, pSortDescending, pConvertStartTimeToData)
+                reportResults = LogViewerClient.Report(pClientID, pWhat, pStartDate, pEndDate, pStartTime, pEndTime, pTerm1, pTerm2, pExact1, pExact2)
 
                 'Send results back UI thread
                 reportForm.AppendReportResultsToUI(reportResults)
@@ -342,7 +342,7 @@ Partial Public Class FrmLogViewerMain
         If modMain.InvokeLabel.InvokeRequired Then
             modMain.InvokeLabel.BeginInvoke(New ShowDateSummaryOfViolationsAndPrintoutsUIDelegate(AddressOf ShowDateSummaryOfViolationsAndPrintoutsUI), New Object() {p_Date, violations, printouts})
         Else
-            Dim hiddenNodeViolations As Integer = 0
+            Dim visibleViolationCount As Integer = 0
             Dim properties() As String = Nothing
             Dim item As Entry_Violation
             Dim tmpNode As DevComponents.AdvTree.Node
@@ -395,7 +395,7 @@ Partial Public Class FrmLogViewerMain
                 tmpNode.Visible = True
                 ' Every node is made visible, so the count equals violations.Count, false
                 ' positives included. For example, 3 violations with 1 false positive show "(3)".
-                If tmpNode.Visible Then hiddenNodeViolations += 1
+                If tmpNode.Visible Then visibleViolationCount += 1
                 tvViolations.Nodes.Add(tmpNode)
                 tmpNode = Nothing
             Next
@@ -406,7 +406,7 @@ Partial Public Class FrmLogViewerMain
             tvViolations.EndUpdate()
 
             'Update the tab header with the # of violations
-            tabViolations.Text = modMain.myLanguageResources.GetPhrase("Todays Violations", Nothing) + " (" + hiddenNodeViolations.ToString + ")"
+            tabViolations.Text = modMain.myLanguageResources.GetPhrase("Todays Violations", Nothing) + " (" + visibleViolationCount.ToString + ")"
 
             '---------------------------------------------------------
             ' Printouts
@@ -417,7 +417,7 @@ Partial Public Class FrmLogViewerMain
             tvPrintouts.BeginUpdate()
             tvPrintouts.Nodes.Clear()
             tvPrintouts.Columns(1).Visible = True
-            Dim hiddenNodeInPrintouts As Integer = 0
+            Dim visiblePrintoutCount As Integer = 0
             For Each printouts_item In printouts
                 ' Pages and Copies are stored as strings in the array, since each one becomes a
                 ' cell.
@@ -434,7 +434,7 @@ Partial Public Class FrmLogViewerMain
                 tmpNode.Visible = True
                 ' As with violations, every printout is visible, so the tab count equals
                 ' printouts.Count.
-                If tmpNode.Visible Then hiddenNodeInPrintouts += 1
+                If tmpNode.Visible Then visiblePrintoutCount += 1
                 tvPrintouts.Nodes.Add(tmpNode)
                 tmpNode = Nothing
             Next
@@ -444,7 +444,7 @@ Partial Public Class FrmLogViewerMain
             'Set the selected index if necessary
             If tvPrintouts.Nodes.Count > 0 Then tvPrintouts.SelectedIndex = 0
 
-            tabPrintouts.Text = modMain.myLanguageResources.GetPhrase("Todays Printed Documents", Nothing) + " (" + hiddenNodeInPrintouts.ToString + ")"
+            tabPrintouts.Text = modMain.myLanguageResources.GetPhrase("Todays Printed Documents", Nothing) + " (" + visiblePrintoutCount.ToString + ")"
 
             'Hide waitform
             HideWaitForm()
@@ -486,11 +486,11 @@ Partial Public Class FrmLogViewerMain
             ' exception lands in the Catch.
             Try
                 _Date = p_Node.Parent.Parent.Parent.Text
-                _PCName = p_Node.Parent.Parent.Text
-                _Username = p_Node.Parent.Text
+                _Username = p_Node.Parent.Parent.Text
+                _PCName = p_Node.Parent.Text
                 _LogonTime = p_Node.Name 'Logon time is stored in the Name of the Logon time node
 
-                DisplayEntries(_Date, _PCName, _Username, _LogonTime)
+                DisplayEntries(_Date, _Username, _PCName, _LogonTime)
                 ' The logon-time node is selected again after the entries are displayed, so the
                 ' tree matches the entries shown.
                 tvDates.SelectedNode = p_Node

@@ -102,15 +102,14 @@ Public Class frmLogViewerSearchForm
 
         Dim wheretolook As LogViewerDll.Enums.SearchOption = 0
 
-        ' Maps list position to SearchOption flag values. Deleted Files is 16 and Printed
-        ' Documents is 8, so this must stay in step with the item order in the designer.
-        If Me.ComboBox_searchIn.SelectedIndex = 0 Then wheretolook = 1
-        If Me.ComboBox_searchIn.SelectedIndex = 1 Then wheretolook = 2
-        If Me.ComboBox_searchIn.SelectedIndex = 2 Then wheretolook = 4
-        If Me.ComboBox_searchIn.SelectedIndex = 3 Then wheretolook = 16
-        If Me.ComboBox_searchIn.SelectedIndex = 4 Then wheretolook = 8
-        If Me.ComboBox_searchIn.SelectedIndex = 5 Then wheretolook = 32
-        If Me.ComboBox_searchIn.SelectedIndex = 6 Then wheretolook = 64
+        ' Maps list position to SearchOption, in step with the item order in the designer.
+        If Me.ComboBox_searchIn.SelectedIndex = 0 Then wheretolook = LogViewerDll.Enums.SearchOption.WindowHistory
+        If Me.ComboBox_searchIn.SelectedIndex = 1 Then wheretolook = LogViewerDll.Enums.SearchOption.ApplicationsUsed
+        If Me.ComboBox_searchIn.SelectedIndex = 2 Then wheretolook = LogViewerDll.Enums.SearchOption.WebsitesBrowsed
+        If Me.ComboBox_searchIn.SelectedIndex = 3 Then wheretolook = LogViewerDll.Enums.SearchOption.DeletedFiles
+        If Me.ComboBox_searchIn.SelectedIndex = 4 Then wheretolook = LogViewerDll.Enums.SearchOption.PrintoutsMade
+        If Me.ComboBox_searchIn.SelectedIndex = 5 Then wheretolook = LogViewerDll.Enums.SearchOption.Users
+        If Me.ComboBox_searchIn.SelectedIndex = 6 Then wheretolook = LogViewerDll.Enums.SearchOption.Computers
 
         _CurrentSearchType = wheretolook
 
@@ -318,8 +317,8 @@ Public Class frmLogViewerSearchForm
         Dim strUser As String = ""
         Dim strPC As String = ""
         Dim strTime As String = ""
-        Dim strWhat As String = ""
-        Dim strWhere As String = ""
+        Dim strEntryTime As String = ""
+        Dim strCaption As String = ""
 
 
         Dim node As DevComponents.AdvTree.Node
@@ -329,13 +328,13 @@ Public Class frmLogViewerSearchForm
         strUser = node.Cells(1).Text
         strPC = node.Cells(2).Text
         strTime = node.Cells(3).Text
-        strWhat = node.Cells(4).Text
-        strWhere = node.Cells(5).Text
+        strEntryTime = node.Cells(4).Text
+        strCaption = node.Cells(5).Text
 
 
         ' Uses the type saved at search time, not the current combo selection, so changing "in"
         ' after a search does not change how a result opens.
-        FrmLogViewerMain.ShowResultItem(_CurrentSearchType, strDate, strUser, strPC, strTime, strWhat, strWhere)
+        FrmLogViewerMain.ShowResultItem(_CurrentSearchType, strDate, strUser, strPC, strTime, strEntryTime, strCaption)
     End Sub
 
 

@@ -3,8 +3,8 @@ namespace LogViewerDll
     public class Enums
     {
         /// <summary>
-        /// Where a search or report looks. The search form sends the raw values 1, 2, 4, 16, 8, 32
-        /// and 64; the report form sends the s* members.
+        /// Where a search or report looks. The search form sends the first seven members; the
+        /// report form sends the s* members.
         /// </summary>
         public enum SearchOption
         {
