@@ -202,14 +202,13 @@ Public Class PackageDiscovery
         Dim oUserAccount As System.Security.Principal.NTAccount = New System.Security.Principal.NTAccount(Environment.UserDomainName, Environment.UserName)
         Dim oUserSID As System.Security.Principal.SecurityIdentifier = AccountSid.SidOf(oUserAccount)
 
-        ' sessionID holds the SID string, which is the key name of the user's hive under
-        ' HKEY_USERS.
-        Dim sessionID As String = oUserSID.ToString
+        ' The SID string is the key name of the user's hive under HKEY_USERS.
+        Dim userSid As String = oUserSID.ToString
 
         Impersonation.StopImperosonation(context)
 
-        LogToFile(sessionID & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\", "C:\MetroAppDebugOut.txt")
-        Using regPack = Registry.Users.CreateSubKey(sessionID & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\", RegistryKeyPermissionCheck.ReadSubTree)
+        LogToFile(userSid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\", "C:\MetroAppDebugOut.txt")
+        Using regPack = Registry.Users.CreateSubKey(userSid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\", RegistryKeyPermissionCheck.ReadSubTree)
             If Not regPack Is Nothing Then
                 Dim packageIDs As String() = regPack.GetSubKeyNames
                 For Each currentID In packageIDs
@@ -233,14 +232,14 @@ Public Class PackageDiscovery
             End If
         End Using
 
-        Using regPackClasses = Registry.Users.CreateSubKey(sessionID & "\SOFTWARE\Classes\", RegistryKeyPermissionCheck.ReadSubTree)
+        Using regPackClasses = Registry.Users.CreateSubKey(userSid & "\SOFTWARE\Classes\", RegistryKeyPermissionCheck.ReadSubTree)
             If Not regPackClasses Is Nothing Then
 
                 Dim classIDs As String() = regPackClasses.GetSubKeyNames
                 For Each currentClsID In classIDs
                     ' Any case of "AppX": Mono's registry hands key names back in lower case.
                     If currentClsID.IndexOf("AppX", StringComparison.OrdinalIgnoreCase) >= 0 Then
-                        Using reggPackIDs = Registry.Users.CreateSubKey(sessionID & "\SOFTWARE\Classes\" & currentClsID, RegistryKeyPermissionCheck.ReadSubTree)
+                        Using reggPackIDs = Registry.Users.CreateSubKey(userSid & "\SOFTWARE\Classes\" & currentClsID, RegistryKeyPermissionCheck.ReadSubTree)
                             Dim packageIDs As String() = reggPackIDs.GetSubKeyNames
                             For Each currentID In packageIDs
                                 Dim key As RegistryKey = reggPackIDs.OpenSubKey(currentID)

@@ -14,10 +14,10 @@ Public Class clsAUP
     Public Sub RemoveAUP(ByVal result As Boolean)
         Dim toSend As String
         If result Then
-            toSend = "UTILAUPSIGNATURE" & Chr(2) & "TRUE"
+            toSend = "UTILAUPSIGNATURE" & vbSTX & "TRUE"
             myNamedPipe.SendMessageToPipeServer("IMPERONPC" & clsUtils.GetSessionIDOfApplication, toSend, False)
         Else
-            toSend = "UTILAUPSIGNATURE" & Chr(2) & "FALSE"
+            toSend = "UTILAUPSIGNATURE" & vbSTX & "FALSE"
             myNamedPipe.SendMessageToPipeServer("IMPERONPC" & clsUtils.GetSessionIDOfApplication, toSend, False)
         End If
 

@@ -428,11 +428,10 @@ Public Class clsNamedPipes
             Dim lOpenMode As Integer
             Dim lPipeMode As Integer
             Dim bConnected As Boolean
-            ' FILE_FLAG_WRITE_THROUGH Or PIPE_ACCESS_DUPLEX (&H80000000 Or 3).
-            lOpenMode = &H80000003
-            ' PIPE_TYPE_MESSAGE Or PIPE_READMODE_MESSAGE Or PIPE_WAIT (4 Or 2 Or 0), which the
-            ' byte-mode CreateNamedPipe above does not take: a short read ends a message.
-            lPipeMode = 6
+            lOpenMode = FILE_FLAG_WRITE_THROUGH Or PIPE_ACCESS_DUPLEX
+            ' Message mode, which the byte-mode CreateNamedPipe above does not take: a short read
+            ' ends a message.
+            lPipeMode = PIPE_TYPE_MESSAGE Or PIPE_READMODE_MESSAGE Or PIPE_WAIT
 L_Again:
             ' Allows up to 255 instances, 64 KB buffers in each direction, and a 500 ms default
             ' wait for clients that call WaitNamedPipe.
@@ -947,7 +946,7 @@ L_exit:
 
                 Dim lBufferCalValue As Double = buffer.Length / BUFFER_SIZE
                 Dim lGoAgain As Integer = 0
-                Dim lTransferMode As Integer = 2
+                Dim lTransferMode As Integer = PIPE_READMODE_MESSAGE
                 Dim bMoreItemsToRead As Boolean = False
                 Dim lMessageRead As New List(Of Byte)
 
@@ -955,7 +954,7 @@ L_exit:
                 Dim lastError As Integer = -1
                 Dim bufferRead As Integer = 0
                 Dim tempReadBuffer() As Byte = New Byte(BUFFER_SIZE - 1) {}
-                ' 2 is PIPE_READMODE_MESSAGE, which the byte-mode stand-in does not need.
+                ' Message read mode, which the byte-mode stand-in does not need.
                 lReturn = SetNamedPipeHandleState(lHandle, lTransferMode, 0, 0)
 
                 ' Writes the message and reads the first part of the reply in one call.

@@ -73,7 +73,7 @@ Public Class frmCollectFile
             m_FileSvr.Listen("TaltetraFileTransfer")
 
             ' pass control onto the panel connection master...
-            Dim msgtosend As String = "COLLECTFILE" & ChrW(2) & "ASK" & ChrW(1) & m_FileSvr.Port
+            Dim msgtosend As String = "COLLECTFILE" & vbSTX & "ASK" & vbSoh & m_FileSvr.Port
             ' The pipe name carries this session's id, so the request reaches the server of the
             ' current session.
             Dim resp As String = myNamedPipe.SendMessageToPipeServer("IMPERONPC" & clsUtils.GetSessionIDOfApplication(), msgtosend, True)
@@ -231,8 +231,8 @@ Public Class frmCollectFile
                     Dim foldersave As String
                     Dim curtime As Date = Date.Now
                     ' The hour and minute are not zero-padded: at 14:07 this gives "\PC07-147".
-                    Dim lastface As String = System.IO.Path.DirectorySeparatorChar & user & "-" & curtime.Hour & curtime.Minute
-                    foldersave = System.IO.Path.GetDirectoryName(filename) & lastface
+                    Dim userFolderName As String = System.IO.Path.DirectorySeparatorChar & user & "-" & curtime.Hour & curtime.Minute
+                    foldersave = System.IO.Path.GetDirectoryName(filename) & userFolderName
                     Dim bcancelled As Boolean = False
 
                     ' A file ending in cancelName marks a user who declined. It is deleted and the
@@ -268,7 +268,7 @@ Public Class frmCollectFile
                                 End Using
 
                                 System.IO.File.Delete(filename)
-                                filename = lastface
+                                filename = userFolderName
                             Catch ex As Exception
                                 clsUtils.LogToFile("exception unzipping file=" & ex.ToString, "C:\TaltetraCriticalErrors.txt")
                                 Continue While

@@ -62,14 +62,14 @@ Public Class FRMRemoteBroadcast
             ' field blocks user closing while connected.
             If OptionsString.Contains(Chr(1)) Then
                 Dim info() As String = OptionsString.Split(Chr(1))
-                Dim ipString As String = info(0)
+                Dim windowedString As String = info(0)
                 Dim nameString As String = info(1)
-                Dim fullscreen As Boolean = info(2)
+                Dim allowClose As Boolean = info(2)
                 Dim user As String = info(3)
                 Dim pass As String = info(4)
                 Dim port As Integer = info(5)
-                c_FullScreen = Not CBool(ipString)
-                If Not fullscreen Then
+                c_FullScreen = Not CBool(windowedString)
+                If Not allowClose Then
                     c_AllowClose = False
                 End If
 
