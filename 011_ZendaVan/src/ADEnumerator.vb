@@ -104,7 +104,7 @@ Public Class ADEnumerator
                 Dim theNode As New Node
                 theNode.Name = theComputer
                 theNode.Text = theComputer
-                theNode.Image = CType(My.Resources.computer1, Bitmap)
+                theNode.Image = My.Resources.computer1
                 theNode.CheckBoxVisible = True
                 theNode.TagString = "PC"
                 theDomainNode.Nodes.Add(theNode)

@@ -71,7 +71,7 @@ Public Class frmMain
                     mySubNode.Name = PC
                     mySubNode.Text = PC
                     mySubNode.CheckBoxVisible = True
-                    mySubNode.Image = CType(My.Resources.computer1, Bitmap)
+                    mySubNode.Image = My.Resources.computer1
                     mySubNode.TagString = "PC"
                     mainNode.Nodes.Add(mySubNode)
                     ' Ticked only after Add, so the tree owns the node and its AfterCheck handler
@@ -218,7 +218,7 @@ Public Class frmMain
 
             MainNode.Name = "Network"
             MainNode.Text = LanguageResource.GetPhrase("Network")
-            MainNode.Image = CType(My.Resources.drive, Bitmap)
+            MainNode.Image = My.Resources.drive
             MainNode.CheckBoxVisible = True
             MainNode.Expanded = True
 
@@ -229,7 +229,7 @@ Public Class frmMain
                 theSubNode.Name = theSERVER_INFO_101.sv101_name
                 theSubNode.Text = theSERVER_INFO_101.sv101_name
 
-                theSubNode.Image = CType(My.Resources.computer1, Bitmap)
+                theSubNode.Image = My.Resources.computer1
                 theSubNode.CheckBoxVisible = True
                 theSubNode.TagString = "PC"
 
@@ -291,7 +291,7 @@ Public Class frmMain
                     If AddThis = True Then
                         Dim theFAN As DevComponents.AdvTree.Node = New DevComponents.AdvTree.Node()
                         theFAN.Text = thePCNode.Text
-                        theFAN.Image = CType(My.Resources.computer1, Bitmap)
+                        theFAN.Image = My.Resources.computer1
                         theFAN.Tag = thePCNode
 
                         theFAN.Cells.Add(New DevComponents.AdvTree.Cell(LanguageResource.GetPhrase("Ready")))
@@ -495,7 +495,7 @@ Public Class frmMain
                     If frmEnterServerIP.IPAddress Is Nothing Then
                         m_InstallationQueue.TaltetraServerIP = ""
                     Else
-                        m_InstallationQueue.TaltetraServerIP = CStr(frmEnterServerIP.IPAddress)
+                        m_InstallationQueue.TaltetraServerIP = frmEnterServerIP.IPAddress
                     End If
                 End If
 
