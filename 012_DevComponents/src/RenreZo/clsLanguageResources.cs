@@ -118,8 +118,7 @@ namespace RenreZo
         {
             get
             {
-                Languages language = mLanguage;
-                return language;
+                return mLanguage;
             }
 
             set
@@ -605,9 +604,9 @@ namespace RenreZo
             }
             catch (Exception ex)
             {
-                var ex2 = ErrorOccurred;
-                if (ex2 != null)
-                    ex2(ex);
+                var errEvent = ErrorOccurred;
+                if (errEvent != null)
+                    errEvent(ex);
             }
         }
 
@@ -657,9 +656,9 @@ namespace RenreZo
             }
             catch (Exception ex)
             {
-                var ex2 = ErrorOccurred;
-                if (ex2 != null)
-                    ex2(ex);
+                var errEvent = ErrorOccurred;
+                if (errEvent != null)
+                    errEvent(ex);
             }
         }
 
@@ -801,8 +800,7 @@ namespace RenreZo
             {
                 get
                 {
-                    string _EnglishVersion = mEnglishVersion;
-                    return _EnglishVersion;
+                    return mEnglishVersion;
                 }
 
                 set
@@ -815,8 +813,7 @@ namespace RenreZo
             {
                 get
                 {
-                    string _FrenchVersion = mFrenchVersion;
-                    return _FrenchVersion;
+                    return mFrenchVersion;
                 }
 
                 set
@@ -829,8 +826,7 @@ namespace RenreZo
             {
                 get
                 {
-                    string _SpanishVersion = mSpanishVersion;
-                    return _SpanishVersion;
+                    return mSpanishVersion;
                 }
 
                 set
@@ -843,8 +839,7 @@ namespace RenreZo
             {
                 get
                 {
-                    string _GermanVersion = mGermanVersion;
-                    return _GermanVersion;
+                    return mGermanVersion;
                 }
 
                 set

@@ -606,7 +606,7 @@ namespace DevComponents.DotNetBar
                             {
                                 Point p1 = new Point(m_DotNetMenuLocation.X - Location.X + 1, 0),
                                     p2 = new Point(p1.X + m_HostItem.WidthInternal - 5, 0);
-                                DisplayHelp.DrawLine(g, p1, p2, colors.Colors.ItemExpandedBackground, (int)1);
+                                DisplayHelp.DrawLine(g, p1, p2, colors.Colors.ItemExpandedBackground, 1);
                             }
                         }
                     }
@@ -643,9 +643,9 @@ namespace DevComponents.DotNetBar
 
 				#region Draw Border
                 Rectangle rb = new Rectangle(0, 0, this.Width, this.Height);
-                BarCaptionPainter grabHandleStyle = null;
-                eCaptionPart grabHandleStylePart = eCaptionPart.LeftBorder;
-                eCaptionPartState grabHandleStylePartState = eCaptionPartState.Normal;
+                BarCaptionPainter captionPainter = null;
+                eCaptionPart captionPart = eCaptionPart.LeftBorder;
+                eCaptionPartState captionPartState = eCaptionPartState.Normal;
 
                 rbea = new RenderBarEventArgs(this, g, eBarRenderPart.Caption, Rectangle.Empty);
                 if (IsTabControl)
@@ -654,22 +654,22 @@ namespace DevComponents.DotNetBar
                     OnPreRender(rbea);
                     if(!rbea.Cancel)
                     {
-                        grabHandleStyle = CaptionPainter;
+                        captionPainter = CaptionPainter;
                         if(LayoutType==eLayoutType.DockContainer && !m_BarHasFocus)
-                            grabHandleStylePartState=eCaptionPartState.Disabled;
-                        grabHandleStyle.PaintPart(g, grabHandleStylePart, grabHandleStylePartState, new Rectangle(0, 0, m_TabCaptionLayout.BorderWidth, this.Height));
-                        grabHandleStylePart = eCaptionPart.RightBorder;
-                        grabHandleStyle.PaintPart(g, grabHandleStylePart, grabHandleStylePartState, new Rectangle(this.Width - m_TabCaptionLayout.RightBorderWidth, 0, m_TabCaptionLayout.BorderWidth, this.Height));
-                        grabHandleStylePart = eCaptionPart.BottomBorder;
-                        grabHandleStyle.PaintPart(g, grabHandleStylePart, grabHandleStylePartState, new Rectangle(0, this.Height - m_TabCaptionLayout.BottomBorderHeight, this.Width, m_TabCaptionLayout.BottomBorderHeight));
+                            captionPartState=eCaptionPartState.Disabled;
+                        captionPainter.PaintPart(g, captionPart, captionPartState, new Rectangle(0, 0, m_TabCaptionLayout.BorderWidth, this.Height));
+                        captionPart = eCaptionPart.RightBorder;
+                        captionPainter.PaintPart(g, captionPart, captionPartState, new Rectangle(this.Width - m_TabCaptionLayout.RightBorderWidth, 0, m_TabCaptionLayout.BorderWidth, this.Height));
+                        captionPart = eCaptionPart.BottomBorder;
+                        captionPainter.PaintPart(g, captionPart, captionPartState, new Rectangle(0, this.Height - m_TabCaptionLayout.BottomBorderHeight, this.Width, m_TabCaptionLayout.BottomBorderHeight));
                         if (LayoutType == eLayoutType.DockContainer && !m_BarHasFocus)
-                            grabHandleStylePartState = eCaptionPartState.Inactive;
-                        grabHandleStylePart = eCaptionPart.TabStrip;
+                            captionPartState = eCaptionPartState.Inactive;
+                        captionPart = eCaptionPart.TabStrip;
                     }
 
                     rb = new Rectangle(0, 0, this.Width, m_TabCaptionLayout.TabStripHeight + 1);
-                    if (grabHandleStyle != null)
-                        grabHandleStyle.PaintPart(g, grabHandleStylePart, grabHandleStylePartState, rb);
+                    if (captionPainter != null)
+                        captionPainter.PaintPart(g, captionPart, captionPartState, rb);
                         
                     rb.Offset(0, 1);
                 }
