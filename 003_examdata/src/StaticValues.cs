@@ -54,11 +54,11 @@ namespace examdata
 		/// <summary>
 		/// Milliseconds; 300000 is 5 minutes, applied to each separate wait in FilePull.
 		/// </summary>
-		public const int MaxWaitTime = 300000; // 5 minutes - tdp 1.6.x17639- 60 seconds was too short for large exam files / downloads over networks
-        public const int ServerDiscardInterval = 600000; // 10 minutes - tdp 1.6.x17639- 60 seconds was too short for large exam files / downloads over networks
+		public const int MaxWaitTime = 300000; // 5 minutes - 60 seconds was too short for large exam files / downloads over networks
+        public const int ServerDiscardInterval = 600000; // 10 minutes - 60 seconds was too short for large exam files / downloads over networks
 
         // The Store null index is the maximum value of a uint32
-        public const UInt32 Stores_nullID = 4294967295;
+        public const UInt32 Stores_nullID = uint.MaxValue;
         // How close an item needs to be to a snap grid to snap.
         public const int snapToGridAllowance = 10;
 

@@ -364,21 +364,21 @@ namespace utils
                 // Look for things to log from Queue
                 if (Q.Count > 0)
                 {
-                    Object[]Object = null;
+                    Object[] entry = null;
                     lock (oQLock)
                     {
-                        Object = Q.Dequeue();
+                        entry = Q.Dequeue();
                     }
 
-                    if (Object != null)
+                    if (entry != null)
                     {
-                        if (Object.Length == 4)
+                        if (entry.Length == 4)
                         {
-                            ((LogCategory)Object[0]).WriteLn((LogLevel)Object[1], (string)Object[2], (object[])Object[3]);
+                            ((LogCategory)entry[0]).WriteLn((LogLevel)entry[1], (string)entry[2], (object[])entry[3]);
                         }
-                        else if (Object.Length == 3)
+                        else if (entry.Length == 3)
                         {
-                            ((LogCategory)Object[0]).WriteLn((LogLevel)Object[1], (string)Object[2], new object[0]);
+                            ((LogCategory)entry[0]).WriteLn((LogLevel)entry[1], (string)entry[2], new object[0]);
                         }
                     
                     }

@@ -29,32 +29,32 @@ namespace ServerExam
         {
             add
             {
-                EventHandler handler2;
-                EventHandler handler = this.discardMeHandler;
+                EventHandler previous;
+                EventHandler current = this.discardMeHandler;
                 do
                 {
-                    handler2 = handler;
-                    EventHandler handler3 = (EventHandler)Delegate.Combine(handler2, value);
+                    previous = current;
+                    EventHandler updated = (EventHandler)Delegate.Combine(previous, value);
                     // Lock-free subscribe: the combined delegate is stored only if the field still
                     // holds the value it was built from; otherwise the loop retries with the newer
                     // value, so concurrent adds are never lost.
-                    handler = Interlocked.CompareExchange<EventHandler>(ref this.discardMeHandler, handler3, handler2);
+                    current = Interlocked.CompareExchange<EventHandler>(ref this.discardMeHandler, updated, previous);
                 }
-                while (handler != handler2);
+                while (current != previous);
             }
             remove
             {
-                EventHandler handler2;
-                EventHandler handler = this.discardMeHandler;
+                EventHandler previous;
+                EventHandler current = this.discardMeHandler;
                 do
                 {
-                    handler2 = handler;
-                    EventHandler handler3 = (EventHandler)Delegate.Remove(handler2, value);
+                    previous = current;
+                    EventHandler updated = (EventHandler)Delegate.Remove(previous, value);
                     // Same compare-and-swap retry as the add accessor, so a removal racing with an
                     // add keeps both changes.
-                    handler = Interlocked.CompareExchange<EventHandler>(ref this.discardMeHandler, handler3, handler2);
+                    current = Interlocked.CompareExchange<EventHandler>(ref this.discardMeHandler, updated, previous);
                 }
-                while (handler != handler2);
+                while (current != previous);
             }
         }
 
@@ -109,7 +109,7 @@ namespace ServerExam
                         //take all but the command into the args array 
                         try
                         {
-                            System.Array.ConstrainedCopy(commandsAndArguments, 1, arguments, 0, commandsAndArguments.Length - 1);
+                            System.Array.ConstrainedCopy(commandsAndArguments, argsInd, arguments, 0, commandsAndArguments.Length - 1);
                         }
                         catch (Exception e)
                         {
@@ -155,9 +155,9 @@ namespace ServerExam
                 this.discardTimer = new System.Timers.Timer();
                 this.discardTimer.Elapsed += new ElapsedEventHandler(discardTimer_Elapsed);
                 this.discardTimer.AutoReset = false;
-                // 600000 ms is ten minutes; AutoReset is false, so the timer fires once per
-                // restart, and every command restarts it from zero.
-                this.discardTimer.Interval = 600000d;
+                // Ten minutes; AutoReset is false, so the timer fires once per restart, and every
+                // command restarts it from zero.
+                this.discardTimer.Interval = StaticValues.ServerDiscardInterval;
             }
             Log.LogMessage("Exam.server.shell", utils.LogLevel.DEBUG_MESSAGE, "Start discard timer time={0} interval={1}", DateTime.Now.ToLongTimeString(), this.discardTimer.Interval);
             this.discardTimer.Start();
@@ -281,7 +281,7 @@ namespace ServerExam
                             string examXML = this.DeployExamWithID(examId);
                             // The reply carries the exam id and XML after "SendExam", joined by
                             // '@', for example "SendExam@5@<xml>".
-                            return string.Format("{0}{1}{2}{3}{4}", "SendExam", (char)('@'), examId, (char)('@'), examXML);                        
+                            return string.Format("{0}{1}{2}{3}{4}", "SendExam", '@', examId, '@', examXML);                        
                         }
                     }
                     break;
@@ -646,8 +646,7 @@ namespace ServerExam
 
         private string GetSummaryXMLOfType(int iType)
         {
-            AttachmentType type = (AttachmentType)iType;
-            Dictionary<uint,string> type_sums = ServerExamMassStore.getServerExamMassStore().getFileStore().GetSummaryXMLOfType((int)type);
+            Dictionary<uint,string> type_sums = ServerExamMassStore.getServerExamMassStore().getFileStore().GetSummaryXMLOfType(iType);
             return SerializeHelper.getstringFROM_Dct_uint_string(type_sums);
         }
 
@@ -705,7 +704,7 @@ namespace ServerExam
                     gradeSystems.Append('©');
                     // Fields per row: id, name, Deployable or NotDeployable, iPad flag, teacher
                     // user name.
-                    gradeSystems.Append((int)exam.validate() == (int)ValidateResult.OK ? "Deployable" : "NotDeployable");
+                    gradeSystems.Append(exam.validate() == ValidateResult.OK ? "Deployable" : "NotDeployable");
                     gradeSystems.Append('©');
                     gradeSystems.Append(isExamIpadCompatable(exam));
                     gradeSystems.Append('©');
@@ -1016,7 +1015,7 @@ namespace ServerExam
                 string fileshare;
                 try
                 {
-                    fileshare = string.Join(string.Concat((char)'@'), SendExamDatFile(StaticValues.FileSendPath + "exam.dat"));
+                    fileshare = string.Join(string.Concat('@'), SendExamDatFile(StaticValues.FileSendPath + "exam.dat"));
                     // The exam XML and the file share parts are split by the 0x02 character.
                     ret = utils.XMLSerialize.StringSerialize(examStoreDeployable, typeof(ServerExamMassStore), false, false) +
                                      (char)2 + fileshare;
@@ -1076,7 +1075,7 @@ namespace ServerExam
                     rw.Close();
                     // Reply is the first two share parts and the item XML joined by '^';
                     // TempFileName is set first so the XML names the temp file.
-                    string fileShare = string.Join(string.Concat((char)'^'), new string[] { fileshare[0], fileshare[1], rbuf.ToString() });
+                    string fileShare = string.Join(string.Concat('^'), new string[] { fileshare[0], fileshare[1], rbuf.ToString() });
                     return fileShare;
                 }
                 catch (Exception)

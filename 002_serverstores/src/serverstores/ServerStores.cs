@@ -381,16 +381,16 @@ namespace serverstores
                     Directory.CreateDirectory(StaticValues.FileStoreDirectory);
                     foreach (UInt32 key in GetKeys())
                     {
-                        AttachmentItem àttachment=getFileByID(key);
+                        AttachmentItem attachment=getFileByID(key);
                         Log.LogMessage("exam.server.filestore", LogLevel.LOGVERBOSE, 
-                            "saving key={0} to={1}", key, àttachment.ToString());
-                        if (àttachment != null && !String.IsNullOrEmpty(àttachment.FileName) && àttachment.rawFile != null)
+                            "saving key={0} to={1}", key, attachment.ToString());
+                        if (attachment != null && !String.IsNullOrEmpty(attachment.FileName) && attachment.rawFile != null)
                         {
-                            String fileNamePath = StaticValues.FileStoreDirectory + Path.DirectorySeparatorChar + àttachment.GetID() + "~" + Path.GetFileNameWithoutExtension(àttachment.FileName) + ExamConstVariables.taltetraExamFileStoreExt;
-                            System.IO.File.WriteAllBytes(fileNamePath, àttachment.GetByteArray());
+                            String fileNamePath = StaticValues.FileStoreDirectory + Path.DirectorySeparatorChar + attachment.GetID() + "~" + Path.GetFileNameWithoutExtension(attachment.FileName) + ExamConstVariables.taltetraExamFileStoreExt;
+                            System.IO.File.WriteAllBytes(fileNamePath, attachment.GetByteArray());
 
                             Log.LogMessage("exam.server.filestore", LogLevel.LOGVERBOSE,
-                                "saving {0} to={1}", àttachment.FileName, fileNamePath);
+                                "saving {0} to={1}", attachment.FileName, fileNamePath);
 
                             // checking file can be read in correctly
                             byte[] fileBytes = Helper.FileReadAllBytesSafe(fileNamePath);
@@ -399,11 +399,11 @@ namespace serverstores
                             // index 3 only, so it catches a truncated or misnamed save but not a
                             // change elsewhere in the body. Any mismatch throws so the catch below
                             // restores the backup.
-                            if (!reloadedAttachment.FileName.Equals(àttachment.FileName)
-                                || reloadedAttachment.rawFile.Length != àttachment.rawFile.Length
+                            if (!reloadedAttachment.FileName.Equals(attachment.FileName)
+                                || reloadedAttachment.rawFile.Length != attachment.rawFile.Length
                                 || reloadedAttachment.rawFile.Length <= 3
-                                || àttachment.rawFile.Length <= 3
-                                || reloadedAttachment.rawFile[3] != àttachment.rawFile[3])
+                                || attachment.rawFile.Length <= 3
+                                || reloadedAttachment.rawFile[3] != attachment.rawFile[3])
                             {
                                 throw new InvalidDataException();
                             }

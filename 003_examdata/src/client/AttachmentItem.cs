@@ -26,7 +26,7 @@ namespace examdata.client {
             /// <summary>
             /// Holds all ones until an ID is given through the constructor or SetID.
             /// </summary>
-            private uint myID = 0xffffffff;
+            private uint myID = uint.MaxValue;
 
             public uint GetID() { return this.myID; }
             public void SetID(uint val) { this.myID = val; }
@@ -294,10 +294,10 @@ namespace examdata.client {
                             byte[] theID = BitConverter.GetBytes(this.GetID());
                             // Stays 0 when rawFile is null, so the reader then allocates an empty
                             // array.
-                            byte[] theLen = BitConverter.GetBytes((int)0);
+                            byte[] theLen = BitConverter.GetBytes(0);
                             byte[] theType = BitConverter.GetBytes((int)this.AttachType);
-                            byte[] theWidth = BitConverter.GetBytes((int)this.size.Width);
-                            byte[] theHeight = BitConverter.GetBytes((int)this.size.Height);
+                            byte[] theWidth = BitConverter.GetBytes(this.size.Width);
+                            byte[] theHeight = BitConverter.GetBytes(this.size.Height);
                             if (rawFile != null ) theLen = BitConverter.GetBytes(this.rawFile.Length);
 
                             bw.Write(theID);
@@ -355,7 +355,7 @@ namespace examdata.client {
                     // Fields are read in exactly the order getHeaderAsByteArray writes them, with
                     // the separator byte skipped after each one.
                     byte[] newid = sw.ReadBytes(4); // 0-3
-                    uint id = (uint)BitConverter.ToUInt32(newid, 0);
+                    uint id = BitConverter.ToUInt32(newid, 0);
                     sw.ReadByte();
                     byte[] headerFileLen = sw.ReadBytes(4); 
                     int headerFileNameLen = BitConverter.ToInt32(headerFileLen, 0);
@@ -377,7 +377,7 @@ namespace examdata.client {
                     byte[] heightBytes = sw.ReadBytes(4);
                     Size s = new Size(BitConverter.ToInt32(widthBytes, 0), BitConverter.ToInt32(heightBytes, 0));
                     sw.ReadByte();
-                    AttachmentItem returnVal = new AttachmentItem((uint)id);
+                    AttachmentItem returnVal = new AttachmentItem(id);
                     returnVal.FileName = filename;
                     returnVal.AttachType = at;
                     returnVal.size = s;

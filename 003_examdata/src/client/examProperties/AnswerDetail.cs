@@ -150,8 +150,8 @@ namespace examdata.client.examProperties
         public int mark()
         {
             if(MarkLater)//this is for when we know that something must be marked later, but the Mark has been reset, and the mark later is true.
-                return -2;
-            if(_mark == -1 || _mark == -2)//so we know that first time we check the marks
+                return StaticValues.MARK_NEEDSMARKING;
+            if(_mark == StaticValues.MARK_UNANSWERED || _mark == StaticValues.MARK_NEEDSMARKING)//so we know that first time we check the marks
                 this._mark = markExam();
             return this._mark;
         }
@@ -275,7 +275,7 @@ namespace examdata.client.examProperties
             if(this.background != uint.MaxValue)
             {
                 AttachmentItem item = this.massStore.getFileStore().getFileByID(this.background);
-                AttachmentItem newItem = iFileStore.addFile(item.Clone() as AttachmentItem);
+                AttachmentItem newItem = iFileStore.addFile(item.Clone());
                 this.background = newItem.GetID();
             }
         }

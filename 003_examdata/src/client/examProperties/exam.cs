@@ -271,7 +271,7 @@ namespace examdata.client.examProperties
             // apart from "not marked yet".
             if (IsMarkLater)
             {
-                return -2;
+                return StaticValues.MARK_NEEDSMARKING;
             }
             int runningTotal = 0;
             foreach (UInt32 id in this.questionsStoreIndexIds)
@@ -283,7 +283,7 @@ namespace examdata.client.examProperties
                     int qMarkScor = q.answerDetail.mark();
 
                     // The question marks -1 and -2 are skipped, so they add nothing to the total.
-                    if (qMarkScor != -2 && qMarkScor != -1)
+                    if (qMarkScor != StaticValues.MARK_NEEDSMARKING && qMarkScor != StaticValues.MARK_UNANSWERED)
                     {
                         runningTotal += qMarkScor;
                     }
@@ -550,7 +550,6 @@ namespace examdata.client.examProperties
             do
             {
                 string nameOfElement = reader.Name;
-                string value = reader.Value;
                 switch (nameOfElement)
                 {
                     case ExamDetail.XML_ClassTag:

@@ -56,9 +56,9 @@ namespace examdata.client.examProperties.answers
             // With neither a file nor a non-empty comment, the question counts as not attempted
             // (-1); anything else needs a human mark (-2).
             if (this.attachment == null && string.IsNullOrEmpty(this.comment))
-                return -1;//not attempted
+                return StaticValues.MARK_UNANSWERED;//not attempted
             else
-                return -2;//atempted, but not automarked. needs marking later
+                return StaticValues.MARK_NEEDSMARKING;//atempted, but not automarked. needs marking later
         }
 
         /// <summary>
@@ -67,7 +67,7 @@ namespace examdata.client.examProperties.answers
         /// </summary>
         public override int maxMarks()
         {
-            return -2; //nononono this is a hack
+            return StaticValues.MARK_NEEDSMARKING; //nononono this is a hack
         }
         #endregion
 
@@ -81,7 +81,7 @@ namespace examdata.client.examProperties.answers
         {
             // The -1 and -2 sentinels are never saved; on loading, a missing Mark attribute leaves
             // the mark unset.
-            if (_mark != -1 && _mark != -2)
+            if (_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING)
                 writer.WriteAttributeString(XML_Mark, "" + _mark);
 
             // A null comment is saved as empty, and loads back as "", not null.

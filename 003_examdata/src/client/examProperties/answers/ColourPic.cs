@@ -77,12 +77,12 @@ namespace examdata.client.examProperties.answers
 
         protected override int markExam()
         {
-            return -2;//can only be marked later
+            return StaticValues.MARK_NEEDSMARKING;//can only be marked later
         }
 
         public override int maxMarks()
         {
-            return -2;//always needs to be marked later
+            return StaticValues.MARK_NEEDSMARKING;//always needs to be marked later
         }
 
 
@@ -91,7 +91,7 @@ namespace examdata.client.examProperties.answers
         /// </summary>
         public override void GenerateXmlStudent(XmlWriter writer)
         {
-            if(_mark != -1 && _mark != -2)
+            if(_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING)
                 writer.WriteAttributeString(XML_Mark, "" + this._mark);
 
             if (this.resultingImg != null)

@@ -248,10 +248,10 @@ namespace examdata.client.examProperties.answers
             // The -2 returned here makes mark() skip caching, so the marking is done again on each
             // call until a mark is set.
             if (this.MarkLater)
-                return -2;
+                return StaticValues.MARK_NEEDSMARKING;
 
             if (this.userSelected.Count == 0) //not attempt
-                return -1;
+                return StaticValues.MARK_UNANSWERED;
 
             // A user item scores when some correct item has the same size, location, image ID and
             // text. A different image or text at a matched position makes the whole answer -2 for
@@ -273,7 +273,7 @@ namespace examdata.client.examProperties.answers
                                 break;
                             }
                             else if (userItem.ImageID != uint.MaxValue || !string.IsNullOrEmpty(userItem.Text))// if they aren't  a match, then exit
-                                return -2;
+                                return StaticValues.MARK_NEEDSMARKING;
 
                         }
                 }
@@ -281,7 +281,7 @@ namespace examdata.client.examProperties.answers
 
             // With zero marks per item it is all or nothing, 1 or 0; otherwise each match earns
             // MarksPerItem. For example 3 matches at 2 marks each gives 6.
-            if (MarksPerItem == 0)
+            if (MarksPerItem == StaticValues.MARKSPERITEM_ALLNEEDED)
             {
                 // Extra wrong placements that match no correct position do not stop full marks.
                 if (correctCount == correctAnswers.Count)
@@ -301,7 +301,7 @@ namespace examdata.client.examProperties.answers
         #region xml methods
         public override void GenerateXmlStudent(XmlWriter writer)
         {
-            if (_mark != -1 && _mark != -2)
+            if (_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING)
                 writer.WriteAttributeString(XML_Mark, "" + _mark);
 
             // The User element is always written, even when empty, so it round-trips as an empty
@@ -542,7 +542,7 @@ namespace examdata.client.examProperties.answers
                     else
                     {
                         AttachmentItem item = this.massStore.getFileStore().getFileByID(itemloc.ImageID);
-                        AttachmentItem newItem = iFileStore.addFile(item.Clone() as AttachmentItem);
+                        AttachmentItem newItem = iFileStore.addFile(item.Clone());
                         myBook.Add(itemloc.ImageID, newItem.GetID());
                         itemloc.ImageID = newItem.GetID();
                     }

@@ -158,7 +158,7 @@ namespace examdata.client.examProperties.answers {
         public override void GenerateXmlStudent(XmlWriter writer) {
             // Marks of -1 and -2 mean not answered and marked later, so they are left out of the
             // file.
-            if (_mark != -1 && _mark != -2) { writer.WriteAttributeString(XML_Mark, "" + _mark); }
+            if (_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING) { writer.WriteAttributeString(XML_Mark, "" + _mark); }
             writer.WriteAttributeString(XML_UserTag, SerializeHelper.getDelimitedStringFromIntList(userAnswers));
         }
 
@@ -309,7 +309,7 @@ namespace examdata.client.examProperties.answers {
         protected override int markExam() {
             // -2 means marked later, and it is also returned when the user-answer list is out of
             // step with the lists. -1 means nothing was answered.
-            if (MarkLater || userAnswers.Count != listOfAnswers.Count) { return -2; }
+            if (MarkLater || userAnswers.Count != listOfAnswers.Count) { return StaticValues.MARK_NEEDSMARKING; }
             bool noneAnswered = true;
             int newMarks = 0;
             int pos = 0;
@@ -325,10 +325,10 @@ namespace examdata.client.examProperties.answers {
                     ++pos;
                 }
             }
-            if (noneAnswered) { return -1; }
+            if (noneAnswered) { return StaticValues.MARK_UNANSWERED; }
             // When MarksPerItem is 0, marking is all or nothing. The count includes new-line
             // markers, so for example 2 correct out of 3 entries gives 0.
-            if (MarksPerItem == 0) { return (newMarks == listOfAnswers.Count) ? 1 : 0; }
+            if (MarksPerItem == StaticValues.MARKSPERITEM_ALLNEEDED) { return (newMarks == listOfAnswers.Count) ? 1 : 0; }
             return newMarks * MarksPerItem;
         }
 
@@ -415,8 +415,7 @@ namespace examdata.client.examProperties.answers {
                                         string decodedString = SerializeHelper.Base64StrToString(reader.Value);
                                         string[] splitItems = decodedString.Split('\u001E');
                                         foreach (string str in splitItems) {
-                                            string checkedStr = str;
-                                            items.Add(checkedStr.Substring(1));
+                                            items.Add(str.Substring(1));
                                         }
                                     }
                                     break;

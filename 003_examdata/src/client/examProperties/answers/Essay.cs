@@ -43,7 +43,7 @@ namespace examdata.client.examProperties.answers {
         public void removeCorrectAnswer(string answer) { correctKeywords.Remove(answer); }
 
         protected override int markExam() {
-            if (MarkLater) { return -2; }
+            if (MarkLater) { return StaticValues.MARK_NEEDSMARKING; }
             int newMarks = 0;
             foreach (string item in correctKeywords) {
                 // A keyword matches only as a whole token between whitespace or the text ends.
@@ -53,7 +53,7 @@ namespace examdata.client.examProperties.answers {
             }
             // In all-or-nothing mode an essay with no keywords scores 0, not 1, because newMarks
             // has to be non-zero.
-            if (MarksPerItem == 0) { return (newMarks != 0 && newMarks == correctKeywords.Count) ? 1 : 0; }
+            if (MarksPerItem == StaticValues.MARKSPERITEM_ALLNEEDED) { return (newMarks != 0 && newMarks == correctKeywords.Count) ? 1 : 0; }
             return newMarks * MarksPerItem;
         }
 
@@ -62,7 +62,7 @@ namespace examdata.client.examProperties.answers {
         #region XML Serialization
 
         public override void GenerateXmlStudent(XmlWriter writer) {
-            if (_mark != -1 && _mark != -2) { writer.WriteAttributeString(XML_Mark, "" + _mark); }
+            if (_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING) { writer.WriteAttributeString(XML_Mark, "" + _mark); }
             writer.WriteAttributeString(XML_UserTag, UserText);
         }
 

@@ -96,7 +96,7 @@ namespace examdata.client.examProperties.answers {
         /// <summary>
         /// -2 means the answer is marked later.
         /// </summary>
-        protected override int markExam() { if (MarkLater) { return -2; }
+        protected override int markExam() { if (MarkLater) { return StaticValues.MARK_NEEDSMARKING; }
             return AnswerUtils.mark<int>(userSelected, correctAnswers, MarksPerItem);
         }
 

@@ -102,7 +102,7 @@ namespace examdata.client.examProperties.answers
         /// </summary>
         protected override int markExam()
         {
-            if (this.MarkLater ) return -2;
+            if (this.MarkLater ) return StaticValues.MARK_NEEDSMARKING;
             // Marks come from comparing the selected region indices with the correct indices at
             // MarksPerItem each.
             return AnswerUtils.mark(this.userSelected, this.correctAnswers, this.MarksPerItem);
@@ -140,7 +140,7 @@ namespace examdata.client.examProperties.answers
 
         public override void GenerateXmlStudent(XmlWriter writer)
         {
-            if (this._mark != -1 && this._mark != -2)
+            if (this._mark != StaticValues.MARK_UNANSWERED && this._mark != StaticValues.MARK_NEEDSMARKING)
             { writer.WriteAttributeString(GeneralAnswer.XML_Mark, this._mark.ToString()); }
             if (this.userSelected.Count > 0)
             {
@@ -353,9 +353,9 @@ namespace examdata.client.examProperties.answers
             newChoice._markLater = this._markLater;
             newChoice._marksPerItem = this._marksPerItem;
             newChoice._maxToSelect = this._maxToSelect;
-            newChoice.answers = (List<Item>)StaticValues.DeepCopy(this.answers);
-            newChoice.correctAnswers = (List<int>)StaticValues.DeepCopy(this.correctAnswers);
-            newChoice.userSelected = (List<int>)StaticValues.DeepCopy(this.userSelected);
+            newChoice.answers = StaticValues.DeepCopy(this.answers);
+            newChoice.correctAnswers = StaticValues.DeepCopy(this.correctAnswers);
+            newChoice.userSelected = StaticValues.DeepCopy(this.userSelected);
             newChoice.hotSpotMode = this.hotSpotMode;
             newChoice.BackColor = this.BackColor;
             newChoice.background = this.background;

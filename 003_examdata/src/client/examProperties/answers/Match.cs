@@ -317,7 +317,7 @@ namespace examdata.client.examProperties.answers
         protected override int markExam()
         {
             // -2 stands for marking deferred; GenerateXmlStudent writes no mark for -1 or -2.
-            if (MarkLater) return -2;
+            if (MarkLater) return StaticValues.MARK_NEEDSMARKING;
             // Scoring compares user pairs with correct pairs using MatchPair.Equals, so 1-2
             // matches 2-1.
             return AnswerUtils.mark<MatchPair>(this.userSelected, this.correctAnswers, this.MarksPerItem);
@@ -332,7 +332,7 @@ namespace examdata.client.examProperties.answers
         {
             // The mark is written as an attribute before the user element opens, so the writer
             // must still sit on the class element's start tag.
-            if (_mark != -1 && _mark != -2)
+            if (_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING)
             {
                 writer.WriteAttributeString(GeneralAnswer.XML_Mark, _mark.ToString());
             }
@@ -674,7 +674,7 @@ namespace examdata.client.examProperties.answers
             /// <summary>
             /// Writes XML representation of the implementing object.
             /// </summary>
-            /// <param name="writer">A <c>Microsoft.XmlWriter</c>.</param>
+            /// <param name="writer">A <c>System.Xml.XmlWriter</c>.</param>
             public void XmlSerialize(XmlWriter writer)
             {
                 writer.WriteStartElement(XML_ClassTag);
@@ -686,7 +686,7 @@ namespace examdata.client.examProperties.answers
             /// <summary>
             /// Sets the properties of an implementing object from XML.
             /// </summary>
-            /// <param name="reader">Microsoft.XmlReader</param>
+            /// <param name="reader">System.Xml.XmlReader</param>
             public void PopulateFromXmlSerializer(XmlReader reader)
             {
                 // Reads until the given subtree ends and takes From and To from any element in it

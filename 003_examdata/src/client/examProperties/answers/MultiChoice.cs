@@ -22,8 +22,7 @@ namespace examdata.client.examProperties.answers
                
                 // Zero means no cap, so addCorrectAnswer accepts any number of correct answers
                 // when MaxToSelect is zero.
-                int numberOfAnswers = value; 
-                if(numberOfAnswers==0){
+                if(value==0){
                     this._maxToSelect=0;
                     return;
                 }
@@ -164,7 +163,7 @@ namespace examdata.client.examProperties.answers
         {
             // Marks of -1 and -2 are not written; -2 is what markExam returns for questions marked
             // later.
-            if (this._mark != -1 && this._mark != -2) 
+            if (this._mark != StaticValues.MARK_UNANSWERED && this._mark != StaticValues.MARK_NEEDSMARKING) 
                     {writer.WriteAttributeString(GeneralAnswer.XML_Mark, this._mark.ToString());}
             if (this.userSelected.Count > 0)
             {
@@ -364,9 +363,9 @@ namespace examdata.client.examProperties.answers
             newChoice._markLater = this._markLater;
             newChoice._marksPerItem = this._marksPerItem;
             newChoice._maxToSelect = this._maxToSelect;
-            newChoice.answers = (List<Item>) StaticValues.DeepCopy(this.answers);
-            newChoice.correctAnswers = (List<int>) StaticValues.DeepCopy(this.correctAnswers);
-            newChoice.userSelected = (List<int>)StaticValues.DeepCopy(this.userSelected);
+            newChoice.answers = StaticValues.DeepCopy(this.answers);
+            newChoice.correctAnswers = StaticValues.DeepCopy(this.correctAnswers);
+            newChoice.userSelected = StaticValues.DeepCopy(this.userSelected);
             newChoice.BackColor = this.BackColor;
             newChoice.background = this.background;
             newChoice.FontFamily = this.FontFamily;

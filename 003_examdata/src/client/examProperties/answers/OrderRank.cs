@@ -176,12 +176,12 @@ namespace examdata.client.examProperties.answers
 
         protected override int markExam()
         {
-            if (MarkLater) return -2;
+            if (MarkLater) return StaticValues.MARK_NEEDSMARKING;
             // -1 means not answered; -2 means a mark cannot be given yet, either deferred or the
             // lengths differ.
-            if (userSelected.Count == 0) return -1;
+            if (userSelected.Count == 0) return StaticValues.MARK_UNANSWERED;
 
-            if (userSelected.Count != correctAnswers.Count) return -2;
+            if (userSelected.Count != correctAnswers.Count) return StaticValues.MARK_NEEDSMARKING;
             int count = 0;
             for (int i = 0; i < userSelected.Count; i++)
             {
@@ -194,7 +194,7 @@ namespace examdata.client.examProperties.answers
             }
             // With zero marks per item, scoring is all or nothing. Example, with 4 of 4 slots
             // right the mark is 1, and with 3 of 4 it is 0.
-            if (MarksPerItem == 0)
+            if (MarksPerItem == StaticValues.MARKSPERITEM_ALLNEEDED)
             {
                 if (count == correctAnswers.Count)
                     return 1;
@@ -371,7 +371,7 @@ namespace examdata.client.examProperties.answers
 
         public override void GenerateXmlStudent(System.Xml.XmlWriter writer)
         {
-            if (_mark != -1 && _mark != -2)
+            if (_mark != StaticValues.MARK_UNANSWERED && _mark != StaticValues.MARK_NEEDSMARKING)
             {
                 writer.WriteAttributeString(XML_Mark, _mark.ToString());
             }
@@ -396,7 +396,7 @@ namespace examdata.client.examProperties.answers
         /// <summary>
         /// Writes XML representation of the implementing object.
         /// </summary>
-        /// <param name="writer">A <c>Microsoft.XmlWriter</c>.</param>
+        /// <param name="writer">A <c>System.Xml.XmlWriter</c>.</param>
         public override void XmlSerialize(System.Xml.XmlWriter writer)
         {
             writer.WriteStartElement(OrderRank.XML_ClassTag);
