@@ -412,7 +412,7 @@ namespace ClientExam
                     // This tries at most 3 times. A "FALSE" return from the transport, or a reply
                     // whose name does not match, leaves Success false and causes another attempt.
                     // After three misses the method returns null.
-                    for (int i = 0; i < 3 && Success == false; i++)
+                    for (int i = 0; i < NumberOfRetries && Success == false; i++)
                     {
                         string wait = CommandToServer(szCommand, new ServerCommandResponseDelegate(CommandToServerResult), args);
                         if (wait == "FALSE")
@@ -1146,10 +1146,10 @@ namespace ClientExam
             // Only the first exam in the store is converted. An empty store makes indexing [0]
             // throw.
             ExamDetail exam = store.getExam(store.getExamKeys()[0]);
-            StringBuilder StringWriter = new StringBuilder();
+            StringBuilder st = new StringBuilder();
             XmlWriterSettings xmlSettings = new XmlWriterSettings();
             xmlSettings.OmitXmlDeclaration = false;
-            System.Xml.XmlWriter xw = System.Xml.XmlWriter.Create(StringWriter, xmlSettings);
+            System.Xml.XmlWriter xw = System.Xml.XmlWriter.Create(st, xmlSettings);
 
 
             xw.WriteStartDocument();
@@ -1276,7 +1276,7 @@ namespace ClientExam
             xw.WriteElementString("NumQuestionsPassed", (-1) + "");
             xw.WriteEndElement();
             xw.Close();
-            string result = StringWriter.ToString();
+            string result = st.ToString();
             return result;
         }
 
@@ -1383,7 +1383,7 @@ namespace ClientExam
             }
 
 
-            object obj2 = null;
+            object tempVal = null;
             // The "Imperosonate" spellings must match the strings used by imperosonateIfneeded and
             // unimperosonateIfneeded.
             switch ((string)((object[])obj)[0])
@@ -1393,16 +1393,16 @@ namespace ClientExam
                 case "User_Save":
                 case "User_SelectFolder":
                 case "User_ImpDown":
-                    obj2 = ImpersonateResultStr;
+                    tempVal = ImpersonateResultStr;
                     ImpersonateResultStr = null;
                     break;
                 case "Imperosonate":
                 case "UnImperosonate":
-                    obj2 = ImpersonateContext;
+                    tempVal = ImpersonateContext;
                     ImpersonateContext = null;
                     break;
             }
-            return obj2;
+            return tempVal;
         }
 
         delegate void delEmpty();

@@ -51,7 +51,7 @@ namespace clientstores
 				uint[] ukeys = files.GetKeys();
 				// Uses the last key in enumeration order plus one: keys 0,1,2 give 3, and an empty
 				// store gives 0.
-				uint nextid = (uint)((ukeys.Length > 0) ? ukeys[ukeys.Length - 1] + 1 : 0);
+				uint nextid = (ukeys.Length > 0) ? ukeys[ukeys.Length - 1] + 1 : 0;
 				item.SetID(nextid);
 				files.updateItem(nextid, item);
 

@@ -83,9 +83,9 @@ namespace examlib
                                     if ("NotDeployable" == details[1]) type = ClientShell.getLanguagePhrase("Not Deployable");
                                     var cell = new Cell(type);
                                     thisExam.Cells.Add(cell);
-                                    var bool1 = false;
+                                    var bIPad = false;
 
-                                    if (Boolean.TryParse(details[2], out bool1) && bool1)
+                                    if (Boolean.TryParse(details[2], out bIPad) && bIPad)
                                     {
                                         thisExam.Cells.Add(new Cell(ClientShell.getLanguagePhrase("iPad Compatible")));
                                     }
@@ -119,7 +119,7 @@ namespace examlib
                 {
                     examToDeploy = (uint)DeployTree.SelectedNode.Tag;
                     Log.LogMessage(ExamLogEntities.LogEntity_client_deployTeacher, LogLevel.FULLDETAILS, "Deploying exam={0}", examToDeploy);
-                    if (bk != null) bk(this, new EventArgs());
+                    if (deployedHandler != null) deployedHandler(this, new EventArgs());
                 }
                 else
                 {
@@ -128,30 +128,30 @@ namespace examlib
             }
         }
 
-        EventHandler bk = null;
+        EventHandler deployedHandler = null;
         public event EventHandler evDeployed
         {
             add
             {
                 EventHandler originalValue, newValue;
-                // Lock-free subscribe: retries until no other thread changed bk between the read
-                // and the swap.
+                // Lock-free subscribe: retries until no other thread changed deployedHandler
+                // between the read and the swap.
                 do
                 {
-                    originalValue = bk;
+                    originalValue = deployedHandler;
                     newValue = (EventHandler)Delegate.Combine(originalValue, value);
                 }
-                while (originalValue != System.Threading.Interlocked.CompareExchange(ref bk, newValue, originalValue));
+                while (originalValue != System.Threading.Interlocked.CompareExchange(ref deployedHandler, newValue, originalValue));
             }
             remove
             {
                 EventHandler originalValue, newValue;
                 do
                 {
-                    originalValue = bk;
+                    originalValue = deployedHandler;
                     newValue = (EventHandler)Delegate.Remove(originalValue, value);
                 }
-                while (originalValue != System.Threading.Interlocked.CompareExchange(ref bk, newValue, originalValue));
+                while (originalValue != System.Threading.Interlocked.CompareExchange(ref deployedHandler, newValue, originalValue));
             }
         }
 

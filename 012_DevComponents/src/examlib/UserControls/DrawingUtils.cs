@@ -564,9 +564,8 @@ namespace examlib.Usercontrols
             bool retVal = false;
 
             // Returns true on the first overlap found. An empty list always gives false.
-            foreach (ItemLocation item_loopVariable in toCheckList)
+            foreach (ItemLocation item in toCheckList)
             {
-                ItemLocation item = item_loopVariable;
                 Rectangle rect = new Rectangle(item.Location, item.Size);
 
 
@@ -615,10 +614,8 @@ namespace examlib.Usercontrols
 
                 Rectangle rect = new Rectangle(item.Location, item.Size);
 
-                foreach (ItemLocation item_loopVariable in interList)
+                foreach (ItemLocation i in interList)
                 {
-
-                    ItemLocation i = item_loopVariable;
 
                     // Only the item instance itself is skipped. Another item with the same bounds
                     // is still treated as an obstacle.
@@ -709,10 +706,9 @@ namespace examlib.Usercontrols
                 //get out max Rectangle size
                 Size SzL = StaticValues.ItemMinSize;
 
-                foreach (ItemLocation item_loopVariable in checkList)
+                foreach (ItemLocation item in checkList)
                 {
 
-                    ItemLocation item = item_loopVariable;
                     correctMySize(item,ft);
 
                     if (item.Width > SzL.Width)
@@ -722,10 +718,9 @@ namespace examlib.Usercontrols
                 }
    
 
-                foreach (ItemLocation item_loopVariable in checkList)
+                foreach (ItemLocation item in checkList)
                 {
 
-                    ItemLocation item = item_loopVariable;
                     item.Size = SzL;
                 }
 
@@ -736,9 +731,8 @@ namespace examlib.Usercontrols
 
             if (storyboard != null)
             {
-                foreach (ItemLocation item_loopVariable in storyboard)
+                foreach (ItemLocation item in storyboard)
                 {
-                    ItemLocation item = item_loopVariable;
 
                     correctMySize(item,ft);
                 }

@@ -102,8 +102,8 @@ namespace examlib.UserControls
         /// <param name="idToShow">Which guid to focus on</param>
         private void ThreadedgetAttachmentList(object idToShow)
         {
-            stores.IFileStore labelledThing = massStore.getFileStore();
-            Dictionary<uint, string> itemsummary = labelledThing.GetSummaryXMLOfType((int)this._DialogType);
+            stores.IFileStore fileStore = massStore.getFileStore();
+            Dictionary<uint, string> itemsummary = fileStore.GetSummaryXMLOfType((int)this._DialogType);
 
 
             // These lists are cleared on the worker thread before PopulateFromList moves to the UI
@@ -837,7 +837,7 @@ namespace examlib.UserControls
                 ListViewItem lvi = this.itemPanel1.SelectedItems[0];
                 lvi.EnsureVisible();
                 uint itemID = (uint)lvi.Tag;
-                AttachmentItem ai = this.attItems[(uint)itemID];
+                AttachmentItem ai = this.attItems[itemID];
 
 
 

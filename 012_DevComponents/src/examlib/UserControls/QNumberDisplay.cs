@@ -45,7 +45,7 @@ namespace examlib.UserControls
 		private bool movingRight = false ;
 		private bool moving = false ;
 
-		private System.EventHandler jhf ;
+		private System.EventHandler selectionChanged ;
 
 
 
@@ -378,8 +378,8 @@ namespace examlib.UserControls
 
 				PositionPanel2BasedOnSelectedQuestion(idx) ;
 
-				if (jhf != null)
-					jhf(this, new EventArgs()) ;
+				if (selectionChanged != null)
+					selectionChanged(this, new EventArgs()) ;
 
 			}
 		}
@@ -426,11 +426,11 @@ namespace examlib.UserControls
 		{
 			add
 			{
-				jhf += value ;
+				selectionChanged += value ;
 			}
 			remove
 			{
-				jhf -= value ;
+				selectionChanged -= value ;
 			}
 		}
 

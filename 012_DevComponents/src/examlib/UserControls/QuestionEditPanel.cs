@@ -35,8 +35,8 @@ namespace examlib.UserControls
             
             this.DoubleBuffered = true;
 
-            // The time box holds seconds, so 12 * 60 * 60 = 43200 is twelve hours.
-            tcTimeAllowed.Maximum = 12 * 60 * 60;   // 12 hrs.
+            // The time box holds seconds, so 43200 is twelve hours.
+            tcTimeAllowed.Maximum = examdata.StaticValues.MaxSecsPerQuestion;
 
             btnTiming.Text = ClientShell.getLanguagePhrase("Unlimited Time");
             lblTime.Text = ClientShell.getLanguagePhrase("Time Limit");

@@ -32,7 +32,7 @@ namespace examlib.UserControls
 		private bool moving;
 		private System.Timers.Timer panelMoveTimer = new System.Timers.Timer();
 		private Font fnt = new Font(FontFamily.GenericSansSerif, 16);
-		private EventHandler bg;
+		private EventHandler selectionChanged;
 		private int _NumberOfQuestions;
 		private int _iSelectedQuestion = -1;
 		private bool _bAllowNumberSelection = true;
@@ -45,7 +45,7 @@ namespace examlib.UserControls
 			add
 			{
 				EventHandler eventHandler;
-				EventHandler eventHandler2 = this.bg;
+				EventHandler eventHandler2 = this.selectionChanged;
 								// Lock-free add: the delegate list is rebuilt and swapped in with
 								// CompareExchange, retrying if another thread changed the field in
 								// between, so concurrent subscribers are never lost.
@@ -53,21 +53,21 @@ namespace examlib.UserControls
 				{
 					eventHandler = eventHandler2;
 					EventHandler value2 = (EventHandler)Delegate.Combine(eventHandler, value);
-					eventHandler2 = System.Threading.Interlocked.CompareExchange<EventHandler>(ref this.bg, value2, eventHandler);
+					eventHandler2 = System.Threading.Interlocked.CompareExchange<EventHandler>(ref this.selectionChanged, value2, eventHandler);
 				}
 				while (eventHandler2 != eventHandler);
 			}
 			remove
 			{
 				EventHandler eventHandler;
-				EventHandler eventHandler2 = this.bg;
+				EventHandler eventHandler2 = this.selectionChanged;
 								// Same compare-and-retry loop as add, so a concurrent add or
 								// remove cannot be overwritten.
 								do 
 				{
 					eventHandler = eventHandler2;
 					EventHandler value2 = (EventHandler)Delegate.Remove(eventHandler, value);
-					eventHandler2 = System.Threading.Interlocked.CompareExchange<EventHandler>(ref this.bg, value2, eventHandler);
+					eventHandler2 = System.Threading.Interlocked.CompareExchange<EventHandler>(ref this.selectionChanged, value2, eventHandler);
 				}
 				while (eventHandler2 != eventHandler);
 			}
@@ -387,9 +387,9 @@ namespace examlib.UserControls
 				// index beyond NumberOfQuestions; it is stored unchecked.
 				int idx = (pt.X - this.pnlNumbers.Location.X)/numSize.Width;
 				this.PositionPanel2BasedOnSelectedQuestion(idx);
-				if (this.bg != null)
+				if (this.selectionChanged != null)
 				{
-					this.bg(this, new EventArgs());
+					this.selectionChanged(this, new EventArgs());
 				}
 			}
 		}
@@ -442,8 +442,7 @@ namespace examlib.UserControls
 		private bool IsItemOnScreen(int idx)
 		{
 			Rectangle r = this.GetItemRectFromidx(idx);
-			Point pt = r.Location;
-			int iItemX = pt.X;
+			int iItemX = r.X;
 			// Slots are painted only when near a visible range measured against the primary screen
 			// width with a 100 px margin either side, which skips far off-screen numbers on long
 			// exams.

@@ -304,7 +304,7 @@ namespace examlib.UserControls.ColorPicUI
                 }
                 else if (im != null)
 				{
-					this.pictureBox1.Image = (Image)im;
+					this.pictureBox1.Image = im;
 				}
 				else
 				{

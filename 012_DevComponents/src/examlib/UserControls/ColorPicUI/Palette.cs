@@ -262,49 +262,48 @@ namespace examlib.UserControls.ColorPicUI
 			// Controls.Clear detaches the three designer controls, which is why each is re-added
 			// below when missing.
 			Controls.Clear();
-			int num = 2;
-			int num2 = num;
-			int num3 = num;
+			int spacing = 2;
+			int x = spacing;
+			int y = spacing;
 			int width = _config.BlockSize.Width;
 			int height = _config.BlockSize.Height;
 			PanelEx panelEx = new PanelEx();
 			panelEx.AutoScroll = true;
-			panelEx.Location = new Point(num2, num3);
+			panelEx.Location = new Point(x, y);
 			panelEx.BackColor = Color.Transparent;
-			panelEx.MinimumSize = new Size(0, height + num * 2);
+			panelEx.MinimumSize = new Size(0, height + spacing * 2);
 			panelEx.Visible = true;
 			panelEx.Anchor = AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right;
 			Controls.Add(panelEx);
 			foreach (Color paletteColor in _config.PaletteColors)
 			{
-				Color current = paletteColor;
-				ColorBlock colorBlock = new ColorBlock(current, current.Name);
+				ColorBlock colorBlock = new ColorBlock(paletteColor, paletteColor.Name);
 				colorBlock.Size = new Size(width, height);
 				// cols is never cleared, so every call to Display appends another set of blocks to
 				// it.
 				cols.Add(colorBlock);
 				panelEx.Controls.Add(colorBlock);
-				colorBlock.Location = new Point(num2, num3);
-				num2 += width + num;
-				if (num2 + width > Width)
+				colorBlock.Location = new Point(x, y);
+				x += width + spacing;
+				if (x + width > Width)
 				{
-					num2 = num;
-					num3 += height + num;
+					x = spacing;
+					y += height + spacing;
 				}
 				colorBlock.MouseUp += block_MouseUp;
 			}
 			// When the last row is only partly filled, its height is added here; a full row
 			// already advanced the height during the loop.
-			if (num2 > num)
+			if (x > spacing)
 			{
-				num3 += height + num * 2;
+				y += height + spacing * 2;
 			}
-			num2 = num;
-			panelEx.Size = new Size(Width - num * 2, num3);
-			num3 += num;
+			x = spacing;
+			panelEx.Size = new Size(Width - spacing * 2, y);
+			y += spacing;
 			PanelEx panelEx2 = new PanelEx();
-			panelEx2.Location = new Point(num2, num3);
-			panelEx2.Size = new Size(Width - num * 2, height + num * 2);
+			panelEx2.Location = new Point(x, y);
+			panelEx2.Size = new Size(Width - spacing * 2, height + spacing * 2);
 			panelEx2.BackColor = Color.DarkGray;
 			panelEx2.Visible = true;
 			panelEx2.Anchor = AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right;
@@ -315,22 +314,22 @@ namespace examlib.UserControls.ColorPicUI
 			CurrentColor = new ColorBlock(_config.DefaultForeColor, _config.DefaultForeColor.Name);
 			CurrentColor.Size = new Size(width, height);
 			panelEx2.Controls.Add(CurrentColor);
-			CurrentColor.Location = new Point(num, num);
-			num2 = num * 2 + width;
+			CurrentColor.Location = new Point(spacing, spacing);
+			x = spacing * 2 + width;
 			_erasePen = new Pen(_config.DefaultBackColor);
 			BackgroundColor = new ColorBlock(_config.DefaultBackColor, _config.DefaultBackColor.Name);
 			BackgroundColor.Size = new Size(width, height);
 			panelEx2.Controls.Add(BackgroundColor);
-			BackgroundColor.Location = new Point(num2, num);
-			num2 = num;
-			num3 += height + num * 3;
+			BackgroundColor.Location = new Point(x, spacing);
+			x = spacing;
+			y += height + spacing * 3;
 			if (!Controls.Contains(comboLineSelect))
 			{
 				Controls.Add(comboLineSelect);
 			}
-			comboLineSelect.Location = new Point(num2, num3);
+			comboLineSelect.Location = new Point(x, y);
 			comboLineSelect.Visible = true;
-			num3 += comboLineSelect.Height + num;
+			y += comboLineSelect.Height + spacing;
 			comboLineSelect.Items.Clear();
 			// Five empty items stand for widths 2^0 to 2^4 (1, 2, 4, 8, 16); listBox1_DrawItem
 			// paints each one as a line of that width.
@@ -342,79 +341,79 @@ namespace examlib.UserControls.ColorPicUI
 			{
 				Controls.Add(btnDrawTypes);
 			}
-			btnDrawTypes.Location = new Point(num2, num3);
+			btnDrawTypes.Location = new Point(x, y);
 			btnDrawTypes.Visible = true;
-			num3 += btnDrawTypes.Height + num;
+			y += btnDrawTypes.Height + spacing;
 			if (!Controls.Contains(btnResetPic))
 			{
 				Controls.Add(btnResetPic);
 			}
-			btnResetPic.Location = new Point(num2, num3);
+			btnResetPic.Location = new Point(x, y);
 			btnResetPic.Visible = true;
 			// This handler is added on every Display, so after n rebuilds one click raises
 			// ResetPicChange n times.
 			btnResetPic.Click += butResetPic_Click;
-			num3 += btnResetPic.Height + num;
+			y += btnResetPic.Height + spacing;
 			if (Parent != null)
 			{
 				MyPanel myPanel = Parent.Parent as MyPanel;
 				// Usable height is the MyPanel client height less a 16 pixel margin, less the
 				// scrollbar height when the horizontal bar shows. With no MyPanel this stays 0 and
 				// nothing is fitted.
-				int num4 = (myPanel != null) ? (myPanel.ClientSize.Height - 16) : 0;
+				int availableHeight = (myPanel != null) ? (myPanel.ClientSize.Height - 16) : 0;
 				if (myPanel != null && myPanel.HorizontalScroll.Visible)
 				{
-					num4 -= SystemInformation.HorizontalScrollBarHeight;
+					availableHeight -= SystemInformation.HorizontalScrollBarHeight;
 				}
-				if (myPanel != null && num4 < num3 + num)
+				if (myPanel != null && availableHeight < y + spacing)
 				{
-					num3 = num4 - num;
+					y = availableHeight - spacing;
 					// Lowest height that still holds the fixed controls plus one swatch row, so
 					// the palette never shrinks below that.
-					int num5 = btnResetPic.Height + num + btnDrawTypes.Height + num + comboLineSelect.Height + num + panelEx2.Height + num + height + num * 2;
-					if (num3 < num5)
+					int minHeight = btnResetPic.Height + spacing + btnDrawTypes.Height + spacing + comboLineSelect.Height + spacing + panelEx2.Height + spacing + height + spacing * 2;
+					if (y < minHeight)
 					{
-						num3 = num5;
+						y = minHeight;
 					}
-					num2 = num;
+					x = spacing;
 					// The controls are stacked upward from the bottom edge, so whatever space is
 					// left goes to the scrolling swatch panel.
-					num3 -= btnResetPic.Height + num;
-					btnResetPic.Location = new Point(num2, num3);
-					num3 -= btnDrawTypes.Height + num;
-					btnDrawTypes.Location = new Point(num2, num3);
-					num3 -= comboLineSelect.Height + num;
-					comboLineSelect.Location = new Point(num2, num3);
-					num2 = num * 2 + width;
-					BackgroundColor.Location = new Point(num2, num);
-					CurrentColor.Location = new Point(num, num);
-					num2 = num;
-					num3 -= panelEx2.Height + num;
-					panelEx2.Location = new Point(num2, num3);
-					num3 -= num * 2;
-					panelEx.Size = new Size(Width - num * 2, num3);
+					y -= btnResetPic.Height + spacing;
+					btnResetPic.Location = new Point(x, y);
+					y -= btnDrawTypes.Height + spacing;
+					btnDrawTypes.Location = new Point(x, y);
+					y -= comboLineSelect.Height + spacing;
+					comboLineSelect.Location = new Point(x, y);
+					x = spacing * 2 + width;
+					BackgroundColor.Location = new Point(x, spacing);
+					CurrentColor.Location = new Point(spacing, spacing);
+					x = spacing;
+					y -= panelEx2.Height + spacing;
+					panelEx2.Location = new Point(x, y);
+					y -= spacing * 2;
+					panelEx.Size = new Size(Width - spacing * 2, y);
 					// Swatches are resized to two per row, leaving room for a vertical scrollbar.
 					// Example: panel width 78 with a 17 pixel bar gives (78-17-6)/2 = 27.
-					width = (panelEx.Width - SystemInformation.VerticalScrollBarWidth - num * 3) / 2;
-					num2 = num;
-					num3 = num;
+					width = (panelEx.Width - SystemInformation.VerticalScrollBarWidth - spacing * 3) / 2;
+					x = spacing;
+					y = spacing;
 					foreach (Control control in panelEx.Controls)
 					{
 						control.Size = new Size(width, height);
-						control.Location = new Point(num2, num3);
-						num2 += width + num;
-						if (num2 + width > Width)
+						control.Location = new Point(x, y);
+						x += width + spacing;
+						if (x + width > Width)
 						{
-							num2 = num;
-							num3 += height + num;
+							x = spacing;
+							y += height + spacing;
 						}
 					}
 					// The final height is the available space, not the height the content needs.
-					num3 = num4;
+					y = availableHeight;
 				}
 			}
 			PopulateDrawTypesButMenu(_config.EnabledDrawModes);
-			MinimumSize = new Size(Width, num3);
+			MinimumSize = new Size(Width, y);
 			Size = MinimumSize;
 			ClientExam.GeneralUseControls.DrawingControl.ResumeDrawing(this);
 			ResumeLayout();

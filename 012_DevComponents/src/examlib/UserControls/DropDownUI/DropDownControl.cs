@@ -133,7 +133,7 @@ namespace examlib.UserControls.DropDownUI
             finally
             {
                 if (graphics != null)
-                    ((IDisposable)graphics).Dispose();
+                    graphics.Dispose();
             }
 
             LayoutBoxes();

@@ -435,7 +435,7 @@ namespace examlib.UserControls.DropDownUI
                         {
                             // At most 70 lists can be created; beyond that only a message is
                             // shown.
-                            if (_answer.getNumOfLists() < 70)
+                            if (_answer.getNumOfLists() < examdata.StaticValues.MaxItems)
                             {
                                 int num = (int)t.Tag;
                                 int selstart = t.SelectionStart;

@@ -239,7 +239,7 @@ namespace examlib.UserControls.DropDownUI
 		private void btnAddItem_Click(object sender, EventArgs e)
         {
             // Twenty options is the upper limit; past it only a message is shown.
-            if(_answer.getAnswerListSize(ComboListIndex)<20)
+            if(_answer.getAnswerListSize(ComboListIndex)<examdata.StaticValues.MaxDropDownOptions)
             {
                 // The new option's text is its index, e.g. "4" when four options exist, and the
                 // rows are rebuilt to show it.

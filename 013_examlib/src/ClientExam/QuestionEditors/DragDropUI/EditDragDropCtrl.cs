@@ -409,7 +409,7 @@ namespace ClientExam.QuestionEditors.DragDropUI
                             // For example, a left edge at 105 near an item at x=100 becomes 100.
                             // Each later check can override an earlier one, and the last item in
                             // the list that matches wins.
-                            int PlusMinus = 10;
+                            int PlusMinus = examdata.StaticValues.snapToGridAllowance;
                             if (p.X > c.Location.X - PlusMinus && p.X < c.Location.X + PlusMinus)
                                 p.X = c.Location.X;
                             if (p.Y > c.Location.Y - PlusMinus && p.Y < c.Location.Y + PlusMinus)

@@ -243,8 +243,8 @@ namespace ClientExam.QuestionEditors.MatchUI
                         {
                             int rightedgeOther = pic.Location.X + pic.Size.Width;
                             int bottomedgeOther = pic.Location.Y + pic.Size.Height;
-                            int MaxDistanceCanMoveY = 10;
-                            int MaxDistanceCanMoveX = 10;
+                            int MaxDistanceCanMoveY = StaticValues.snapToGridAllowance;
+                            int MaxDistanceCanMoveX = StaticValues.snapToGridAllowance;
 
                             // The checks run in order and later ones override earlier ones, so
                             // right and bottom edge alignment wins over left and top. For example,

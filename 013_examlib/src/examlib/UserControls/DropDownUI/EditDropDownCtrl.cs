@@ -439,7 +439,7 @@ namespace examlib.UserControls.DropDownUI
 				if (myTextBox.Tag != null && myTextBox.Tag is int && myTextBox.SelectionLength > 0)
 				{
 					// At most 70 lists are allowed.
-					if (_answer.getNumOfLists() < 70)
+					if (_answer.getNumOfLists() < examdata.StaticValues.MaxItems)
 					{
 						// The selection becomes a one-item list at gap tag, with that item set as
 						// correct, and the text around it is split. In "The cat sat", selecting
@@ -548,8 +548,8 @@ namespace examlib.UserControls.DropDownUI
 			// index must be a list index, and no list follows the last segment, so index + 1
 			// exists. Merges segment index, the correct answer and segment index + 1, with a space
 			// after the answer: "The ", "cat", "sat." gives "The cat sat.".
-			string test = string.Format("{0}{1} {2}", _answer.Strings[index], _answer.getCorrectAnswer(index), _answer.Strings[index + 1]);
-			_answer.UpdateString(test, index);
+			string finalstr = string.Format("{0}{1} {2}", _answer.Strings[index], _answer.getCorrectAnswer(index), _answer.Strings[index + 1]);
+			_answer.UpdateString(finalstr, index);
 			_answer.removeList(index);
 			_answer.removeString(index + 1);
 		}
