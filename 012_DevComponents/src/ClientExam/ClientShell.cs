@@ -1175,7 +1175,7 @@ namespace ClientExam
 
             if (xmlDeploy != null)
             {
-                ipadStore = ClientExamMassStore.PopulateFromXMLStr(this, (string)xmlDeploy, false);
+                ipadStore = ClientExamMassStore.PopulateFromXMLStr(this, xmlDeploy, false);
                 ipadStartTime = DateTime.Now;
                 // A new tablet session starts at question 0 with the clock at now; IPadResponse
                 // counts from here.
@@ -1435,7 +1435,7 @@ namespace ClientExam
 
             object tempVal = null;
 
-            switch ((string)((object[])obj)[0])
+            switch ((string)obj[0])
             {
                 case "User_Open":
                 case "User_Run":

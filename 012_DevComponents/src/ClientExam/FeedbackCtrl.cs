@@ -240,7 +240,7 @@ namespace ClientExam
             if (st.marks.TryGetValue(questIndex, out mark))
                 return mark;
             Question q = AnsweredQuestion(st, questIndex);
-            return q == null ? -1 : q.answerDetail.mark();
+            return q == null ? StaticValues.MARK_UNANSWERED : q.answerDetail.mark();
         }
 
         /// <summary>

@@ -101,11 +101,11 @@ namespace ClientExam {
         /// panel gives 153 and a 400 px panel gives 200.
         /// </summary>
         private void questionControl_setDivide(object sender, EventArgs e) {
-            int az = this.questionControl.questionPanel.Height + 3;
-            if (az > 200) {
-                az = 200;
+            int splitPosition = this.questionControl.questionPanel.Height + 3;
+            if (splitPosition > 200) {
+                splitPosition = 200;
             }
-            this.expandableSplitter2.SplitPosition = az;
+            this.expandableSplitter2.SplitPosition = splitPosition;
         }
 
         public ClientExam.QuestionWizard.SuperEditPanel[] GetEditPanels() {
@@ -207,9 +207,7 @@ namespace ClientExam {
                         int x = (AnswerPan.Width / 2) - (answerControl.Width / 2);
                         if (x < 8) {
                             
-                            Rectangle answerPanDisplayRectangle = AnswerPan.DisplayRectangle;
-                            Point locationRecordAnswerPanel = answerPanDisplayRectangle.Location;
-                            x = locationRecordAnswerPanel.X + 8;
+                            x = AnswerPan.DisplayRectangle.Location.X + 8;
                         }
                         answerControl.Location = new System.Drawing.Point(x, ((!lblAnswerDescription.Visible) ? 0 : (lblAnswerDescription.Bottom)) + 8);
                     }

@@ -255,16 +255,16 @@ namespace ClientExam
         {
             // The preview works on a copy made by an XML round trip, so marking or answering in
             // the preview cannot change the question being edited.
-            Question y = new Question(0, _curQuestion.answerDetail.massStore);
+            Question previewCopy = new Question(0, _curQuestion.answerDetail.massStore);
             string sqt = utils.SerializeHelper.generateXMLStr(this._curQuestion);
-            utils.SerializeHelper.populateFromXML(sqt, y);
+            utils.SerializeHelper.populateFromXML(sqt, previewCopy);
 
-            QuestionPreviewAndMark quest2 = new QuestionPreviewAndMark(y, QuestionPreviewAndMark.Type.preview);
-            quest2.WindowState = System.Windows.Forms.FormWindowState.Maximized;
-            quest2.ShowDialog(this);
-            quest2.Dispose();
-            quest2 = null;
-            y = null;
+            QuestionPreviewAndMark preview = new QuestionPreviewAndMark(previewCopy, QuestionPreviewAndMark.Type.preview);
+            preview.WindowState = System.Windows.Forms.FormWindowState.Maximized;
+            preview.ShowDialog(this);
+            preview.Dispose();
+            preview = null;
+            previewCopy = null;
         }
         #endregion
 

@@ -211,7 +211,7 @@ namespace clientstores
         {
             if (_ClientShell != null)
             {
-                uint id = Convert.ToUInt32(_ClientShell.AddGradeScheme());
+                uint id = _ClientShell.AddGradeScheme();
 
                 examProperties.GradingScheme newGrade = new examProperties.GradingScheme(id, this);
 
@@ -1140,7 +1140,7 @@ namespace clientstores
             if (oldexam.ExamComplete)
                 ed.finishExam();
 
-            ed.TimeAllowed = ((int)oldexam.ExamDuration) * 60;
+            ed.TimeAllowed = oldexam.ExamDuration * 60;
 
             int counter = 0;
             foreach (ExamDll.Question oldQ in oldexam.Questions)
@@ -1165,7 +1165,7 @@ namespace clientstores
                         tempRTB = null;
 
                         List<RtfBitmapRipper.RawBitmapData> images = RtfBitmapRipper.RipBitmapsFromRtf(oldQ.TheQuestion,
-                            Path.GetFileNameWithoutExtension(examName), (int)oldQ.QuestionNumber);
+                            Path.GetFileNameWithoutExtension(examName), oldQ.QuestionNumber);
 
                         foreach (RtfBitmapRipper.RawBitmapData image in images)
                         {
@@ -1233,7 +1233,7 @@ namespace clientstores
                         if (oldQ.QuestionType == ExamDll.EQuestionType.TYPE_MULTIPLECHOICE_1)
                             multi.MaxToSelect = 1;
                         else
-                            multi.MaxToSelect = 0;
+                            multi.MaxToSelect = StaticValues.MultiChoice_SELECT_UNLIMITED;
 
                         break;
                 }

@@ -361,7 +361,7 @@ namespace clientstores
                 {
                     using (BinaryWriter writer = new BinaryWriter(ostrm))
                     {
-                        byte[] fileCount = BitConverter.GetBytes((Int32)ids.Count);
+                        byte[] fileCount = BitConverter.GetBytes(ids.Count);
                         writer.Write(fileCount);
                         // A single zero byte after the count; the reader skips one byte at this
                         // point.

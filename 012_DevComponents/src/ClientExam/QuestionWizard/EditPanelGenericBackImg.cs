@@ -64,16 +64,16 @@ namespace ClientExam.QuestionWizard
             //image4 : user can add their own messy diagram
             if (answerDetail.getBackgroundImageID() == uint.MaxValue)
             {
-                examlib.UserControls.EditAttachSelectDialog a = new examlib.UserControls.EditAttachSelectDialog(this,
+                examlib.UserControls.EditAttachSelectDialog mediaDialog = new examlib.UserControls.EditAttachSelectDialog(this,
                     answerDetail.massStore, examdata.client.examProperties.AttachmentType.IMAGE);
                 // Reading Handle creates the dialog's window before ShowDialog, as the panel
                 // constructors do with their own handles.
-                var b = a.Handle;
-                if (a.ShowDialog(this) == DialogResult.OK)
+                var b = mediaDialog.Handle;
+                if (mediaDialog.ShowDialog(this) == DialogResult.OK)
                 {
                     // The text and the redraw change only after OK, so cancelling the picker
                     // leaves the image, the button and the answer as they were.
-                    answerDetail.setBackgroundImage(a.FileID);
+                    answerDetail.setBackgroundImage(mediaDialog.FileID);
                     btnBackground.Text = ClientShell.getLanguagePhrase("Clear Background Image");
                     this.RecalcSaveAndReDrawAnswer();
                 }

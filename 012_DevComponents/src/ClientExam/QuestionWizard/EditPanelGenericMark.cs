@@ -44,7 +44,7 @@ namespace ClientExam.QuestionWizard
                 loading = true;
 
                 chkMarkLater.Checked = answerDetail.MarkLater;
-                chkMarkAllNeeded.Checked = answerDetail.MarksPerItem == 0;
+                chkMarkAllNeeded.Checked = answerDetail.MarksPerItem == examdata.StaticValues.MARKSPERITEM_ALLNEEDED;
 
                 // The spinner's range is 1 to 99, so a stored 0 cannot be assigned to it. In that
                 // case the spinner keeps its previous value.
@@ -84,7 +84,7 @@ namespace ClientExam.QuestionWizard
             if (!loading)
             {
                 if (chkMarkAllNeeded.Checked)
-                    answerDetail.MarksPerItem = 0;
+                    answerDetail.MarksPerItem = examdata.StaticValues.MARKSPERITEM_ALLNEEDED;
                 else
                     answerDetail.MarksPerItem = (int)numMarksPerItem.Value;
 

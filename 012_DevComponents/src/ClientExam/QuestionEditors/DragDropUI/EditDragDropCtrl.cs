@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Drawing;
+using examdata;
 using examdata.client.examProperties;
 using examdata.client.examProperties.answers;
 using examlib.UserControls.Draggable;
@@ -451,35 +452,35 @@ namespace ClientExam.QuestionEditors.DragDropUI
                         // The reference comparison keeps the mover from snapping to itself.
                         if ((object)mover != (object)(other))
                         {
-                            if (moveLoc.X > other.Location.X - 10 && moveLoc.X < other.Location.X + 10)
+                            if (moveLoc.X > other.Location.X - StaticValues.snapToGridAllowance && moveLoc.X < other.Location.X + StaticValues.snapToGridAllowance)
                             {
                                 moveLoc.X = other.Location.X;
                             }
-                            if (moveLoc.Y > other.Location.Y - 10 && moveLoc.Y < other.Location.Y + 10)
+                            if (moveLoc.Y > other.Location.Y - StaticValues.snapToGridAllowance && moveLoc.Y < other.Location.Y + StaticValues.snapToGridAllowance)
                             {
                                 moveLoc.Y = other.Location.Y;
                             }
-                            if (moveLoc.X > other.Location.X + other.Size.Width - 10 && moveLoc.X < other.Location.X + other.Size.Width + 10)
+                            if (moveLoc.X > other.Location.X + other.Size.Width - StaticValues.snapToGridAllowance && moveLoc.X < other.Location.X + other.Size.Width + StaticValues.snapToGridAllowance)
                             {
                                 moveLoc.X = other.Location.X + other.Size.Width;
                             }
-                            if (moveLoc.Y > other.Location.Y + other.Size.Height - 10 && moveLoc.Y < other.Location.Y + other.Size.Height + 10)
+                            if (moveLoc.Y > other.Location.Y + other.Size.Height - StaticValues.snapToGridAllowance && moveLoc.Y < other.Location.Y + other.Size.Height + StaticValues.snapToGridAllowance)
                             {
                                 moveLoc.Y = other.Location.Y + other.Size.Height;
                             }
-                            if (((moveLoc.X + mover.Size.Width) > other.Location.X - 10) && ((moveLoc.X + mover.Size.Width) < other.Location.X + 10))
+                            if (((moveLoc.X + mover.Size.Width) > other.Location.X - StaticValues.snapToGridAllowance) && ((moveLoc.X + mover.Size.Width) < other.Location.X + StaticValues.snapToGridAllowance))
                             {
                                 moveLoc.X = other.Location.X - mover.Size.Width;
                             }
-                            if ((moveLoc.Y + mover.Size.Height) > other.Location.Y - 10 && (moveLoc.Y + mover.Size.Height) < (other.Location.Y + 10))
+                            if ((moveLoc.Y + mover.Size.Height) > other.Location.Y - StaticValues.snapToGridAllowance && (moveLoc.Y + mover.Size.Height) < (other.Location.Y + StaticValues.snapToGridAllowance))
                             {
                                 moveLoc.Y = other.Location.Y - mover.Size.Height;
                             }
-                            if (((moveLoc.X + mover.Size.Width) > other.Location.X + other.Size.Width - 10) && ((moveLoc.X + mover.Size.Width) < other.Location.X + other.Size.Width + 10))
+                            if (((moveLoc.X + mover.Size.Width) > other.Location.X + other.Size.Width - StaticValues.snapToGridAllowance) && ((moveLoc.X + mover.Size.Width) < other.Location.X + other.Size.Width + StaticValues.snapToGridAllowance))
                             {
                                 moveLoc.X = other.Location.X + other.Size.Width - mover.Size.Width;
                             }
-                            if ((moveLoc.Y + mover.Size.Height) > other.Location.Y + other.Size.Height - 10 && (moveLoc.Y + mover.Size.Height) < (other.Location.Y + other.Size.Height + 10))
+                            if ((moveLoc.Y + mover.Size.Height) > other.Location.Y + other.Size.Height - StaticValues.snapToGridAllowance && (moveLoc.Y + mover.Size.Height) < (other.Location.Y + other.Size.Height + StaticValues.snapToGridAllowance))
                             {
                                 moveLoc.Y = other.Location.Y + other.Size.Height - mover.Size.Height;
                             }

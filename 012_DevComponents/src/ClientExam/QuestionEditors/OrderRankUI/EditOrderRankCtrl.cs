@@ -218,16 +218,16 @@ namespace ClientExam.QuestionEditors.OrderRankUI
 			//Set Control Size here
 			if (AnswerRenderings.Count > 0)
 			{
-				CheckBox bb = AnswerRenderings[AnswerRenderings.Count - 1];
-				this.Size = new Size(bb.Right + 8, bb.Bottom + 8);
+				CheckBox lastBox = AnswerRenderings[AnswerRenderings.Count - 1];
+				this.Size = new Size(lastBox.Right + 8, lastBox.Bottom + 8);
 
 				if (_answer.getBackgroundImage() != null)
 				{
-					var x1 = _answer.getBackgroundImage().Size;
-					if (this.Size.Width < x1.Width)
-						this.Width = x1.Width;
-					if (this.Size.Height < x1.Height)
-						this.Height = x1.Height;
+					var imageSize = _answer.getBackgroundImage().Size;
+					if (this.Size.Width < imageSize.Width)
+						this.Width = imageSize.Width;
+					if (this.Size.Height < imageSize.Height)
+						this.Height = imageSize.Height;
 				}
 			}
 			this.ResumeLayout();

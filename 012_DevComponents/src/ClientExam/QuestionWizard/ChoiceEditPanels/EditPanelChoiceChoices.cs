@@ -60,7 +60,7 @@ namespace ClientExam.QuestionWizard.ChoiceEditPanels
         protected override void btnAdd_Click(object sender, EventArgs e) {
             // At most 70 choices; new choices get the next index, with its number as text and
             // uint.MaxValue as image ID meaning no image.
-            if (_answer.AnswerCount < 70)
+            if (_answer.AnswerCount < StaticValues.MaxItems)
             {
                 int idx = _answer.AnswerCount;
                 _answer.addAnswer(new Item(_answer.massStore, string.Format("{0}", idx), uint.MaxValue), idx, false);
@@ -100,17 +100,17 @@ namespace ClientExam.QuestionWizard.ChoiceEditPanels
             // with answer indexes.
             btnImg.Name = string.Format("btn{0}", idx);
 
-            int x = 0;
             int y = 0;
+            int x = 0;
             // Two rows per column: odd indexes sit 35 pixels lower, and each pair moves 206 pixels
             // right. For example index 5 goes to x=8+412, y=3+35.
             if (idx % 2 == 1)
-                x = 35;
-            y = (idx / 2) * 206;
+                y = 35;
+            x = (idx / 2) * 206;
 
             // Adding the scroll offset places a row correctly when the panel is already scrolled,
             // since Location is relative to the visible area.
-            btnImg.Location = new Point(y + 8 + scrollPnl.AutoScrollPosition.X, x + 3 + scrollPnl.AutoScrollPosition.Y);
+            btnImg.Location = new Point(x + 8 + scrollPnl.AutoScrollPosition.X, y + 3 + scrollPnl.AutoScrollPosition.Y);
             
             btnImg.Size = new Size(42, 32);
            

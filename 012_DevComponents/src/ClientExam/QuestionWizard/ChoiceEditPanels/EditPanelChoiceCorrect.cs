@@ -94,7 +94,7 @@ namespace ClientExam.QuestionWizard.ChoiceEditPanels
 
                 case State.MAXCHOICE:
                     prevSelection = _answer.MaxToSelect;
-                    setupChoiceButtons(0);
+                    setupChoiceButtons(examdata.StaticValues.MultiChoice_SELECT_UNLIMITED);
                     break;
             } // case
         }
@@ -109,7 +109,7 @@ namespace ClientExam.QuestionWizard.ChoiceEditPanels
         {
             switch (value)
             {
-                case 0:
+                case examdata.StaticValues.MultiChoice_SELECT_UNLIMITED:
                     ChoiceState = State.UNLIMIT;
                     btnMaxChoices.Text = ClientShell.getLanguagePhrase("Unlimited Choices");
                     numMaxChoices.Enabled = false;
@@ -159,7 +159,7 @@ namespace ClientExam.QuestionWizard.ChoiceEditPanels
         // -----------------------------
         private void validateMaxChoices(int newMaxChoices)
         {
-            if (newMaxChoices == 0)
+            if (newMaxChoices == examdata.StaticValues.MultiChoice_SELECT_UNLIMITED)
             {
                 _answer.MaxToSelect = newMaxChoices;
                 SaveOnly();

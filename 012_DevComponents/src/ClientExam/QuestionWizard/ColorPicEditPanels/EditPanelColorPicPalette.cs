@@ -133,7 +133,7 @@ namespace ClientExam.QuestionWizard.ColorPicEditPanels
         {
             // The palette holds at most 70 colours; at the limit nothing is added and a message is
             // shown.
-            if (_answer.PaletteObj.NumOfPaletteColors < 70)
+            if (_answer.PaletteObj.NumOfPaletteColors < examdata.StaticValues.MaxItems)
             {
                 _answer.PaletteObj.AddColor(colorBlock1.color);
                 _ctrl.UpdatePaletteDisplay();

@@ -79,7 +79,7 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
 
             // This is the same shared 70-item limit as the background panel, counting answers,
             // user answers and storyboard items together.
-            if (cnt + _answer.UserAnswers.Count + _answer.Storyboard.Count <= 70)
+            if (cnt + _answer.UserAnswers.Count + _answer.Storyboard.Count <= StaticValues.MaxItems)
             {
                 // Answer labels start at 1 ("Answer 1"), whereas background items start at 0.
                 ItemLocation itLoc = new ItemLocation(_answer.massStore, new Point(0, 0), StaticValues.ItemMinSize, String.Format("{0} {1}", ClientShell.getLanguagePhrase("Answer"), (cnt + 1)), uint.MaxValue);

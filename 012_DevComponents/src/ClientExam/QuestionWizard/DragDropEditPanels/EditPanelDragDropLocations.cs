@@ -74,7 +74,7 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
             int unique_count = _answer.UserAnswers.Count;
             // The limit counts user, fixed and storyboard items but not correct answers. The check
             // runs before the add, so a total of 70 still allows one more item.
-            if ((unique_count + _answer.Answers.Count + _answer.Storyboard.Count) <= 70)
+            if ((unique_count + _answer.Answers.Count + _answer.Storyboard.Count) <= StaticValues.MaxItems)
             {
                 ItemLocation newAnswer = new ItemLocation(_answer.massStore, new Point(0, 0), StaticValues.ItemMinSize, String.Empty, uint.MaxValue);
                 _answer.addUserAnswer(newAnswer);

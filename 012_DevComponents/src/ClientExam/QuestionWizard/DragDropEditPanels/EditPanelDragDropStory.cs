@@ -79,7 +79,7 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
             // The limit of 70 counts storyboard, user-answer and answer items together, so one
             // more is allowed while the sum is at most 70 (for example 20 + 25 + 25 = 70 still
             // adds one more, giving 71).
-            if (cnt + _answer.UserAnswers.Count + _answer.Answers.Count <= 70)
+            if (cnt + _answer.UserAnswers.Count + _answer.Answers.Count <= StaticValues.MaxItems)
             {
                 // The new item starts at the origin with the minimum size and no image
                 // (uint.MaxValue means "no image"); its name uses the pre-insert count, so the

@@ -128,7 +128,7 @@ namespace ClientExam.QuestionWizard.HotSpotEditPanels
             /// Determines the new spot for the button
             int idx = _answer.AnswerCount;
             // Accepts indexes 0 to 70, so at most 71 hotspots can exist.
-            if (idx <= 70)
+            if (idx <= StaticValues.MaxItems)
             {
                 /// close any items already being drawn
                 /// (user may have been working and started a new drawing)
@@ -243,7 +243,7 @@ namespace ClientExam.QuestionWizard.HotSpotEditPanels
             // rebuilds them so the indexes match again.
             removeBtn.Tag = iItemToAdd;
             removeBtn.Location = new Point(color.Right + 3, color.Top);
-            removeBtn.Anchor = (System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left));
+            removeBtn.Anchor = System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left;
             removeBtn.Size = new Size(32, 32);
             removeBtn.Image = ClientExam.Properties.Resources.DeleteImage;
             removeBtn.Click += new EventHandler(btnRemove_Click);

@@ -95,11 +95,11 @@ namespace ClientExam.QuestionWizard.MatchEditPanels
             /// Determines the new spot for the button
             int idx = _answer.Answers.Count;
             // Same cap as hotspots: indexes 0 to 70, at most 71 items.
-            if (idx <= 70)
+            if (idx <= examdata.StaticValues.MaxItems)
             {
                 // A new item starts at the origin, 32x32, with its index as text. uint.MaxValue is
                 // the no-image marker used in removeImage.
-                ItemLocation newItem = new ItemLocation(_answer.massStore, new Point(0,0),new Size(32, 32),
+                ItemLocation newItem = new ItemLocation(_answer.massStore, new Point(0,0),examdata.StaticValues.ItemMinSize,
                     String.Format("{0}", idx), uint.MaxValue);
 
                 /// adds a new item with defualt values

@@ -60,7 +60,7 @@ namespace ClientExam.QuestionWizard.OrderRankEditPanels
         protected override void btnAdd_Click(object sender, EventArgs e)
         {
             // A question holds at most 70 items; the add is refused with a message at that count.
-            if (_answer.AnswerCount < 70)
+            if (_answer.AnswerCount < examdata.StaticValues.MaxItems)
             {
                 // The new item's index equals the count before adding, e.g. 3 items give index 3,
                 // and this index is also used for its starting and correct positions.
