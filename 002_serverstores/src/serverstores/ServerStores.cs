@@ -231,7 +231,7 @@ namespace serverstores
                 foreach (UInt32 Id in IDS)
                 {
                     AttachmentItem fileItem = getFileByID(Id);
-                    returnedList.Add(fileItem.getThumbnailIcon());
+                    returnedList.Add(fileItem != null ? fileItem.getThumbnailIcon() : null);
                 }
             }
             return returnedList;
@@ -625,6 +625,7 @@ namespace serverstores
                                 reader.ReadByte(); // empty name length, always 0
                                 int count = BitConverter.ToInt32(bytes1, 0);
                                 UnicodeEncoding encoding = new UnicodeEncoding();
+                                UInt32[] keys = new UInt32[count];
                                 for (int i = 0; i < count; i++)
                                 {
                                     AttachmentItem attachmentItem = AttachmentItem.CreateFromHeaderByteArray(reader);
@@ -638,13 +639,9 @@ namespace serverstores
                                         fileStore._nextID = attachmentItem.GetID() + 1;
                                     }
                                     fileStore.updateItem(attachmentItem.GetID(), attachmentItem);
+                                    keys[i] = attachmentItem.GetID();
                                 }
-                                UInt32[] keys = fileStore.GetKeys();
-                                // Raw data is read in ascending key order of the whole store, not
-                                // in file order. This lines up with the headers only when the
-                                // store holds exactly the loaded items and the export wrote its
-                                // ids in ascending order. Existing entries with lower keys shift
-                                // which item receives each block.
+                                // Raw data is read in the same order as the headers in the file.
                                 for (int i = 0; i < count; i++)
                                 {
                                     AttachmentItem attachmentItem = fileStore.getByID(keys[i]);
