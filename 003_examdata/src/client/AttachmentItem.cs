@@ -165,11 +165,11 @@ namespace examdata.client {
             public Icon getFileIcon() {
                 try {
 
-                    // The temp file is named "icon_" plus FileName, so an existing file of that
+                    // The temp file is named "icon_" plus the name part of FileName, so an existing file of that
                     // name is overwritten and then deleted. Any failure is logged and null is
                     // returned.
                     string systBtmpPath = System.IO.Path.GetTempPath();
-                    string icBtmpPath = "icon_"+FileName;
+                    string icBtmpPath = "icon_"+Path.GetFileName(FileName);
                     string fn = systBtmpPath + icBtmpPath;
                     Log.LogMessage("exam.attachmentitem", LogLevel.logINFORM, "geticon - from tempfile={0}", fn);
                     File.WriteAllBytes(fn, rawFile);
@@ -261,7 +261,7 @@ namespace examdata.client {
                     if (!Directory.Exists(filePath)) {
                         Directory.CreateDirectory(filePath);
                     }
-                    filePath += _fileName;
+                    filePath += Path.GetFileName(_fileName);
                 } else {
                     if (File.Exists(filePath)) {
                         File.Delete(filePath);
@@ -461,6 +461,10 @@ namespace examdata.client {
                 using (MemoryStream mem = new MemoryStream(file,false)) {
                     using (BinaryReader sw = new BinaryReader(mem)) {
                         AttachmentItem newitem = AttachmentItem.CreateFromHeaderByteArray(sw);
+                        if (newitem == null) {
+                            Log.LogMessage("exam.attachmentitem", LogLevel.logWARN, "CreateFromByteArray - header could not be read");
+                            return (null);
+                        }
                         
                         Log.LogMessage("exam.attachmentitem", LogLevel.logANNOUNCE, "basic loaded2=" + newitem.ToString());
                         newitem.ReadRawFileFromByteArray(sw);
