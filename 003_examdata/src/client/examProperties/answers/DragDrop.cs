@@ -258,17 +258,21 @@ namespace examdata.client.examProperties.answers
             // human marking, while an empty item at that position just goes on to the next
             // candidate.
             int correctCount = 0;
+            List<ItemLocation> matchedItems = new List<ItemLocation>();
             //look for itemlocations in the correct list that have the same locationSize and class type to that in the user list
             foreach (ItemLocation userItem in this.userSelected)
             {
                 //find the one they match with. -> must match on size and location
                 foreach (ItemLocation correctItem in this.correctAnswers)
                 {
+                    if (matchedItems.Exists(m => object.ReferenceEquals(m, correctItem)))
+                        continue;
                     if (userItem.Size.Equals(correctItem.Size)) // would be quicker of object had a ==
                         if (userItem.Location.Equals(correctItem.Location)) // might be quicker if Point had a ==
                         {
                             if ((userItem.ImageID == correctItem.ImageID) && (userItem.Text == correctItem.Text))
                             {
+                                matchedItems.Add(correctItem);
                                 correctCount++;
                                 break;
                             }
