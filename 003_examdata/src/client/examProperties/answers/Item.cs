@@ -337,9 +337,8 @@ namespace examdata.client.examProperties.answers
             if (obj is ItemArea)
             {
                 ItemArea item = (ItemArea)obj;
-                // Arrays compare by reference here, so areas with equal points but separate arrays
-                // are not equal, and a null selectArea on the other item throws.
-                if (item.selectArea.Equals(this._selectArea))
+                // Areas compare point by point, and a null area only equals another null area.
+                if (SameArea(item.selectArea, this._selectArea))
                 {
                     if (item.DrawColor.Equals(this._DrawColor))
                     {
@@ -348,6 +347,15 @@ namespace examdata.client.examProperties.answers
                 }
             }
             return false;
+        }
+
+        private static bool SameArea(PointF[] a, PointF[] b)
+        {
+            if (a == b) return true;
+            if (a == null || b == null || a.Length != b.Length) return false;
+            for (int i = 0; i < a.Length; i++)
+                if (!a[i].Equals(b[i])) return false;
+            return true;
         }
 
         
