@@ -24,10 +24,10 @@ namespace examdata.client.examProperties.answers
             if (obj is ItemAreaHighlight)
             {
                 ItemAreaHighlight itemObj = (ItemAreaHighlight)obj;
-                // Array Equals compares references, so two items match here only when they share
-                // the same highlight array instance, not equal points. A null highlightArea on the
-                // other item throws.
-                if (itemObj.highlightArea.Equals(this.highlightArea))
+                // Highlight areas match when both are unset or hold equal points in the same order.
+                if (itemObj.highlightArea == this.highlightArea
+                    || (itemObj.highlightArea != null && this.highlightArea != null
+                        && System.Linq.Enumerable.SequenceEqual(itemObj.highlightArea, this.highlightArea)))
                 {
                      return base.Equals(itemObj);
                 }
