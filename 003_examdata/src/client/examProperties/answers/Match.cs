@@ -504,10 +504,9 @@ namespace examdata.client.examProperties.answers
                                 {
                                     case "ItemLocation":
                                         ItemLocation loc = new ItemLocation(massStore);
-                                        // Each item reads from the outer reader, not the subtree,
-                                        // so it advances the shared position that the subtree loop
-                                        // also follows.
-                                        loc.PopulateFromXmlSerializer(reader);
+                                        // Each item reads its attributes from the subtree
+                                        // reader, which stays on the item's element.
+                                        loc.PopulateFromXmlSerializer(subEntryReader);
                                         this.answers.Add(loc);
                                         break;
                                     default:
@@ -569,10 +568,10 @@ namespace examdata.client.examProperties.answers
         /// <returns>Cloned instance.</returns>
         public override Object Clone()
         {
-            // MaxLinks and FontFamily-style settings not listed here keep their constructor
-            // defaults in the copy, so MaxLinks resets on clone.
+            // Settings not listed here keep their constructor defaults in the copy.
             return new Match(this.massStore) 
             {
+                MaxLinks = this.MaxLinks,
                 _mark = this._mark,
                 _markLater = this._markLater,
                 _marksPerItem = this._marksPerItem,
