@@ -311,9 +311,13 @@ namespace examdata.client.examProperties.answers
                                 {
                                     case "Item":
                                         Item item = new Item(massStore);
-                                        // Each item reads from the outer reader, not the subtree,
-                                        // so it moves the shared position as well.
-                                        item.PopulateFromXmlSerializer(reader);
+                                        // Each item reads from its own subtree, so it cannot move
+                                        // past its own element.
+                                        using (XmlReader itemReader = subEntryReader.ReadSubtree())
+                                        {
+                                            itemReader.Read(); // onto the item's element
+                                            item.PopulateFromXmlSerializer(itemReader);
+                                        }
                                         this.answers.Add(item);
                                         break;
                                     default:
