@@ -467,7 +467,7 @@ namespace examdata.client.examProperties
             //nobodY is allowed to mess with this person currently doing exam
             if (order.Count < 1)
             {
-                this.randomOrder = null;
+                this.randomOrder = order;
                 this.HasBeenRandomized = false;
             }
             else
@@ -769,8 +769,8 @@ namespace examdata.client.examProperties
             this.Grades.Remove(getGradeObj(mark));
         }
         /// <summary>
-        /// Returns true only when the band is the first one or when it is added before an existing
-        /// band. An append at the end returns false even though the band was added.
+        /// Returns true when the band is added, whether as the first one, before an existing band,
+        /// or at the end.
         /// </summary>
         public bool AddGrade(int marklow, int markhigh, string gradeName)
         {
@@ -808,6 +808,7 @@ namespace examdata.client.examProperties
             if (marklow > value && marklow < 100)
             {
                 this.Grades.Add(new Grade(gradeName, marklow, markhigh));
+                return true;
             }
             return false;
         }
@@ -1183,6 +1184,7 @@ namespace examdata.client.examProperties
         public void PopulateFromXmlSerializer(XmlReader reader)
         {
             this.invalid = false;
+            this.myID = UInt32.MaxValue;
             do
             {
                 switch (reader.Name)
