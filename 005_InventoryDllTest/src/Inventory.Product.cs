@@ -30,6 +30,14 @@ namespace InventoryDllTest
             int samDesired,
             out int phkResult);
 
+        [DllImport("advapi32.dll", CharSet = CharSet.Auto)]
+        private static extern int RegOpenKeyEx(
+            IntPtr hKey,
+            string subKey,
+            int ulOptions,
+            int samDesired,
+            out IntPtr phkResult);
+
 
         /// <summary>
         /// Access-mask flags ORed into samDesired. KEY_WOW64_64KEY forces the 64-bit view and
@@ -155,7 +163,7 @@ namespace InventoryDllTest
                 samDesired = (int)RegistryRights.WriteKey;
             }
 
-            int hkResult = 0;
+            IntPtr hkResult = IntPtr.Zero;
 
             int result = RegOpenKeyEx(
                                         GetRegistryKeyHandle(parentKey),
@@ -217,9 +225,8 @@ namespace InventoryDllTest
 
 
         /// <summary>
-        /// Returns null when the Installer product key has no subkeys. With exactly one subkey,
-        /// each product becomes a root ITEM. With more than one, products become ELEMENT children
-        /// of a single ITEM root.
+        /// Returns null when the Installer product key has no subkeys. Otherwise products become
+        /// ELEMENT children of a single ITEM root.
         /// </summary>
         public override XmlDocument CollectInfo()
         {
@@ -251,10 +258,9 @@ namespace InventoryDllTest
             {
                 xmlDoc = new XmlDocument();
             }
-            // The wrapper root is created only for more than one subkey. With a single subkey,
-            // entries later in this method are appended directly to the document, so any product
-            // after the first would be a second root element.
-            if (reg.GetSubKeyNames().Length > 1)
+            // The wrapper root is created whenever there is at least one subkey, so all entries
+            // later in this method are appended under a single root element.
+            if (reg.GetSubKeyNames().Length > 0)
             {
                 xmlElement = xmlDoc.CreateElement(EInventoryItem_Main.ITEM.ToString());
                 xmlDoc.AppendChild(xmlElement);
@@ -531,8 +537,10 @@ namespace InventoryDllTest
             }
 
 
-            // Registry view of the current process
-            reg = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall");
+            // 32 bit registry view on a 64 bit operating system, otherwise the registry view of the current process
+            reg = wow6432 != null
+                ? OpenSubKey(Registry.LocalMachine, "Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall", false, RegWow64Options.KEY_WOW64_32KEY)
+                : Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall");
 
             i = 0;
 
@@ -544,7 +552,9 @@ namespace InventoryDllTest
                 {
                     i++;
 
-                    regSubKey = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + s);
+                    regSubKey = wow6432 != null
+                        ? OpenSubKey(Registry.LocalMachine, "Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + s, false, RegWow64Options.KEY_WOW64_32KEY)
+                        : Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\" + s);
 
                         _strInstallLocation = (string)regSubKey.GetValue("InstallLocation");
 
