@@ -39,11 +39,10 @@ namespace utils
             Int32 iSkipped = 0;
 
             // ONLY CARE ABOUT CHARACTERS THAT EXIST IN ARR TWO.
-            for (int i = 0; i < arrOne.Length - 1 && i < arrTwo.Length - 1; i++)
+            for (int i = 0; i < arrOne.Length && i < arrTwo.Length; i++)
             {
-                // The loop stops one short of the shorter string, so the last character of either
-                // string is never compared. For example, "abcd" against "abXd" compares only
-                // indexes 0 to 2 and gives "..c".
+                // The loop runs to the end of the shorter string. For example, "abcd" against
+                // "abXd" compares indexes 0 to 3 and gives "..c.".
                 if (arrOne[i] != arrTwo[i])
                 {
                     builder.Append(arrOne[i]);
@@ -73,8 +72,7 @@ namespace utils
 
         /// <summary>
         /// Moves an enum value forward or backward by changeVal positions in declaration order,
-        /// wrapping around. The wrap steps by Length - 1 rather than Length, so with four values,
-        /// moving forward one from the last value lands on index 1, not 0.
+        /// wrapping around, so moving forward one from the last value lands on index 0.
         /// </summary>
         public static T changeEnum<T>(T stage, int changeVal)
         {
@@ -95,11 +93,11 @@ namespace utils
             pos += changeVal;
 
             // loop the array round
-            for (; pos > (arrVals.Length - 1); pos -= (arrVals.Length - 1)) { }
+            for (; pos > (arrVals.Length - 1); pos -= arrVals.Length) { }
 
-            // Negative positions are wrapped the same way, again stepping by Length - 1.
+            // Negative positions are wrapped the same way, again stepping by Length.
             while (pos < 0)
-                pos += (arrVals.Length - 1);
+                pos += arrVals.Length;
 
             return arrVals[pos];
         }
