@@ -124,7 +124,7 @@ namespace utils
             }
             catch (Exception exp)
             {
-                Log.LogLoggingError(String.Format("Exception writing loglevel={0} log={1} \nexp={2}", level, String.Format(format, args), exp.ToString()));
+                Log.LogLoggingError(String.Format("Exception writing loglevel={0} log={1} \nexp={2}", level, format, exp.ToString()));
             }
         }
 
