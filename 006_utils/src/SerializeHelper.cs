@@ -247,6 +247,8 @@ namespace utils
             // Splits on ',', matching SEP_PROG1 used when writing.
             string[] itemList = szValue.Split(',');
             List<Color> colorList = new List<Color>();
+            if (szValue.Length == 0)
+                return colorList.ToArray();
             int i;
             foreach (string c in itemList)
             {
@@ -523,11 +525,11 @@ namespace utils
                 if (sb.Length > 0)
                     sb.Append(',');
 
-                // Numbers use the current culture. A culture whose decimal separator is ',' would
-                // break the split on ',' when reading back.
-                sb.Append(arrangement.X);
+                // Numbers use the invariant culture, so the decimal separator never clashes with
+                // the ',' used to split when reading back.
+                sb.Append(arrangement.X.ToString(System.Globalization.CultureInfo.InvariantCulture));
                 sb.Append('^');
-                sb.Append(arrangement.Y);
+                sb.Append(arrangement.Y.ToString(System.Globalization.CultureInfo.InvariantCulture));
             }
             writer.WriteAttributeString(szAttributeName, sb.ToString());
         }
@@ -568,11 +570,14 @@ namespace utils
         {
             List<PointF> points = new List<PointF>();
 
+            if (value.Length == 0)
+                return points.ToArray();
+
             string[] arrangements = value.Split(',');
             foreach (string a in arrangements)
             {
                 string[] isplit = a.Split('^');
-                points.Add(new PointF((float)Convert.ToDouble(isplit[0]), (float)Convert.ToDouble(isplit[1])));
+                points.Add(new PointF((float)Convert.ToDouble(isplit[0], System.Globalization.CultureInfo.InvariantCulture), (float)Convert.ToDouble(isplit[1], System.Globalization.CultureInfo.InvariantCulture)));
             }
 
             return points.ToArray();
