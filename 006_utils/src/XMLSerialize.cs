@@ -123,7 +123,7 @@ namespace utils
             //Encrypted data use only
             BinaryFormatter bf = null;
             object anElObject = null;
-            byte[] audata = System.Text.Encoding.ASCII.GetBytes(data);
+            byte[] audata = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(data);
             using (MemoryStream _netStream = new MemoryStream(audata))
             {
                 try
