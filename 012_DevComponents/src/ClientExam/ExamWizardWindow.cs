@@ -163,13 +163,14 @@ namespace ClientExam
                     else if (_massStore.HasTmpExam())
                     {
                         ExamDetail x = _massStore.GetTmpExam();
-                        // The temporary exam is cleared before the prompt, so it is not offered
-                        // again whichever button is pressed. On "Yes" it is still added, because
-                        // the local reference is kept.
-                        _massStore.resetTmpExam();
+                        // The temporary exam is cleared unless the prompt is cancelled, so it is
+                        // not offered again. On "Yes" it is still added, because the local
+                        // reference is kept.
+                        if (!x.changed) _massStore.resetTmpExam();
                         if (x.changed)
                         {
                             MessageResult dr = MessageBox2Btns.Show(this, ClientShell.getLanguagePhrase("Would you like to save this edit?"), "Taltetra - " + ClientShell.getLanguagePhrase("Save Exam"), ClientShell.getLanguagePhrase("Yes"),ClientShell.getLanguagePhrase("No"),true);
+                            if (dr != MessageResult.Cancel) _massStore.resetTmpExam();
                             switch (dr)
                             {
                                 case MessageResult.Btn1:
@@ -596,10 +597,10 @@ namespace ClientExam
             {
                 // source is the folder the shell prepares with the whole exam. It is deleted after
                 // a copy or on cancel.
-                string source = _clientShell.GetWholeExamToExport((uint)obj);
-                utils.Log.LogMessage("exam.client.wizard", utils.LogLevel.Serialize, "exam export Opening FolderDialog saved to={0}", source);
                 try
                 {
+                    string source = _clientShell.GetWholeExamToExport((uint)obj);
+                    utils.Log.LogMessage("exam.client.wizard", utils.LogLevel.Serialize, "exam export Opening FolderDialog saved to={0}", source);
                     string target = null;
                     if (_clientShell != null)
                     {
@@ -1223,11 +1224,16 @@ namespace ClientExam
 
             // Closing walks the wizard back one stage at a time, so every open editor gets its
             // save prompt. goBackAStep returns true only when the user chooses to stay in the
-            // question editor, which ends the walk.
+            // question editor, which ends the walk and cancels the close.
             while (state != WizardStage.SelectTask && state != WizardStage.Undefined)
             {
-                if (goBackAStep()) 
-                    break;
+                WizardStage stateBefore = state;
+                if (goBackAStep() || state == stateBefore)
+                {
+                    closingForm = false;
+                    e.Cancel = true;
+                    return;
+                }
             }
             // While a deployed exam is still running, the close is cancelled and the feedback view
             // is shown again. A stand-alone window never blocks closing this way.
