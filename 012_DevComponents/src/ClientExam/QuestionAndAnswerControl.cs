@@ -256,17 +256,19 @@ namespace ClientExam {
         }
 
         /// <summary>
-        /// LockAnswer runs on the calling thread before the marshal check. When called off the UI
-        /// thread, it therefore runs once there and once more after Invoke.
+        /// LockAnswer runs on the UI thread after the marshal check, so it runs once per call,
+        /// and only when an answer widget exists.
         /// </summary>
         internal void LockQuestion() {
-            this.answerControl.LockAnswer();
             if (this.InvokeRequired ) {
                 this.Invoke(new delEmpty(this.LockQuestion));
                 return;
             }
             this.QuestBlocker.Visible = true;
-            this.answerControl.lockDisplayforMarking(true);
+            if (this.answerControl != null) {
+                this.answerControl.LockAnswer();
+                this.answerControl.lockDisplayforMarking(true);
+            }
             this.ActiveControl = QuestBlocker;
         }
 
