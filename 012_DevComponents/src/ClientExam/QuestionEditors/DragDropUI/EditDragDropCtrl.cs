@@ -259,7 +259,25 @@ namespace ClientExam.QuestionEditors.DragDropUI
                     }
                 }
                 //remove all controls
+                Control[] oldCtrls = new Control[Controls.Count];
+                Controls.CopyTo(oldCtrls, 0);
                 this.Controls.Clear();
+                // Disposal is deferred while a handle exists because a rebuild can run inside an
+                // old item's own mouse handler.
+                MethodInvoker disposeOld = delegate
+                {
+                    foreach (Control old in oldCtrls)
+                    {
+                        if (old is DraggableItemControl)
+                        {
+                            old.Dispose();
+                        }
+                    }
+                };
+                if (IsHandleCreated)
+                    BeginInvoke(disposeOld);
+                else
+                    disposeOld();
                 //clear local lists
                 answerCtrls.Clear();
                 storyCtrls.Clear();
