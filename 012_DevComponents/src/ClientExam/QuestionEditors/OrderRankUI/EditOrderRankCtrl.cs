@@ -175,9 +175,7 @@ namespace ClientExam.QuestionEditors.OrderRankUI
 
 			while (j < count)
 			{
-				int currAns = _answer.getUserAns(j);
-				if (EditCorrect)
-					currAns = _answer.getCorrectAnswer(j);
+				int currAns = EditCorrect ? _answer.getCorrectAnswer(j) : _answer.getUserAns(j);
 
 				Item ans = _answer.getAnswer(currAns);
 				CheckBox myBut = setupDragButton();
