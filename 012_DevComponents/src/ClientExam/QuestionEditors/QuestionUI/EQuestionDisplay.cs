@@ -45,7 +45,7 @@ namespace ClientExam.QuestionEditors.QuestionUI
         private void textbox_TextChanged(object sender, EventArgs e) {
             // progchange is set while Display fills the box, so loading text does not count as an
             // edit and trigger a save.
-            if (!progchange)
+            if (!progchange && QuestionToDisplay != null)
             {
                 QuestionToDisplay.questionDetail.text = txtEditText.Text;
                 QuestionToDisplay.updateMeInStore();
