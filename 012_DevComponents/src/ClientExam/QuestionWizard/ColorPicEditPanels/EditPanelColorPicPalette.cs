@@ -49,6 +49,7 @@ namespace ClientExam.QuestionWizard.ColorPicEditPanels
             chkText.Visible = false;
 
             this.VisibleChanged += EditPanelColorPicPalette_VisibleChanged;
+            this.Disposed += (s, ev) => { _ctrl.ForeColorChange -= ForeColorChanged; _ctrl.EraseColorChange -= EraseColorChanged; };
         }
 
         public override String blurb()
@@ -158,22 +159,24 @@ namespace ClientExam.QuestionWizard.ColorPicEditPanels
         {
             // Colours are compared by their A, R, G and B values, so a named colour and an ARGB
             // colour with the same values count as equal. A removed default fore colour falls back
-            // to palette entry 0 and a removed erase colour to entry 1; both assume the palette
-            // still has at least two entries.
+            // to palette entry 0 and a removed erase colour to entry 1; each applies only when
+            // that entry still exists.
             _answer.PaletteObj.RemoveColor(colorBlock1.color);
 
             // if removing the default color - set the default color index back to list position 0
             if (   (_answer.PaletteObj.DefaultForeColor.A == colorBlock1.color.A)
                 && (_answer.PaletteObj.DefaultForeColor.R == colorBlock1.color.R)
                 && (_answer.PaletteObj.DefaultForeColor.G == colorBlock1.color.G)
-                && (_answer.PaletteObj.DefaultForeColor.B == colorBlock1.color.B) )
+                && (_answer.PaletteObj.DefaultForeColor.B == colorBlock1.color.B)
+                && (_answer.PaletteObj.NumOfPaletteColors > 0) )
                _answer.PaletteObj.DefaultForeColor = _answer.PaletteObj.PaletteColors[0];
 
             // if removing the erase color - set the erase color index back to list position 1
             if (   (_answer.PaletteObj.DefaultBackColor.A == colorBlock1.color.A)
                 && (_answer.PaletteObj.DefaultBackColor.R == colorBlock1.color.R)
                 && (_answer.PaletteObj.DefaultBackColor.G == colorBlock1.color.G)
-                && (_answer.PaletteObj.DefaultBackColor.B == colorBlock1.color.B))
+                && (_answer.PaletteObj.DefaultBackColor.B == colorBlock1.color.B)
+                && (_answer.PaletteObj.NumOfPaletteColors > 1))
                 _answer.PaletteObj.DefaultBackColor = _answer.PaletteObj.PaletteColors[1];
 
             _ctrl.UpdatePaletteDisplay();
