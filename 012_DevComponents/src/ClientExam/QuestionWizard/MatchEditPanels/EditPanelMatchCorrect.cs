@@ -300,7 +300,8 @@ namespace ClientExam.QuestionWizard.MatchEditPanels
                     numMaxChoices.Value = iMax;
                     _answer.MaxLinks = iMax;
                     progSetting = false;
-                    // Returns without SaveOnly, so this path does not save the new limit here.
+                    // Saves the new limit before returning.
+                    this.SaveOnly();
                     return;
                 }
                 else
