@@ -83,8 +83,8 @@ namespace ClientExam.UserControls
 
                 btnMin.Location = p;
                 // The mark is taken from the button top, rounded up. With Height 254 and a 16 px
-                // button, a top of 119 gives 100 - (111/238*100) = 53.4, so the mark is 54.
-                _minMark = (int)Math.Ceiling(100 - ((p.Y - (btnMin.Height / 2f)) / ((float)this.Height - btnMin.Height) * 100));
+                // button, a top of 119 gives 100 - (119/238*100) = 50, so the mark is 50.
+                _minMark = (int)Math.Ceiling(100 - (p.Y / ((float)this.Height - btnMin.Height) * 100));
                 btnMin.Text = string.Format("{0} Min", _minMark);
                 FireChangeEvent();
             }
@@ -123,7 +123,7 @@ namespace ClientExam.UserControls
 
                 btnMax.Location = p;
                 // btnMin.Height is used because both buttons are always given the same height.
-                _maxMark = (int)Math.Ceiling(100 - ((p.Y - (btnMin.Height / 2f)) / ((float)this.Height - btnMin.Height) * 100));
+                _maxMark = (int)Math.Ceiling(100 - (p.Y / ((float)this.Height - btnMin.Height) * 100));
                 btnMax.Text = string.Format("{0} Max", _maxMark);
                 FireChangeEvent();
             }
