@@ -98,8 +98,8 @@ namespace DevComponents.DotNetBar.Metro.Rendering
             {
                 // Move as mouse moves
                 bounds.Location = renderingInfo.ItemPaintArgs.ContainerControl.PointToClient(System.Windows.Forms.Control.MousePosition);
-                // Location is a struct returned by copy, so this Offset has no effect on bounds.
-                bounds.Location.Offset(-mt.DragStartPoint.X, -mt.DragStartPoint.Y);
+                // Shift by the grab point so the tile follows where it was grabbed.
+                bounds.Offset(-mt.DragStartPoint.X, -mt.DragStartPoint.Y);
                 oldClip = g.Clip;
                 g.SetClip(bounds, CombineMode.Replace);
             }
