@@ -233,10 +233,10 @@ namespace ExamDll
         {
             try
             {
-                // bStart sets the cursor to -1 before the decrement, so the index becomes -2 and
-                // the lookup fails, returning null.
+                // bStart sets the cursor past the end before the decrement, so the index lands
+                // on the last question.
                 if (bStart)
-                    _iCurrentNum = -1;
+                    _iCurrentNum = _listQuestions.Count;
                 // Stepping before index 0 leaves the cursor negative after the null return; a
                 // later GetNextQuestion climbs back from there.
                 _iCurrentNum--;
