@@ -151,6 +151,7 @@ namespace FileTransferDll
             try
             {
                 bool bFound = false;
+                int iHeaderBytes = 0;
 
                 Byte[] bytes = new Byte[_packetSize];
                 long iTotalBytesSinceUpdate = 0;
@@ -164,17 +165,29 @@ namespace FileTransferDll
                     int iBytesProcessed = 0;
 
                     // Read may return fewer bytes than asked; 0 means the peer closed.
-                    int i = _networkStream.Read(bytes, 0, bytes.Length);
-                    int iBytesRecvd = i;
+                    int i = _networkStream.Read(bytes, iHeaderBytes, bytes.Length - iHeaderBytes);
+                    int iBytesRecvd = iHeaderBytes + i;
                     if (i <= 0)
                     {
                         // we're done reading
                         break;
                     }
-                    // The header is parsed from the first read only; bytes after the second ESC in
+                    // The header is parsed once both ESCs have arrived; bytes after the second ESC in
                     // that read are file data.
                     if (bFound == false )
                     {
+                        int iEscCount = 0;
+                        for (int j = 0; j < iBytesRecvd; j++)
+                        {
+                            if (bytes[j] == 0x1b)
+                                iEscCount++;
+                        }
+                        if (iEscCount < 2 && iBytesRecvd < bytes.Length)
+                        {
+                            iHeaderBytes = iBytesRecvd;
+                            continue;
+                        }
+                        iHeaderBytes = 0;
                         bFound = GetFileDetails(bytes, iBytesRecvd, ref iBytesProcessed);
                     }
 
