@@ -145,7 +145,7 @@ namespace LanviRo
             // first field leaves the last username with no image.
             String[] ary = imageData.Split((char)1);
 
-            for (int i = 1; i < ary.Length; i += 2)
+            for (int i = 1; i + 1 < ary.Length; i += 2)
             {
                 if (!String.IsNullOrEmpty(ary[i]))
                 {
