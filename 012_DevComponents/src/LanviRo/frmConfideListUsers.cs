@@ -54,9 +54,15 @@ namespace LanviRo
                 sharpCtrl.checkChanged += contact_checkChanged;
                 if (sChat.imgLocation != null && sChat.imgLocation != "")
                 {
-                    // Image.FromFile throws if the path is missing or not an image, which aborts
-                    // construction of the form.
-                    sharpCtrl.lblImg.Image = clsUtils.scaleImageDownWtAspectRatio(System.Drawing.Image.FromFile(sChat.imgLocation), sharpCtrl.lblImg.Size);
+                    // Image.FromFile throws if the path is missing or not an image; the row is then
+                    // shown without a picture.
+                    try
+                    {
+                        sharpCtrl.lblImg.Image = clsUtils.scaleImageDownWtAspectRatio(System.Drawing.Image.FromFile(sChat.imgLocation), sharpCtrl.lblImg.Size);
+                    }
+                    catch (Exception)
+                    {
+                    }
                 }
 
             }
