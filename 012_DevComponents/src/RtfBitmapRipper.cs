@@ -55,9 +55,9 @@ static class RtfBitmapRipper
             int imgCount = 1;
             while (firstIndex > -1)
             {
-                // The picture block is taken to end at the first closing brace after its start, so
-                // nested groups inside the pict would cut the hex data short.
-                int lastIndex = rtfToRip.IndexOf("}", firstIndex);
+                // The picture block is taken to end at the brace that closes its group, so nested
+                // groups inside the pict are kept with the hex data.
+                int lastIndex = FindGroupEnd(rtfToRip, firstIndex);
                 string imgRTF = rtfToRip.Substring(firstIndex, lastIndex - firstIndex);
 
                 RawBitmapData bitmapData = RetrieveRawBitmapData(imgRTF);
@@ -83,11 +83,10 @@ static class RtfBitmapRipper
     {
         RawBitmapData bitmapData = new RawBitmapData();
 
-        // Control words sit before the first newline and the hex data after it; a picture with no
-        // newline in its block gives -1 here and the Substring below throws.
-        int indexOfWhiteSpaceDelimeter = imgRTF.IndexOf("\n");
-        string imgByteArrayString = imgRTF.Substring(indexOfWhiteSpaceDelimeter + 1, imgRTF.Length - (indexOfWhiteSpaceDelimeter + 1));
-        string rtfImgHeader = imgRTF.Substring(0, indexOfWhiteSpaceDelimeter);
+        // Control words and nested groups come first, the hex data after the last of them.
+        int indexOfData = FindDataStart(imgRTF);
+        string imgByteArrayString = imgRTF.Substring(indexOfData);
+        string rtfImgHeader = imgRTF.Substring(0, indexOfData);
 
         RetrieveRawBitmapHeaderData(rtfImgHeader, ref bitmapData);
 
@@ -150,6 +149,55 @@ static class RtfBitmapRipper
         // 0.06944445 is 1/14.4, so at 96 DPI 1440 twips gives 1440 * 0.06944445 * 96 / 100 = 96
         // pixels.
         return (int)Math.Round(measurementInTwips * 0.06944445f * dpiForConvert / 100);
+    }
+
+    private static int FindGroupEnd(string rtf, int start)
+    {
+        int depth = 0;
+        for (int i = start; i < rtf.Length; i++)
+        {
+            char ch = rtf[i];
+            if (ch == '\\')
+                i++;
+            else if (ch == '{')
+                depth++;
+            else if (ch == '}' && --depth == 0)
+                return i;
+        }
+        return -1;
+    }
+
+    private static int FindDataStart(string rtf)
+    {
+        int depth = 0;
+        for (int i = 1; i < rtf.Length; i++)
+        {
+            char ch = rtf[i];
+            if (ch == '\\')
+            {
+                // A control word: letters, an optional signed number and one space.
+                if (i + 1 < rtf.Length && !Char.IsLetter(rtf[i + 1]))
+                {
+                    i++;
+                    continue;
+                }
+                while (i + 1 < rtf.Length && Char.IsLetter(rtf[i + 1]))
+                    i++;
+                if (i + 1 < rtf.Length && rtf[i + 1] == '-')
+                    i++;
+                while (i + 1 < rtf.Length && IsDigit(rtf[i + 1]))
+                    i++;
+                if (i + 1 < rtf.Length && rtf[i + 1] == ' ')
+                    i++;
+            }
+            else if (ch == '{')
+                depth++;
+            else if (ch == '}')
+                depth--;
+            else if (depth == 0 && !Char.IsWhiteSpace(ch))
+                return i;
+        }
+        return rtf.Length;
     }
 
     private static bool IsDigit(int character)
