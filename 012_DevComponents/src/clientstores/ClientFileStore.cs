@@ -284,7 +284,7 @@ namespace clientstores
                 }
                 // Clearing files makes the next LoadStandAlone read the restored file back from
                 // disk.
-                files = null;
+                files = new ClientStore<AttachmentItem>();
             }
         }
 
