@@ -296,7 +296,7 @@ namespace examdata.client.examProperties
             {
                 if (!System.IO.Directory.Exists(filePath))
                     System.IO.Directory.CreateDirectory(filePath);
-                filePath = filePath + this._fileName;
+                filePath = filePath + System.IO.Path.GetFileName(this._fileName);
             }
             else if (System.IO.File.Exists(filePath))
             {
