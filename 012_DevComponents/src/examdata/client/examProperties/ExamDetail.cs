@@ -374,6 +374,7 @@ namespace examdata.client.examProperties
                 newIndex = 0;
             }
             questionsStoreIndexIds.Insert(newIndex, val);
+            updateMeInStore();
         }
 
 		/// <summary>
@@ -541,11 +542,10 @@ namespace examdata.client.examProperties
         /// </summary>
         public void setRandomOrder(List<int> order)
         {
-            // An empty list clears the shuffle; randomOrder then becomes null, which
-            // getRandomOrder and XmlSerialize must allow for.
+            // An empty list clears the shuffle; randomOrder then becomes an empty list.
             if (order.Count < 1)
             {
-                randomOrder = null;
+                randomOrder = new List<int>();
                 HasBeenRandomized = false;
             }
             else
@@ -627,8 +627,8 @@ namespace examdata.client.examProperties
             //read all the attributes in this object.
             do
             {
-                // Only the Exam element is handled; the loop reads on to the end of the reader, so
-                // the reader is consumed.
+                // Only the Exam element is handled; the loop reads on until one has been read, and
+                // leaves the reader on that element.
                 string name = reader.Name;
                 String value = reader.Value;
                 switch (name)
@@ -700,7 +700,7 @@ namespace examdata.client.examProperties
                         // Returns from the attributes to the element so the next Read advances
                         // correctly.
                         reader.MoveToElement();
-                        break;
+                        return;
                 }
             } while (reader.Read());
         }
