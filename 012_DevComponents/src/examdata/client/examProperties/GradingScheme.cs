@@ -178,11 +178,12 @@ namespace examdata.client.examProperties
                     return false;
                 }
             }
-            // maxmark is the high mark of the last grade in list order. Even when the grade is
-            // added here, false is returned.
+            // maxmark is the high mark of the last grade in list order. When the grade is
+            // added here, true is returned.
             if (marklow > maxmark && marklow < 100)
             {
                 Grades.Add(new Grade(gradeName, marklow, markhigh));
+                return true;
             }
             return false;
         }
