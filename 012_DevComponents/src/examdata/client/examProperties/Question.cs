@@ -72,15 +72,15 @@ namespace examdata.client.examProperties
             if (obj is object[])
             {
                 object[] tmp = (object[])obj;
+                // ItemChanged is cleared even when the first slot held no uint and nothing was
+                // written, and it is cleared before the store call, so a change flagged during the
+                // update stays flagged for the next update.
+                ItemChanged = false;
                 if (tmp[0] is uint)
                 {
                     uint qid = (uint)tmp[0];
                     massStore.updateQuestion(qid, this);
                 }
-                // ItemChanged is cleared even when the first slot held no uint and nothing was
-                // written, and it is cleared after the store call, so a change flagged during the
-                // update is lost.
-                ItemChanged = false;
                 EventHandler eventHandler = tmp[1] as EventHandler;
                 if (eventHandler != null)
                 {
@@ -101,6 +101,7 @@ namespace examdata.client.examProperties
         public Question(stores.IExamMassStore p_massStore, System.Xml.XmlReader reader)
         {
             this.massStore = p_massStore;
+            myID = uint.MaxValue;
             PopulateFromXmlSerializer(reader);
         }
 
