@@ -139,11 +139,11 @@ namespace examdata.client.examProperties.answers
             int replaceIndex;
             T tmp;
             // loop around swapping places so each item ends up in a random place
-            // start at the end and swap each item with any random one before it.
-            for (int x = randomOrder.Count - 1; x > 1; --x)
+            // start at the end and swap each item with any random one at or before it.
+            for (int x = randomOrder.Count - 1; x > 0; --x)
             {
                 //get random index up to x
-                replaceIndex = random.Next(x);
+                replaceIndex = random.Next(x + 1);
 
                 if (replaceIndex != x)
                 {
