@@ -718,10 +718,9 @@ namespace examdata.client.examProperties.answers
             if (blank) return -1;
             if (MarksPerItem == 0)
             {
-                // All-or-nothing marking: this counts against every entry including line breaks,
-                // and a line break never scores, so a question that contains a line break can only
-                // score 0 in this mode.
-                if ((count == this.listOfAnswers.Count)) return 1;  //full marks
+                // All-or-nothing marking: this counts against the real lists only, since a line
+                // break never scores.
+                if ((count == countRealLists())) return 1;  //full marks
                 else return 0;  //zero marks
             }
 
@@ -730,8 +729,16 @@ namespace examdata.client.examProperties.answers
         }
         public override int maxMarks()
         {
-            // The maximum counts every entry, line breaks included.
-            return AnswerUtils.maxMarks(this.listOfAnswers.Count, this.MarksPerItem);
+            // The maximum counts the real lists only, line breaks excluded.
+            return AnswerUtils.maxMarks(countRealLists(), this.MarksPerItem);
+        }
+
+        private int countRealLists()
+        {
+            int n = 0;
+            foreach (DropDownItems d in this.listOfAnswers)
+                if (d != null && !d.IsNull) n++;
+            return n;
         }
 
         public override Object Clone()
