@@ -470,7 +470,7 @@ namespace examdata.client.examProperties.answers
                                 {
                                     case "ItemLocation":
                                         ItemLocation toAdd = new ItemLocation(this.massStore);
-                                        toAdd.PopulateFromXmlSerializer(reader);
+                                        toAdd.PopulateFromXmlSerializer(subtreeAns);
                                         this.answers.Add(toAdd);
                                         break;
                                     default:
@@ -527,6 +527,7 @@ namespace examdata.client.examProperties.answers
             newOne._mark = this._mark;
             newOne._markLater = this._markLater;
             newOne._marksPerItem = this._marksPerItem;
+            newOne.MaxLinks = this.MaxLinks;
             newOne.answers = StaticValues.DeepCopy(this.answers);
             newOne.correctAnswers = StaticValues.DeepCopy(this.correctAnswers);
             newOne.userSelected = StaticValues.DeepCopy(this.userSelected);
