@@ -56,8 +56,24 @@ namespace examlib
             _exams = _clientShell.GetExamSummary();
             utils.Log.LogMessage("exam.client.deployTeacher", LogLevel.Comms, "Exam Summary loaded");
             // This runs on the pool thread. UpdateDisplay moves itself onto the parent's UI thread
-            // before it touches the tree.
+            // before it touches the tree. Until the parent has a window handle the update waits
+            // for HandleCreated instead.
+            if (!_parent.IsHandleCreated)
+            {
+                _parent.HandleCreated += parent_HandleCreated;
+                if (!_parent.IsHandleCreated)
+                {
+                    return;
+                }
+                _parent.HandleCreated -= parent_HandleCreated;
+            }
             this.UpdateDisplay();
+        }
+
+        private void parent_HandleCreated(object sender, EventArgs e)
+        {
+            _parent.HandleCreated -= parent_HandleCreated;
+            UpdateDisplay();
         }
 
         private void UpdateDisplay()
