@@ -409,6 +409,7 @@ namespace examlib
                         QuestProgressBar.Text = "Question FINISHED";
                         QuestProgressBar.Value = TimeUserSpentOnQuestion;
                         questTimer.Stop();
+                        questionDisplay1.QuestionToDisplay = curQuestion;
                         questionDisplay1.LockQuestion();
                         showQuestion = false;
                     }
