@@ -179,6 +179,7 @@ namespace examlib
                 TimingState = State.TIME;
                 btnTiming.Text = ClientShell.getLanguagePhrase("Time Limit");
                 numTimeAllowed.Value = TimeAllowed;
+                TimeAllowed = (int)numTimeAllowed.Value;
                 numTimeAllowed.Enabled = true;
 
             }
