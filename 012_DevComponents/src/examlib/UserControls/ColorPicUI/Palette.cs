@@ -461,9 +461,12 @@ namespace examlib.UserControls.ColorPicUI
 				AddButtonToDrawModes(buttonItem3, "Eraser", Resources.eraser, list);
 			}
 			btnDrawTypes.SubItems.AddRange(list.ToArray());
-			// Always selects Pen and raises DrawModeChange, even when Pen is not among the enabled
-			// modes.
-			buttonItem_Click(buttonItem1, EventArgs.Empty);
+			// Selects the first enabled mode and raises DrawModeChange; nothing is selected when no
+			// mode is enabled.
+			if (list.Count > 1)
+			{
+				buttonItem_Click(list[1], EventArgs.Empty);
+			}
 		}
 
 		private void AddButtonToDrawModes(ButtonItem but, string szName, System.Drawing.Image im, List<BaseItem> listControls)
