@@ -25,6 +25,8 @@ namespace examlib.UserControls.DragDropUI
 		private Point previousLocation = new Point(-1, -1);
 		private Point originalLocation = new Point(-1, -1);
 		private bool lockDisplay4Mark;
+		private Image originalBackgroundImage;
+		private Image scaledBackgroundImage;
 
 		public DragDropControl() : base()
 		{
@@ -81,12 +83,18 @@ namespace examlib.UserControls.DragDropUI
 											(int)Math.Truncate(minSize.Height * displayScale));
 						if (BackgroundImage != null)
 						{
-							Size scaleImageSize = new Size((int)Math.Truncate(BackgroundImage.Width * displayScale),
-															(int)Math.Truncate(BackgroundImage.Height * displayScale));
-							// The background image is replaced with a shrunk copy on every display
-							// that needs scaling, so repeated displays shrink it again from the
-							// already scaled image.
-							BackgroundImage = DrawingUtils.resizeImage(BackgroundImage, scaleImageSize);
+							if (BackgroundImage != scaledBackgroundImage)
+								originalBackgroundImage = BackgroundImage;
+							Size scaleImageSize = new Size((int)Math.Truncate(originalBackgroundImage.Width * displayScale),
+															(int)Math.Truncate(originalBackgroundImage.Height * displayScale));
+							// The background image is replaced with a shrunk copy of the original
+							// image on every display that needs scaling; the previous copy is
+							// disposed.
+							Image oldScaledImage = scaledBackgroundImage;
+							scaledBackgroundImage = DrawingUtils.resizeImage(originalBackgroundImage, scaleImageSize);
+							BackgroundImage = scaledBackgroundImage;
+							if (oldScaledImage != null)
+								oldScaledImage.Dispose();
 						}
 					}
 				}
