@@ -66,7 +66,8 @@ namespace examlib.UserControls.Draggable
         private Image storeImg;
 
         public DraggableItemControl(stores.IExamMassStore p_massStore, DraggableItemControl toCopy)
-            : this(p_massStore, toCopy.Value, toCopy.itemType, toCopy.EditMode, toCopy.HighLight, toCopy.displayScale, toCopy.Font)
+            : this(p_massStore, toCopy.Value, toCopy.itemType, toCopy.EditMode, toCopy.HighLight, toCopy.displayScale,
+                new Font(toCopy.Font.FontFamily, (float)(toCopy.Font.Size / toCopy.displayScale), toCopy.Font.Style))
         { }
 
         public DraggableItemControl(stores.IExamMassStore p_massStore, ItemLocation item, DraggableType dragType, bool p_EditMode, bool p_HighLight, double p_displayScale, Font _font, Color p_col)
@@ -112,14 +113,30 @@ namespace examlib.UserControls.Draggable
         private void loadImage()
         {
             imageLoaded = false;
+            int version = ++loadVersion;
+            SynchronizationContext uiContext = SynchronizationContext.Current ?? new SynchronizationContext();
             // The image is fetched on a pool thread. Until it arrives, imageLoaded is false and
             // OnPaint draws only the text and border.
-            ThreadPool.QueueUserWorkItem(ThreadedLoadImage);
+            ThreadPool.QueueUserWorkItem(ThreadedLoadImage, new object[] { version, uiContext });
         }
+
+        private int loadVersion;
 
         private void ThreadedLoadImage(object obj)
         {
-            storeImg = Value.getImage();
+            object[] state = (object[])obj;
+            int version = (int)state[0];
+            Image img = Value.getImage();
+            ((SynchronizationContext)state[1]).Post(_ => applyLoadedImage(version, img), null);
+        }
+
+        private void applyLoadedImage(int version, Image img)
+        {
+            // A newer load has been started since this one, so its result is dropped.
+            if(version != loadVersion)
+            { return; }
+
+            storeImg = img;
 
             // A null from the store leaves imageLoaded false, so no image is ever drawn for this
             // value.
