@@ -196,9 +196,11 @@ namespace examlib.Usercontrols
             {
                 
 
-                    // Unlike the panel variant, this does not check whether the attachment exists
+                    // Like the panel variant, this checks whether the attachment exists
                     // before asking it for an image.
-                    image = store.getFileStore().getFileByID(imId).getImageObject();
+                    AttachmentItem attSrvr = store.getFileStore().getFileByID(imId);
+                    if (attSrvr != null)
+                        image = attSrvr.getImageObject();
             }
             SetDisplayImage(btn, image);
         }
@@ -286,7 +288,8 @@ namespace examlib.Usercontrols
 
 
             stores.IExamMassStore store = ( stores.IExamMassStore)  parms[2];
-            Image image  = store.getFileStore().getFileByID(imId).getImageObject();
+            AttachmentItem attItem = (imId != uint.MaxValue) ? store.getFileStore().getFileByID(imId) : null;
+            Image image  = (attItem != null) ? attItem.getImageObject() : null;
             string text = (string)parms[3];
             Font ft = (Font)parms[4];
 
@@ -320,7 +323,8 @@ namespace examlib.Usercontrols
             using (Graphics g = Graphics.FromImage(imTemp))
             {
 
-                g.DrawImageUnscaled(clsUtils.scaleImageDownWtAspectRatio(im, pic.Size), 0, 0);
+                if (im != null)
+                    g.DrawImageUnscaled(clsUtils.scaleImageDownWtAspectRatio(im, pic.Size), 0, 0);
 
 
                 g.DrawString(text, ft, Brushes.DarkBlue, new Rectangle(0, 0, pic.Width, pic.Height));
