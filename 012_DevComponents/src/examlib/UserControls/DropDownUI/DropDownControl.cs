@@ -60,6 +60,10 @@ namespace examlib.UserControls.DropDownUI
         {
             // Everything is rebuilt from _answer on each display, so the three collections must be
             // cleared together or the layout would mix old and new controls.
+            foreach (LabelX old in listText)
+                old.Dispose();
+            foreach (ComboBoxEx old in dropDownList.Values)
+                old.Dispose();
             Controls.Clear();
             listText.Clear();
             dropDownList.Clear();
