@@ -40,6 +40,7 @@ namespace examlib.UserControls.DropDownUI
         private List<TextBoxX> listTextBox;
         private Dictionary<int, ButtonX> listCombos;
         private ItemListctrl dlg;
+        private List<ButtonX> listDeleteLines = new List<ButtonX>();
 
         public EditDropDownCtrl()
         {
@@ -197,6 +198,7 @@ namespace examlib.UserControls.DropDownUI
                 Controls.Clear();
                 this.Controls.AddRange(newlist.ToArray());
                 LayoutBoxes();
+                this.ResumeLayout();
             }
 
             OnLayoutAnswerControl(new Object(), EventArgs.Empty);
@@ -206,6 +208,12 @@ namespace examlib.UserControls.DropDownUI
         public void LayoutBoxes()
         {
             SuspendLayout();
+            foreach (ButtonX oldDeleteLine in listDeleteLines)
+            {
+                Controls.Remove(oldDeleteLine);
+                oldDeleteLine.Dispose();
+            }
+            listDeleteLines.Clear();
             int left = 5;
             int x = left;
             int y = (5);
@@ -254,6 +262,7 @@ namespace examlib.UserControls.DropDownUI
                         deleteLine.Location = new Point(left, y + (int)(boxHeight * 1.5));
                         deleteLine.AutoSize = true;
                         Controls.Add(deleteLine);
+                        listDeleteLines.Add(deleteLine);
                     }
                     y = y + boxHeight * 3;
                     x = left;
