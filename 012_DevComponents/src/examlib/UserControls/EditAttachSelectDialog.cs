@@ -330,8 +330,13 @@ namespace examlib.UserControls
             // addFile returns, sees it and does not add the item to the panel.
             cancelled = true;
             ((ClientFileStore)((clientstores.ClientExamMassStore)massStore).getFileStore()).CancelAddFile();
-            ((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr.Stop();
-            ((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr = null;
+            var shell = ((clientstores.ClientExamMassStore)massStore).ClientShell;
+            var svr = shell != null ? shell.m_FileSvr : null;
+            if (svr != null)
+            {
+                svr.Stop();
+                shell.m_FileSvr = null;
+            }
             CancelUpload();
         }
 
@@ -435,6 +440,7 @@ namespace examlib.UserControls
                         // The duplicate check and the upload run on a pool thread. Returning here
                         // leaves the retry loop, and the buttons stay disabled until
                         // updateItemPanelWithNewItem runs.
+                        cancelled = false;
                         ThreadPool.QueueUserWorkItem(new WaitCallback(checkDupAndAddFile), filename);
                         return;
                     }
@@ -569,6 +575,12 @@ namespace examlib.UserControls
             {
                 exist.readInFile(filename);
             }
+            catch (Exception ex)
+            {
+                utils.Log.LogMessage("exam.client.attach", utils.LogLevel.Warning, "attach dialog - Error reading in File={0} ex={1}", filename, ex.ToString());
+                MessageBoxEx.Show(ClientShell.getLanguagePhrase("Error reading in file") + ". " + ClientShell.getLanguagePhrase("If its a network location please copy the file to your desktop and try again"), ClientShell.getLanguagePhrase("Error reading in file"));
+                return new Object[] { true };
+            }
             finally
             {
                 ClientShell.unimperosonateIfneeded(iid);
@@ -675,7 +687,8 @@ namespace examlib.UserControls
                     utils.Log.LogMessage("exam.client.attach", utils.LogLevel.Warning, "attach dialog - Error reading in File={0} ex={1}", file, ex.ToString());
                     MessageBoxEx.Show(ClientShell.getLanguagePhrase("Error reading in file") + ". " + ClientShell.getLanguagePhrase("If its a network location please copy the file to your desktop and try again"), ClientShell.getLanguagePhrase("Error reading in file"));
 
-                    // A read failure returns without restoring the layout or buttons.
+                    // A read failure restores the layout and buttons, then returns.
+                    updateItemPanelWithNewItem(null);
                     return;// quit out and retry
                 }
                 finally
@@ -712,11 +725,12 @@ namespace examlib.UserControls
                 ((clientstores.ClientExamMassStore)massStore).ClientShell.fileSvrSetup = false;
                 // A cancel may already have stopped the server and set m_FileSvr to null, so the
                 // unhooking is guarded.
-                if (((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr != null)
+                var fileSvr = ((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr;
+                if (fileSvr != null)
                 {
-                ((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr.TheProgressDelegate -= ProgressUpdate;
+                fileSvr.TheProgressDelegate -= ProgressUpdate;
                 
-                ((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr.TheFileCompleteDelegate -= FileComplete;
+                fileSvr.TheFileCompleteDelegate -= FileComplete;
                 ((clientstores.ClientExamMassStore)massStore).ClientShell.m_FileSvr = null;
                 }
                 }
