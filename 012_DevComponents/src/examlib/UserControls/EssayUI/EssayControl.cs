@@ -123,6 +123,9 @@ namespace examlib.UserControls.EssayUI
 
             foreach (string s in _answer.CorrectAnswers)
             {
+                // An empty keyword has nothing to highlight.
+                if (s.Length == 0)
+                    continue;
                 start = 0;
                 while (start < this.EssayTextBox.Text.Length)
                 {
