@@ -19,6 +19,7 @@ namespace examlib.UserControls.HotSpotUI
     public class EditHotSpotCtrl : HotSpotCtrl, IEditMode
     {
         bool parentsizechangedHandlerAdded;
+        private Control _sizeChangedParent;
         private Color _shapeSelectColor = Color.Black;
         private int _shapeIndex = -1;
         private bool _shapeMode;
@@ -39,7 +40,22 @@ namespace examlib.UserControls.HotSpotUI
         /// </summary>
         void Parent_SizeChanged(object sender, EventArgs e)
         {
+            if (this.Parent == null)
+                return;
             this.Size = new Size(this.Parent.ClientRectangle.Width - 16, this.Parent.ClientRectangle.Height - 16);
+        }
+
+        protected override void OnParentChanged(EventArgs e)
+        {
+            if (_sizeChangedParent != null && _sizeChangedParent != this.Parent)
+            {
+                _sizeChangedParent.SizeChanged -= new EventHandler(Parent_SizeChanged);
+                _sizeChangedParent = this.Parent;
+                if (_sizeChangedParent != null)
+                    _sizeChangedParent.SizeChanged += new EventHandler(Parent_SizeChanged);
+                parentsizechangedHandlerAdded = _sizeChangedParent != null;
+            }
+            base.OnParentChanged(e);
         }
 
         public override void showPanelForBackground()
@@ -77,6 +93,7 @@ namespace examlib.UserControls.HotSpotUI
                 if (parentsizechangedHandlerAdded == false)
                 {
                     this.Parent.SizeChanged += new EventHandler(Parent_SizeChanged);
+                    _sizeChangedParent = this.Parent;
                     parentsizechangedHandlerAdded = true;
                 }
             }
