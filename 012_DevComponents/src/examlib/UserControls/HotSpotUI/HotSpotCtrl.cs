@@ -328,6 +328,7 @@ namespace examlib.UserControls.HotSpotUI
             PointF mousePos = (PointF)PointToClient(Control.MousePosition);
             mousePos = new PointF(mousePos.X / (float)this.displayScale, mousePos.Y / (float)this.displayScale);
 
+            bool addRegion = _answer.hotSpotMode != HotspotDrawMode.None;
             if (_answer.hotSpotMode == HotspotDrawMode.None)
             {
                 var intPos = Point.Round(mousePos);
@@ -337,6 +338,7 @@ namespace examlib.UserControls.HotSpotUI
                     if ((_answer.MaxToSelect == 0 && _answer.getSelectedPointCount() < 70) || _answer.getSelectedPointCount() < _answer.MaxToSelect)
                     {
                         _answer.addSelectedPoint(intPos);
+                        addRegion = true;
                     }
                 }
                 else if (e.Button == MouseButtons.Right)
@@ -363,9 +365,10 @@ namespace examlib.UserControls.HotSpotUI
             }
 
             Log.LogMessage("exam.client.hotspot", LogLevel.Info, "MouseClick Location={0}", mousePos.ToString());
-            // The region hit test runs on every click, with either button and in both modes, after
-            // the point handling.
-            populateAnswers(mousePos);
+            // The region hit test runs after the point handling on every click in a draw mode, and
+            // in None mode only when a cross was added.
+            if (addRegion)
+                populateAnswers(mousePos);
             backPanel.Invalidate();
         }
 
