@@ -542,10 +542,10 @@ namespace examlib.UserControls
 			}
 			set
 			{
-				// The guard tests the current selection, not the incoming value. While the stored
-				// selection is -1 or out of range, this setter changes nothing. Setting the same
-				// value again does nothing, and SelectionChanged is never raised from here.
-				if ((_iSelectedQuestion >= 0) && (_iSelectedQuestion < NumberOfQuestions)
+				// The guard tests the incoming value. A value outside the question range changes
+				// nothing. Setting the same value again does nothing, and SelectionChanged is never
+				// raised from here.
+				if ((value >= 0) && (value < NumberOfQuestions)
 					&& (_iSelectedQuestion != value))
 				{
 					_iSelectedQuestion = value ;
