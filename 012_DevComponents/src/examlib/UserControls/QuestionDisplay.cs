@@ -232,10 +232,12 @@ namespace examlib.UserControls
 		/// </summary>
 		internal void getAttachlistThreaded(object obImageDisplayed)
 		{
-			// This check can race with disposal, and QuestionToDisplay is read again here rather
-			// than captured, so it may be null by the time this runs.
+			// This check can race with disposal, so QuestionToDisplay is captured once here and
+			// the work is skipped when it has been cleared before this runs.
 			if (this.IsDisposed) return;
-			List<AttachmentItem> lstAttachment = QuestionToDisplay.questionDetail.getAttachmentlist();
+			Question question = QuestionToDisplay;
+			if (question == null) return;
+			List<AttachmentItem> lstAttachment = question.questionDetail.getAttachmentlist();
 			DisplayAttach(lstAttachment);
 		}
 
