@@ -71,7 +71,11 @@ namespace examlib
 	/// </summary>
 	protected override void OnResize(EventArgs e)
 	{
+		if (bmpCache != null) bmpCache.Dispose();
+		if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
 		bmpCache = null;
+		bmpCachehighlight = null;
+		base.OnResize(e);
 	}
 
 	protected override void OnPaint(PaintEventArgs e)
@@ -183,6 +187,10 @@ namespace examlib
 	{
 		if ((disposing && (components != null))) {
 			components.Dispose();
+		}
+		if (disposing) {
+			if (bmpCache != null) bmpCache.Dispose();
+			if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
 		}
 		base.Dispose(disposing);
 	}
