@@ -548,9 +548,9 @@ namespace utils
             {
                 if (writerSB.Length > 0)
                     writerSB.Append(SEP_PROG1);
-                writerSB.Append(pt.X);
+                writerSB.Append(pt.X.ToString(System.Globalization.CultureInfo.InvariantCulture));
                 writerSB.Append(SEP_PROG2);
-                writerSB.Append(pt.Y);
+                writerSB.Append(pt.Y.ToString(System.Globalization.CultureInfo.InvariantCulture));
             }
             writer.WriteAttributeString(szAttributeName, writerSB.ToString());
         }
@@ -587,7 +587,7 @@ namespace utils
             foreach (var pair in attachmentStrings)
             {
                 string[] pt = pair.Split(SEP_PROG2);
-                points.Add(new PointF((float)Convert.ToDouble(pt[0]), (float)Convert.ToDouble(pt[1])));
+                points.Add(new PointF((float)Convert.ToDouble(pt[0], System.Globalization.CultureInfo.InvariantCulture), (float)Convert.ToDouble(pt[1], System.Globalization.CultureInfo.InvariantCulture)));
             }
             return points.ToArray();
         }
