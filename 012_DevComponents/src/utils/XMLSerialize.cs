@@ -118,7 +118,7 @@ namespace utils
             }
             Object obj = null;
             //Convert the byte array into a stream again
-            var dataBytes = System.Text.Encoding.ASCII.GetBytes(data);
+            var dataBytes = System.Text.Encoding.GetEncoding(28591).GetBytes(data);
             var dataStream = new MemoryStream(dataBytes);
             try
             {
