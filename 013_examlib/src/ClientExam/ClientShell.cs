@@ -414,6 +414,7 @@ namespace ClientExam
                     // After three misses the method returns null.
                     for (int i = 0; i < NumberOfRetries && Success == false; i++)
                     {
+                        mre.Reset();
                         string wait = CommandToServer(szCommand, new ServerCommandResponseDelegate(CommandToServerResult), args);
                         if (wait == "FALSE")
                         {
@@ -1284,6 +1285,10 @@ namespace ClientExam
         internal string GetWholeExamToExport(uint examID)
         {
             string examXMl = SendCommand("ReturnExamFile", new string[] { string.Format("{0}", examID) });
+            if (examXMl == null)
+            {
+                return null;
+            }
             string[] allArgs = examXMl.Split('\u0002');
             string[] fileKeys = allArgs[1].Split('@');
             string[] keys = fileKeys[0].Split(',');
