@@ -238,7 +238,15 @@ namespace ClientExam.QuestionEditors.DragDropUI
                     }
                 }
 
+                Control[] oldControls = new Control[Controls.Count];
+                Controls.CopyTo(oldControls, 0);
                 Controls.Clear();
+                // Disposal is deferred while a handle exists because a rebuild can run inside an
+                // old item's own mouse handler.
+                if (IsHandleCreated)
+                    BeginInvoke((MethodInvoker)delegate { foreach (Control old in oldControls) old.Dispose(); });
+                else
+                    foreach (Control old in oldControls) old.Dispose();
 
                 answerCtrls.Clear();
                 storyCtrls.Clear();
@@ -489,7 +497,9 @@ namespace ClientExam.QuestionEditors.DragDropUI
                     {
                         List<ItemLocation> itemLocs = new List<ItemLocation>(_answer.Answers);
                         itemLocs.AddRange(_answer.UserAnswers);
-                        itemLocs.AddRange(_answer.CorrectAnswers);
+                        foreach (ItemLocation corrLoc in _answer.CorrectAnswers)
+                            if (ctrl.itemType != DraggableType.USER || corrLoc.Location != il.Location)
+                                itemLocs.Add(corrLoc);
                         itemLocs.AddRange(_answer.Storyboard);
 
                         // Without Alt held, a drop that overlaps another item is refused: Display
