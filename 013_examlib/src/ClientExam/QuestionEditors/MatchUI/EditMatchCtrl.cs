@@ -227,7 +227,7 @@ namespace ClientExam.QuestionEditors.MatchUI
             }
             if (!EditItems)
                 return;
-            if (this._dragging)
+            if (this._dragging && this._picDragging != null)
             {
                 Point p = this._picDragging.Location;
                 // _PreviousLocation is set only at mouse-down, so the offset is measured from the
