@@ -88,8 +88,8 @@ namespace ClientExam
 
                         Text = "Taltetra - " + ClientExam.ClientShell.getLanguagePhrase("Preview");
                         // Clearing AcceptButton and using Close as CancelButton means both Enter
-                        // and Esc reach the Close button. Its click handler still tries to parse
-                        // the hidden mark box.
+                        // and Esc reach the Close button. Its click handler closes the dialog
+                        // without reading the hidden mark box.
                         this.AcceptButton = null;
                         this.CancelButton = btnAccept;
 
@@ -110,6 +110,12 @@ namespace ClientExam
         private void btnAccept_Click(object sender, EventArgs e)
         {
             int number;
+
+            if (!markBox.Visible)
+            {
+                DialogResult = DialogResult.Cancel;
+                return;
+            }
 
             // Any whole number is accepted, including values outside 0 to the maximum. Anything
             // that does not parse keeps the dialog open and shows a prompt instead.
