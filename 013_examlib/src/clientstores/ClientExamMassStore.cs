@@ -808,7 +808,7 @@ namespace clientstores
         /// <summary>
         /// Imports an exam as new items. Every question gets a fresh ID, and the exam's index list
         /// is rewritten to match before the exam itself is added. The teacher fields are read from
-        /// _ClientShell, so a shell is expected.
+        /// _ClientShell when there is one.
         /// </summary>
         public uint ImportNewExam(ExamDetail importExam, bool isOldExam)
         {
@@ -858,8 +858,11 @@ namespace clientstores
             uint index = AddExam().GetID();
             importExam.SetID(index);
             importExam.setMassStore(this);
-            importExam.TeacherUserName = _ClientShell.strUserName;
-            importExam.TeacherComputer = _ClientShell.strComputerName;
+            if (_ClientShell != null)
+            {
+                importExam.TeacherUserName = _ClientShell.strUserName;
+                importExam.TeacherComputer = _ClientShell.strComputerName;
+            }
             updateExam(index, importExam);
 
             // refresh the changes
