@@ -182,6 +182,7 @@ namespace clientstores
 							if (!IsInsideFolder(StaticValues.FileRecvPath, StaticValues.FileRecvPath + tempAttachmentItem.TempFileName))
 							{
 								Log.LogMessage(ExamLogEntities.LogEntity_clientFileStore, LogLevel.ERROR, "Temp file name outside receive folder name={0}", tempAttachmentItem.TempFileName);
+								files.removeItem(iID);
 								return null;
 							}
 
@@ -194,6 +195,7 @@ namespace clientstores
 							catch (Exception e)
 							{
 								Log.LogMessage(ExamLogEntities.LogEntity_clientFileStore, LogLevel.ERROR, "Exception reading file ex={0}", e.ToString());
+								files.removeItem(iID);
 								return null;
 							}
 							//update it in local store.
@@ -304,9 +306,10 @@ namespace clientstores
 					}
 				}
 
-				// Dropping the in-memory items makes the next LoadStandAlone rebuild the store
+				// Dropping the in-memory items and reloading rebuilds the store
 				// from the file on disk, which is the restored backup when one existed.
-				files = null;
+				files = new ClientStore<AttachmentItem>();
+				PopulateFromBinFile(filestoreName);
 			}
 		}
 
