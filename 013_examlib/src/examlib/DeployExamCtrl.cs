@@ -69,7 +69,7 @@ namespace examlib
                             if (details.Length > 2)
                             {
 
-                                if (chkShowAllExam.Checked || details[3].Equals(_clientShell.strUserName))
+                                if (chkShowAllExam.Checked || (details.Length > 3 && details[3].Equals(_clientShell.strUserName)))
                                 {
                                     var thisExam = new Node();
                                     thisExam.Tag = id;
