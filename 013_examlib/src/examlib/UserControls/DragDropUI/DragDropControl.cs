@@ -27,6 +27,9 @@ namespace examlib.UserControls.DragDropUI
 
         private Point previousLocation = new Point(-1, -1);
         private Point originalLocation = new Point(-1, -1);
+
+        private Image originalBackground;
+        private Image scaledBackground;
         
         public DragDropControl()
             : base()
@@ -74,7 +77,19 @@ namespace examlib.UserControls.DragDropUI
                 StoryBoardItems.Clear();
                 UserLocNonDragItems.Clear();
                 AnswerDraggableItems.Clear();
+                List<Control> oldItems = new List<Control>();
+                foreach (Control old in this.Controls)
+                {
+                    oldItems.Add(old);
+                }
                 this.Controls.Clear();
+                foreach (Control old in oldItems)
+                {
+                    if (old is DraggableItemControl)
+                    {
+                        old.Dispose();
+                    }
+                }
                 
 
                 
@@ -107,10 +122,20 @@ namespace examlib.UserControls.DragDropUI
                         mySize = new Size((int)(mySize.Width * displayScale), (int)(mySize.Height * displayScale));
                         if (this.BackgroundImage != null)
                         {
-                            Size resizeImageTo = new Size((int)(this.BackgroundImage.Width * displayScale), (int)(this.BackgroundImage.Height * displayScale));
+                            if (this.BackgroundImage != scaledBackground)
+                            {
+                                originalBackground = this.BackgroundImage;
+                            }
+                            Size resizeImageTo = new Size((int)(originalBackground.Width * displayScale), (int)(originalBackground.Height * displayScale));
                             // The background is scaled by the same factor as the area, so item
                             // positions scaled by displayScale still line up with it.
-                            this.BackgroundImage = DrawingUtils.resizeImage(this.BackgroundImage, resizeImageTo);
+                            Image oldScaled = scaledBackground;
+                            scaledBackground = DrawingUtils.resizeImage(originalBackground, resizeImageTo);
+                            this.BackgroundImage = scaledBackground;
+                            if (oldScaled != null)
+                            {
+                                oldScaled.Dispose();
+                            }
                         }
                     }
                 }
@@ -362,10 +387,11 @@ namespace examlib.UserControls.DragDropUI
         /// </summary>
         protected override void ControlShutDown()
         {
-            // Removing from Controls while it is being enumerated changes the collection during
-            // the loop.
-            foreach (Control c in this.Controls)
+            // Walks Controls from the end, so removing an item does not shift the ones still to
+            // visit.
+            for (int i = this.Controls.Count - 1; i >= 0; i--)
             {
+                Control c = this.Controls[i];
                 if (c is DraggableItemControl)
                 {
                     this.Controls.Remove(c);
