@@ -20,6 +20,7 @@ namespace examlib.UserControls.DropDownUI
 	{
 		List<TextBoxX> listTextBox = new List<TextBoxX>();
 		Dictionary<int, ButtonX> listCombos = new Dictionary<int, ButtonX>();
+		Dictionary<int, ButtonX> listRemove = new Dictionary<int, ButtonX>();
 		/// <summary>
 		/// Index of the text box to focus after the next layout. -1 means none, and it is reset
 		/// once used.
@@ -133,6 +134,7 @@ namespace examlib.UserControls.DropDownUI
 		{
 			listTextBox.Clear();
 			listCombos.Clear();
+			listRemove.Clear();
 
 			if (!EditAnswers)
 			{
@@ -188,6 +190,7 @@ namespace examlib.UserControls.DropDownUI
 				this.Controls.Clear();
 				this.Controls.AddRange(listControl.ToArray());
 				LayoutBoxes();
+				this.ResumeLayout();
 			}
 
 			// Reset the Scroll
@@ -238,12 +241,17 @@ namespace examlib.UserControls.DropDownUI
 				{
 					if (EditAnswers)
 					{
-						ButtonX remove = new ButtonX();
-						remove.Tag = i;
-						remove.Image = ClientExam.Properties.Resources.DeleteImage;
-						remove.ImageFixedSize = new Size(24, 24);
-						remove.MouseUp += new MouseEventHandler(lineRemove_MouseUp);
-						remove.Tooltip = ClientShell.getLanguagePhrase("Click to remove the new line");
+						ButtonX remove;
+						if (!listRemove.TryGetValue(i, out remove))
+						{
+							remove = new ButtonX();
+							remove.Tag = i;
+							remove.Image = ClientExam.Properties.Resources.DeleteImage;
+							remove.ImageFixedSize = new Size(24, 24);
+							remove.MouseUp += new MouseEventHandler(lineRemove_MouseUp);
+							remove.Tooltip = ClientShell.getLanguagePhrase("Click to remove the new line");
+							listRemove.Add(i, remove);
+						}
 						// Sits 37 px below the top of the line it ends, inside the 75 px a line
 						// break adds.
 						remove.Location = new Point(MARGIN, (int)(line + itemheight * 1.5));
