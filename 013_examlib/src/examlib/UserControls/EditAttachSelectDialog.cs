@@ -50,8 +50,8 @@ namespace examlib.UserControls
         object oLockRequestThumbs = new object();
         Control _ctrlParent;
         /// <summary>
-        /// Set by CancelUploadThreaded and never reset, so after one cancel, uploads that finish
-        /// later in this dialog are not added to the panel.
+        /// Set by CancelUploadThreaded and cleared when a new upload starts, so an upload that
+        /// finishes after being cancelled is not added to the panel.
         /// </summary>
         bool cancelled = false;
         object oUpdateImagesOfIdsLockMe = new object();
@@ -339,10 +339,12 @@ namespace examlib.UserControls
         {
             cancelled = true;
             ((ClientFileStore)((ClientExamMassStore)massStore).getFileStore()).CancelAddFile();
-            if (((ClientExamMassStore)massStore).ClientShell != null && ((ClientExamMassStore)massStore).ClientShell.m_FileSvr != null)
+            var shell = ((ClientExamMassStore)massStore).ClientShell;
+            var fileSvr = shell != null ? shell.m_FileSvr : null;
+            if (fileSvr != null)
             {
-                ((ClientExamMassStore)massStore).ClientShell.m_FileSvr.Stop();
-                ((ClientExamMassStore)massStore).ClientShell.m_FileSvr = null;
+                fileSvr.Stop();
+                shell.m_FileSvr = null;
             }
             
             CancelUpload();
@@ -445,6 +447,7 @@ namespace examlib.UserControls
                         // Buttons stay disabled until updateItemPanelWithNewItem runs.
                         // btnImport.Enabled doubles as the "no upload running" flag that
                         // btnCancel_Click reads.
+                        cancelled = false;
                         btnImport.Enabled = false;
                         btnDelete.Enabled = false;
                         btnAdd.Enabled = false;
@@ -559,6 +562,11 @@ namespace examlib.UserControls
             {
                 newfile.readInFile(filename);
             }
+            catch (Exception ex)
+            {
+                utils.Log.LogMessage("exam.client.attachdialog", utils.LogLevel.ERROR, "Exception when reading duplicate file ex=" + ex.ToString());
+                return new object[] { true };
+            }
             finally
             {
                 ClientShell.unimperosonateIfneeded(oStatus);
@@ -657,8 +665,9 @@ namespace examlib.UserControls
                 {
                     utils.Log.LogMessage("exam.client.attach", utils.LogLevel.ERROR,"attach dialog - Error reading in File={0} ex={1}", filename, ex.ToString());
                     // This MessageBoxEx is shown from the pool thread with no owner window. The
-                    // upload UI is not restored on this path.
+                    // upload UI is restored on this path.
                     MessageBoxEx.Show(ClientExam.ClientShell.getLanguagePhrase("Error reading in file") + ". " + ClientExam.ClientShell.getLanguagePhrase("If its a network location please copy the file to your desktop and try again"), ClientExam.ClientShell.getLanguagePhrase("Error reading in file"));
+                    updateItemPanelWithNewItem(null);
                     return;
                 }
                 finally
@@ -696,10 +705,11 @@ namespace examlib.UserControls
                         ((ClientExamMassStore)massStore).ClientShell.fileSvrSetup = false;
                         // CancelUploadThreaded may already have stopped the server and set it to
                         // null, hence the check.
-                        if (((ClientExamMassStore)massStore).ClientShell.m_FileSvr != null)
+                        var fileSvr = ((ClientExamMassStore)massStore).ClientShell.m_FileSvr;
+                        if (fileSvr != null)
                         {
-                            ((ClientExamMassStore)massStore).ClientShell.m_FileSvr.TheProgressDelegate -= new FileTransferServer.ProgressDelegate(ProgressUpdate);
-                            ((ClientExamMassStore)massStore).ClientShell.m_FileSvr.TheFileCompleteDelegate -= new FileTransferServer.FileCompleteDelegate(FileComplete);
+                            fileSvr.TheProgressDelegate -= new FileTransferServer.ProgressDelegate(ProgressUpdate);
+                            fileSvr.TheFileCompleteDelegate -= new FileTransferServer.FileCompleteDelegate(FileComplete);
                             ((ClientExamMassStore)massStore).ClientShell.m_FileSvr = null;
                         }
                     }
