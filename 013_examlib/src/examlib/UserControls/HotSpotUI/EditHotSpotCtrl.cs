@@ -297,13 +297,16 @@ namespace examlib.UserControls.HotSpotUI
             // (100, 40) becomes (200, 80).
             p = new PointF(p.X / (float)displayScale, p.Y / (float)displayScale);
 
+            bool addRegion = true;
             if (_answer.hotSpotMode == HotspotDrawMode.HDM_INVISIBLE) {
                 Point pclick = Point.Round(p);
+                addRegion = false;
                 if (e.Button == MouseButtons.Left) {
                     // select the point
                     if ((_answer.MaxToSelect == 0 && _answer.getSelectedPointCount() < 70)
                         || (_answer.getSelectedPointCount() < _answer.MaxToSelect)) {
                         _answer.addSelectedPoint(pclick);
+                        addRegion = true;
                     }
                 }
                 else if (e.Button == MouseButtons.Right) {
@@ -330,9 +333,10 @@ namespace examlib.UserControls.HotSpotUI
             }
 
             utils.Log.LogMessage("exam.client.hotspot", LogLevel.DEBUG, "MouseClick Location={0}", p.ToString());
-            // This runs in every mode. In invisible mode a region can be added but never removed
-            // here, so one click always leaves it selected.
-            populateAnswers(p);
+            // In invisible mode this runs only when a marker point was added. A region can be added
+            // but never removed here, so one click always leaves it selected.
+            if (addRegion)
+                populateAnswers(p);
             backPanel.Invalidate();
         }
 
@@ -451,6 +455,7 @@ namespace examlib.UserControls.HotSpotUI
     public class EditHotSpotCtrl : HotSpotCtrl, IEditMode
     {
         bool parentsizechangedHandlerAdded = false;
+        private Control _sizeChangedParent;
         #region event handers
 
         #region form events
@@ -458,7 +463,21 @@ namespace examlib.UserControls.HotSpotUI
         {
             // The 16 pixel margin matches the one used when the control is first displayed, so the
             // editor keeps tracking the host's client area as it resizes.
+            if (Parent == null)
+                return;
             Size = new Size(Parent.ClientRectangle.Width - 16, Parent.ClientRectangle.Height - 16);
+        }
+
+        protected override void OnParentChanged(EventArgs e)
+        {
+            if (_sizeChangedParent != null && _sizeChangedParent != Parent) {
+                _sizeChangedParent.SizeChanged -= Parent_SizeChanged;
+                _sizeChangedParent = Parent;
+                if (_sizeChangedParent != null)
+                    _sizeChangedParent.SizeChanged += Parent_SizeChanged;
+                parentsizechangedHandlerAdded = _sizeChangedParent != null;
+            }
+            base.OnParentChanged(e);
         }
         #endregion
         #endregion
@@ -506,6 +525,7 @@ namespace examlib.UserControls.HotSpotUI
                 // once.
                 if (!parentsizechangedHandlerAdded) {
                     this.Parent.SizeChanged += new EventHandler(Parent_SizeChanged);
+                    _sizeChangedParent = this.Parent;
                     parentsizechangedHandlerAdded = true;
                 }
             }
