@@ -104,8 +104,8 @@ namespace examlib.UserControls.OrderRankUI
             int i = 0;
             if (this != null)
             {
-                // The user order is shuffled on every Display, and Display runs again after each
-                // drag.
+                // RandomizeUser shuffles only once (it clears RandomizeAtStart), so the Display
+                // that runs again after each drag keeps the user order.
                 _answer.RandomizeUser();
             }
             for (i = 0; i < this._answer.UserCount; i++)
@@ -185,7 +185,7 @@ namespace examlib.UserControls.OrderRankUI
             e.Effect = DragDropEffects.Move;
             this.Highlight(sender, true);
             CheckBox c = sender as CheckBox;
-            if (c != null && this.dragIcon != c)
+            if (c != null && this.dragIcon != null && this.dragIcon != c)
             {
                 this.moveButton((int)(this.dragIcon.Tag), (int)(c.Tag));
             }
