@@ -263,7 +263,10 @@ namespace examlib.UserControls
             if (IsDisposed)
                 return;
 			
-			List<AttachmentItem> listAttach = QuestionToDisplay.questionDetail.getAttachmentlist();
+			Question question = QuestionToDisplay;
+			if (question == null)
+				return;
+			List<AttachmentItem> listAttach = question.questionDetail.getAttachmentlist();
 
 
 			
