@@ -30,15 +30,15 @@ Public Class FrmLogViewerViolationImageForm
             If _img.Width > e.PageBounds.Width - 40 Then
 
                 theRatio = (e.PageBounds.Width - 80) / _img.Width
-                theWidth = CInt(_img.Width * theRatio - 80)
-                theHeight = CInt(_img.Height * theRatio - 80)
+                theWidth = CInt(_img.Width * theRatio)
+                theHeight = CInt(_img.Height * theRatio)
             End If
             ' The height check uses the height left by the width step, so both limits can shrink
             ' the image in turn.
             If theHeight > e.PageBounds.Height - 40 Then
                 theRatio = (e.PageBounds.Height - 80) / theHeight
-                theWidth = CInt(theWidth * theRatio - 80)
-                theHeight = CInt(theHeight * theRatio - 80)
+                theWidth = CInt(theWidth * theRatio)
+                theHeight = CInt(theHeight * theRatio)
             End If
 
             ' The scaled copy is printed at its own pixel size, starting from the 40,40 offset.
@@ -55,6 +55,7 @@ Public Class FrmLogViewerViolationImageForm
             End Using
 
             e.Graphics.DrawImage(nImage, myPoint)
+            nImage.Dispose()
 
         End If
 
@@ -84,7 +85,7 @@ Public Class FrmLogViewerViolationImageForm
 
                         ' The save writes a fresh Bitmap of the same size with _img drawn onto it,
                         ' not _img itself.
-                        Dim newImg As System.Drawing.Image = New System.Drawing.Bitmap(_img.Width, _img.Height)
+                        Using newImg As System.Drawing.Image = New System.Drawing.Bitmap(_img.Width, _img.Height)
 
                         Using myGraphic As Graphics = Graphics.FromImage(newImg)
 
@@ -97,8 +98,9 @@ Public Class FrmLogViewerViolationImageForm
                         End Using
 
                         newImg.Save(saveFile, Imaging.ImageFormat.Bmp)
+                        End Using
                     Catch ex As Exception
-
+                        DevComponents.DotNetBar.MessageBoxEx.Show(Me, "Error: " & ex.Message, "Taltetra - " & myLanguageResources.GetPhrase("Save As", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
 
                     ApplicationDataDLL.clsImperosonation.StopImperosonation(contextImp)
