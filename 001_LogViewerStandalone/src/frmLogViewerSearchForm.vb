@@ -127,6 +127,7 @@ Public Class frmLogViewerSearchForm
                 ' Items(0) is the "All Dates" entry, so Items(1) is the first real date and the
                 ' last item is the last one; "All Dates" becomes the span from the last listed
                 ' date to the first.
+                If Me.ComboBox_dates.Items.Count < 2 Then Exit Sub
                 dateto = CType(Me.ComboBox_dates.Items(1), String)
 
                 datefrom = CType(Me.ComboBox_dates.Items(Me.ComboBox_dates.Items.Count - 1), String)
@@ -135,6 +136,8 @@ Public Class frmLogViewerSearchForm
         Else
             datefrom = Me.ComboBox_dateFrom.Text
             dateto = Me.ComboBox_dateTo.Text
+
+            If Not IsDate(datefrom) OrElse Not IsDate(dateto) Then Exit Sub
 
             ' Swaps the dates if the start is later than the end, so either pick order gives the
             ' same range.
@@ -382,7 +385,7 @@ Public Class frmLogViewerSearchForm
         End If
         Dim sBuilder As New System.Text.StringBuilder
         Me.SaveFileDialog1.Filter = "CSV comma seperated files (*.csv)|*.csv"
-        Me.SaveFileDialog1.ShowDialog()
+        If Me.SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim fname As String = Me.SaveFileDialog1.FileName
         ' An empty name means no file was chosen.
         If fname.Length > 0 Then
@@ -390,10 +393,10 @@ Public Class frmLogViewerSearchForm
             sBuilder.AppendLine(myLanguageResources.GetPhrase("Date, User, Computer, Logon Time, Accessed, Found Item"))
 
             For Each nde As Node In Me.tvResults.Nodes
-                ' Values are joined as they are, with no quoting. nde.Text is the node's own Date
+                ' Values holding a comma, quote or line break are quoted. nde.Text is the node's own Date
                 ' cell.
-                sBuilder.AppendLine(nde.Text & "," & nde.Cells(1).Text & "," & nde.Cells(2).Text & "," & _
-                    nde.Cells(3).Text & "," & nde.Cells(4).Text & "," & nde.Cells(5).Text)
+                sBuilder.AppendLine(CsvField(nde.Text) & "," & CsvField(nde.Cells(1).Text) & "," & CsvField(nde.Cells(2).Text) & "," & _
+                    CsvField(nde.Cells(3).Text) & "," & CsvField(nde.Cells(4).Text) & "," & CsvField(nde.Cells(5).Text))
             Next
 
             Try
@@ -401,13 +404,19 @@ Public Class frmLogViewerSearchForm
                 MessageBoxEx.Show(myLanguageResources.GetPhrase("Successfully Exported Results"), myLanguageResources.GetPhrase("Success"), MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             Catch ex As Exception
-
+                MessageBoxEx.Show(ex.Message, myLanguageResources.GetPhrase("Export"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
 
         End If
 
     End Sub
+
+    Private Shared Function CsvField(ByVal s As String) As String
+        If s Is Nothing Then Return ""
+        If s.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0 Then Return s
+        Return """" & s.Replace("""", """""") & """"
+    End Function
 
     Private Sub ComboBox_searchIn_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox_searchIn.SelectedIndexChanged
 
