@@ -165,8 +165,9 @@ Module modMain
             End Select
             Return strReturn
         Catch ex As Exception
-            ' Any failure ends here as an empty string, with the exception dropped. That includes
+            ' Any failure ends here as an empty string, with the exception logged. That includes
             ' too few fields (index out of range), a non-numeric enum field or a non-Boolean flag.
+            LogError("LogViewerNeedsData: " & ex.ToString)
             Return ""
         End Try
     End Function
