@@ -9,6 +9,9 @@ Public Class PackageBlocker
 
     Dim currentBlockState As New MetroBlockStatus()
     WithEvents blocktimer As Timer = Nothing
+    ' PackageDiscovery makes this object in Form1_Load, on the UI thread, so this is the shown form.
+    ' Form1 read on the pipe thread that calls UpdateCurrentBlockState would be a new form of that thread.
+    Dim uiForm As Form1 = Form1
 
     ''' <summary>
     ''' The lookup uses FriendlyName, which is also the key of PackagesDiscovered. Any exception
@@ -51,6 +54,7 @@ Public Class PackageBlocker
         If currentBlockState.Blocks.Count > 0 OrElse currentBlockState.Detect.Count > 0 Then
             If blocktimer Is Nothing Then
                 blocktimer = New Timer(3000)
+                blocktimer.SynchronizingObject = uiForm
                 blocktimer.Start()
             End If
         End If
