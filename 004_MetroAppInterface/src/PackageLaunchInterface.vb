@@ -36,7 +36,7 @@ Partial Public Class PackageLaunchInterface
         AO_NONE = 0
         AO_DESIGNMODE = 1
         AO_NOERRORUI = 2
-        AO_NOSPLACESCREEN = 3
+        AO_NOSPLACESCREEN = 4
     End Enum
 #End Region
 
@@ -52,16 +52,17 @@ Partial Public Class PackageLaunchInterface
         ' throws.
         context = Impersonation.StartImperosonation()
 
-        Dim activationManager As IApplicationActivationManager = New ApplicationActivationManager()
+        Dim activationManager As IApplicationActivationManager = Nothing
 
         Dim pid As Integer
 
-        ' Exceptions are swallowed, so a failed launch goes unreported, and pid is not used.
+        ' Exceptions are passed on to the caller, and pid is not used.
         Try
+            activationManager = New ApplicationActivationManager()
             ' must set AllowSetForegroundWindow on client first
             activationManager.ActivateApplication(appUserModelId, Nothing, ACTIVATEOPTIONS.AO_NONE, pid)
         Catch ex As Exception
-
+            Throw
         Finally
             Impersonation.StopImperosonation(context)
         End Try
