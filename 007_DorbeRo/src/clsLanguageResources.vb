@@ -379,8 +379,7 @@ Public Class clsLanguageResources
             If File.Exists(path) Then
                 Dim tmpStr As String
 
-                ' If reading fails, lines keeps its single Nothing entry, which VB treats as equal
-                ' to "", so the list below is cleared and left empty.
+                ' If reading fails, ErrorOccurred is raised and the current list is kept as it is.
                 Try
                     ' True lets StreamReader pick the encoding from a byte order mark.
                     Dim MyReader As StreamReader = New StreamReader(path, True)
@@ -393,7 +392,8 @@ Public Class clsLanguageResources
                     MyReader.Close()
 
                 Catch ex As Exception
-
+                    RaiseEvent ErrorOccurred(ex)
+                    Exit Sub
                 End Try
             Else
                 lines = Split(My.Resources.LanguageResources.ToString(), vbCrLf)
