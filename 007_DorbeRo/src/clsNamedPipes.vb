@@ -333,27 +333,35 @@ Public Class clsNamedPipes
                     Case "BEGINBROADCAST"
                         ' The parent form is created on first use, on whichever read thread
                         ' delivers the first form command.
-                        If thisParent Is Nothing Then
-                            thisParent = New frmUtilsParent
-                        End If
+                        SyncLock m_ParsePipeLockObject
+                            If thisParent Is Nothing Then
+                                thisParent = New frmUtilsParent
+                            End If
+                        End SyncLock
                         thisParent.DoAction(strPipeCommand, strPipeVariable)
                     ' Accepted and answered "True" without taking any action. Unknown commands are
                     ' treated the same way.
                     Case "ENDBROADCAST"
                     Case "SHOWAUP"
-                        If thisParent Is Nothing Then
-                            thisParent = New frmUtilsParent
-                        End If
+                        SyncLock m_ParsePipeLockObject
+                            If thisParent Is Nothing Then
+                                thisParent = New frmUtilsParent
+                            End If
+                        End SyncLock
                         thisParent.DoAction(strPipeCommand, strPipeVariable)
                     Case "LOCK"
-                        If thisParent Is Nothing Then
-                            thisParent = New frmUtilsParent
-                        End If
+                        SyncLock m_ParsePipeLockObject
+                            If thisParent Is Nothing Then
+                                thisParent = New frmUtilsParent
+                            End If
+                        End SyncLock
                         thisParent.DoAction(strPipeCommand, strPipeVariable)
                     Case "UNLOCK"
-                        If thisParent Is Nothing Then
-                            thisParent = New frmUtilsParent
-                        End If
+                        SyncLock m_ParsePipeLockObject
+                            If thisParent Is Nothing Then
+                                thisParent = New frmUtilsParent
+                            End If
+                        End SyncLock
                         thisParent.DoAction(strPipeCommand, strPipeVariable)
 
                 End Select
@@ -526,7 +534,7 @@ L_exit:
                         m_pipeClients.RemoveAt(z)
                         Continue For
                     End If
-                    If m_pipeClients(z).connectionTime < lCurrentScreenUpTime Then
+                    If m_pipeClients(z).connectionTime > lCurrentScreenUpTime Then
                         m_pipeClients(z).connectionTime = lCurrentScreenUpTime
                     End If
                     ' Only entries whose read thread has ended are removed here. A live reader
@@ -637,7 +645,11 @@ L_exit:
 
             ' Closes the clients that are still connected and aborts any read thread that has not
             ' finished 50 ms later.
-            For Each client As PipeClient In m_pipeClients
+            Dim lClients() As PipeClient
+            Using l_TimedLock As TimedLock = TimedLock.Lock(m_pipeClients)
+                lClients = m_pipeClients.ToArray()
+            End Using
+            For Each client As PipeClient In lClients
                 Try
                     ' CloseThisHandle resets the handle to -1 when the close succeeds, so a reader
                     ' that closes the same handle afterwards does nothing.
@@ -677,6 +689,7 @@ L_exit:
             m_pipeName = pPipeName
             ' When every slot already has a live listener, no new thread is started.
             If NumberOfThreadsListening() = listenThreads.Length Then
+                m_AlreadyStartingPipe = False
                 Exit Sub
             End If
             m_StopPipe = False
@@ -741,9 +754,7 @@ L_exit:
                     ' A single zero byte ends the message. SendMessageBackToClient sends that byte
                     ' after replies whose length is an exact multiple of BUFFER_SIZE.
                     If bytesRead = 1 Then
-                        If tempReadBuffer(0) Then
-                            Continue Do 'keep going
-                        Else
+                        If tempReadBuffer(0) = 0 Then
                             Exit Do
                         End If
                     End If
@@ -854,8 +865,8 @@ L_exit:
         Dim lThread As Thread
         Try
             Dim lList As New List(Of Object)
-            ' Only one send runs at a time, because the reply comes back through the shared
-            ' m_SendMessageToServerHandleReply field.
+            ' Only one send starts at a time. The reply comes back in this send's own list, so an
+            ' earlier send that is still running cannot change it.
             Using l_TimedLock As TimedLock = TimedLock.Lock(m_SendMessageToServerLockObject, 10)
                 lList.Add(pPipeName)
                 lList.Add(pMessage)
@@ -864,11 +875,13 @@ L_exit:
                 lThread.Name = "SendMessageToPipeServerThread"
                 lThread.IsBackground = True
                 lThread.Start(lList)
-                ' The lock is held across Join, so a later send cannot reset the shared reply
+                ' The reply is taken from this send's own list, so another send cannot change it
                 ' before it is read.
                 If pWaitForResponse Then 'never wait longer than 15 seconds for response
                     If lThread.Join(15000) Then 'returns true if thread exited not false if it timed out
-                        strHandleReply = m_SendMessageToServerHandleReply
+                        If lList.Count > 3 Then
+                            strHandleReply = CStr(lList.Item(3))
+                        End If
                     End If
                 End If
             End Using
@@ -902,7 +915,7 @@ L_exit:
             m_SendMessageToServerHandleReply = ""
             While True
 
-                lHandle = CreateFile(pPipeName, GENERIC_READ Or GENERIC_WRITE, FILE_SHARE_READ Or FILE_SHARE_WRITE, IntPtr.Zero, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero)
+                lHandle = CreateFile(pPipeName, GENERIC_READ Or GENERIC_WRITE, FILE_SHARE_READ Or FILE_SHARE_WRITE, IntPtr.Zero, OPEN_EXISTING, FILE_ATTRIBUTE_NORMAL, IntPtr.Zero)
                 If lHandle <> -1 Then
                     'CreateFile gaurantees that we have connect and have to read data
                     Exit While
@@ -1002,7 +1015,9 @@ L_exit:
                 If lMessageRead.Count > 0 Then
                     'Here is our reply from the server
 
-                    m_SendMessageToServerHandleReply = System.Text.UTF8Encoding.UTF8.GetString(lMessageRead.ToArray)
+                    Dim strReply As String = System.Text.UTF8Encoding.UTF8.GetString(lMessageRead.ToArray)
+                    m_SendMessageToServerHandleReply = strReply
+                    lList.Add(strReply)
                 End If
 
             End If
