@@ -37,6 +37,8 @@ Public Class frmLock
 
     Private Sub frmLock_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         clsUtils.DebugToFile("winlogin-formLock_formclosed")
+        Me.tmrTopMost.Enabled = False
+        Me.tmrTopMost.Dispose()
         ' The form is disposed as soon as it has closed, so an instance cannot be shown a second
         ' time.
         Me.Dispose()
