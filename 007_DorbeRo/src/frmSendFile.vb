@@ -18,10 +18,12 @@ Public Class FRMSendFile
     Private m_FileSvr As FileTransferServer.Server
     ''' <summary>
     ''' One-shot 60 second timer. updateProgress starts it once every client is done and stops it
-    ''' while any are still receiving. When it fires, timerTick stops the server and deletes its
-    ''' file.
+    ''' while any are still receiving. When it fires, timerTick stops the server and deletes the
+    ''' temporary archive.
     ''' </summary>
     Private stopTimer As New Timers.Timer(60 * 1000)
+    ' The temporary archive made by zipupFilesAndSend, if any. A Mac installer is never stored here.
+    Private m_ZipFile As String = Nothing
 
     Private Delegate Sub SendFileProgressDelegate(ByVal BytesSent As Long, ByVal BytesTotal As Long)
     Private Delegate Sub delLong(ByVal done As Integer, ByVal total As Integer, ByVal lng As Long)
@@ -49,12 +51,12 @@ Public Class FRMSendFile
 
     End Sub
     ''' <summary>
-    ''' Called by the transfer server off the UI thread. The conversion to Long rounds the sent
-    ''' fraction to a whole number, so curPersent is 0 or 1, not a percentage.
+    ''' Called by the transfer server off the UI thread. curPersent is the sent percentage of the
+    ''' current file, 0 to 100.
     ''' </summary>
     Private Sub SendFileProgress(ByVal BytesSent As Long, ByVal BytesTotal As Long)
         Dim curPersent As Long
-        curPersent = CType(BytesSent / BytesTotal, Long)
+        curPersent = CType(BytesSent * 100 / BytesTotal, Long)
         Dim done As Integer = m_FileSvr.NumClientsDone
         Dim total As Integer = m_FileSvr.NumClientsTotal
         updateProgress(done, total, curPersent)
@@ -71,21 +73,21 @@ Public Class FRMSendFile
                 PBSend.Maximum = 100
                 Dim persentVal As Integer = 0
                 logIfExists(m_FileSvr.NumClientsDone & "/" & m_FileSvr.NumClientsTotal & " - " & curPersent & "%", "c:\sendfile.txt")
-                ' Each client is worth 100/total percent. Example: total 4, done 1, curPersent 1
+                ' Each client is worth 100/total percent. Example: total 4, done 1, curPersent 100
                 ' gives 25 + 25 = 50.
                 If total > 1 Then
                     Dim eachval As Double = (100 / total)
                     logIfExists("eachval=" & eachval, "c:\sendfile.txt")
-                    persentVal = (eachval * done) + (eachval * curPersent)
+                    persentVal = Math.Min(100, (eachval * done) + (eachval * curPersent / 100))
                     logIfExists("ProgressBar val=" & persentVal, "c:\sendfile.txt")
                     PBSend.Text = done & "/" & total & " - " & persentVal & "%"
 
                 Else
-                    ' With one client the bar shows only 0 or 100, because curPersent is 0 or 1.
+                    ' With one client the bar shows the current file's percentage.
                     If done = total Then
                         persentVal = 100
                     Else
-                        persentVal = curPersent * 100
+                        persentVal = curPersent
                     End If
                     logIfExists("progress val=" & persentVal, "c:\sendfile.txt")
                     PBSend.Text = persentVal & "%"
@@ -123,17 +125,27 @@ Public Class FRMSendFile
     End Sub
    
     ''' <summary>
-    ''' Runs on a thread pool thread, not the UI thread. It deletes whatever path m_FileSvr.FileName
-    ''' holds.
+    ''' Runs on a thread pool thread, not the UI thread. It deletes the temporary archive in
+    ''' m_ZipFile, if any.
     ''' </summary>
     Private Sub timerTick()
         stopTimer.Stop()
-        m_FileSvr.Stop()
-        If IO.File.Exists(m_FileSvr.FileName) Then IO.File.Delete(m_FileSvr.FileName)
+        Dim svr As FileTransferServer.Server = m_FileSvr
+        If svr IsNot Nothing Then svr.Stop()
+        deleteTempFile(m_ZipFile)
+        m_ZipFile = Nothing
+    End Sub
+
+    Private Sub deleteTempFile(ByVal fileName As String)
+        Try
+            If fileName IsNot Nothing AndAlso IO.File.Exists(fileName) Then IO.File.Delete(fileName)
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Sub FRMSendFile_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         On Error Resume Next
+        stopTimer.Dispose()
         Me.Dispose()
     End Sub
 
@@ -141,10 +153,13 @@ Public Class FRMSendFile
         Try
             LanguageResources.SaveChanges(False)
             ' Stops the server so its listener does not outlive the form.
+            stopTimer.Stop()
             If m_FileSvr IsNot Nothing Then
                 m_FileSvr.Stop()
             End If
             m_FileSvr = Nothing
+            deleteTempFile(m_ZipFile)
+            m_ZipFile = Nothing
         Catch ex As Exception
 
         End Try
@@ -297,6 +312,7 @@ Public Class FRMSendFile
         Dim fileBeingZipped As String = Path.GetTempFileName()
         Dim saved As Boolean = False
         Dim filesSent As New List(Of String)
+        Try
         Using zp As New Ionic.Zip.ZipFile
             For Each f In files
                 'zip up and send
@@ -318,15 +334,24 @@ Public Class FRMSendFile
             zp.Save(fileBeingZipped)
 
         End Using
+        Catch ex As Exception
+            clsUtils.LogToFile("exception=" & ex.ToString, "C:\TaltetraCriticalErrors.txt")
+            deleteTempFile(fileBeingZipped)
+            Exit Sub
+        End Try
         If Not saved Then
+            deleteTempFile(fileBeingZipped)
             Exit Sub
         End If
 
         ' Only one server listens at a time. Any earlier send is stopped first.
+        stopTimer.Stop()
         If Not m_FileSvr Is Nothing Then
             m_FileSvr.Stop()
             m_FileSvr = Nothing
         End If
+        deleteTempFile(m_ZipFile)
+        m_ZipFile = fileBeingZipped
         m_FileSvr = New FileTransferServer.Server()
         m_FileSvr.Direction = FileTransferDll.FileDirection.Put
         m_FileSvr.Port = GetSparePort(30020)
@@ -475,9 +500,7 @@ Public Class FRMSendFile
         Dim retMsg As String = myNamedPipe.SendMessageToPipeServer("IMPERONPC" & GetSessionIDOfApplication(), commandToPipe, True)
 
         If retMsg.ToLower = "false" Then
-            btnSend.Enabled = True
-        Else
-            btnSend.Enabled = False
+            m_FileSvr.Stop()
         End If
     End Sub
 
