@@ -66,7 +66,7 @@ Public Class frmUtilsParent
     End Sub
 
     Protected Overloads Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
-        If keyData <> (Keys.Alt) OrElse keyData <> (Keys.F4) Then
+        If keyData = (Keys.Alt Or Keys.F4) Then
             Return True
         Else
             Return MyBase.ProcessCmdKey(msg, keyData)
