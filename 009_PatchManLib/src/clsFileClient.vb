@@ -32,11 +32,17 @@ Public Class clsFileClient
     Public Function Connect() As Boolean
         Try
             ' Reconnecting first closes the socket from the previous attempt.
-            If Not IsNothing(m_sock) AndAlso m_sock.Connected Then
+            If Not IsNothing(m_sock) Then
                 clsLogger.Instance.AddLog("FileClient === Closing Existing Socket")
-                m_sock.Shutdown(SocketShutdown.Both)
-                System.Threading.Thread.Sleep(10)
+                If m_sock.Connected Then
+                    m_sock.Shutdown(SocketShutdown.Both)
+                    System.Threading.Thread.Sleep(10)
+                End If
                 m_sock.Close()
+            End If
+            If Not IsNothing(fileStream) Then
+                fileStream.Close()
+                fileStream = Nothing
             End If
             clsLogger.Instance.AddLog("FileClient === Creating Socket")
             m_sock = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.IP)
@@ -49,6 +55,7 @@ Public Class clsFileClient
             ' FileMode.Create truncates any temporary file left by an earlier attempt before the
             ' new download starts.
             fileStream = New System.IO.FileStream(m_downloadName, FileMode.Create)
+            m_totalBytes = 0
             clsLogger.Instance.AddLog("FileClient === Begin Connect")
             ' Connecting completes asynchronously, so a True result only means the attempt was
             ' started.
@@ -62,6 +69,10 @@ Public Class clsFileClient
                 End If
                 m_sock.Close()
             End If
+            If Not IsNothing(fileStream) Then
+                fileStream.Close()
+                fileStream = Nothing
+            End If
             Return False
         End Try
         Return True
@@ -74,6 +85,7 @@ Public Class clsFileClient
         Dim retries As Integer = 0
         Try
             clsLogger.Instance.AddLog("FileClient === Connect call back recieved")
+            clientSocket.EndConnect(ar)
             While Not clientSocket.Connected
                 retries += 1
                 System.Threading.Thread.Sleep(200)
@@ -85,10 +97,21 @@ Public Class clsFileClient
                 BeginReceive(clientSocket)
             Else
                 clsLogger.Instance.AddLog("FileClient === Socket not connected")
+                CloseFailedTransfer(clientSocket)
             End If
         Catch ex As Exception
             clsLogger.Instance.AddLog("FileClient === Failed on connection call back - " & ex.ToString())
+            CloseFailedTransfer(clientSocket)
         End Try
+    End Sub
+    Private Sub CloseFailedTransfer(ByVal sock As Socket)
+        If Not IsNothing(fileStream) Then
+            fileStream.Close()
+            fileStream = Nothing
+        End If
+        If Not IsNothing(sock) Then
+            sock.Close()
+        End If
     End Sub
     Protected Sub BeginReceive(ByVal connectedSocket As Socket)
         Try
@@ -111,10 +134,11 @@ Public Class clsFileClient
         Try
             bytesRead = clientSocket.EndReceive(ar)
         Catch ex As Exception
-            bytesRead = 0
+            clsLogger.Instance.AddLog("FileClient === Receive failed - " & ex.ToString())
+            CloseFailedTransfer(clientSocket)
+            Return
         End Try
-        ' A failed EndReceive counts as zero bytes and ends the transfer the same way a normal
-        ' close does.
+        ' A failed EndReceive ends the transfer without replacing the target.
         m_totalBytes += bytesRead
         Try
             If bytesRead > 0 Then
@@ -128,12 +152,12 @@ Public Class clsFileClient
                 clientSocket.Shutdown(SocketShutdown.Both)
                 clientSocket.Close()
                 ' File.Move fails if the destination exists, so the old target is deleted first.
-                If File.Exists(m_filename) Then
+                If m_totalBytes > 0 AndAlso File.Exists(m_filename) Then
                     File.Delete(m_filename)
                     System.Threading.Thread.Sleep(10)
                 End If
                 ' If nothing arrived, the temporary file is removed as well, and the old target
-                ' has already been deleted above.
+                ' is kept.
                 If m_totalBytes > 0 Then
                     File.Move(m_downloadName, m_filename)
                 Else
@@ -141,6 +165,8 @@ Public Class clsFileClient
                 End If
             End If
         Catch ex As Exception
+            clsLogger.Instance.AddLog("FileClient === Failed saving download - " & ex.ToString())
+            CloseFailedTransfer(clientSocket)
         End Try
     End Sub
 End Class
