@@ -41,10 +41,13 @@ Public Class clsFileServer
         End If
     End Sub
     ''' <summary>
-    ''' Clears the flag read by StartServer and isStarted; the listening socket is not closed here.
+    ''' Clears the flag read by StartServer and isStarted, and closes the listening socket.
     ''' </summary>
     Public Sub StopServer()
         listen = False
+        If Not IsNothing(serverSocket) Then
+            serverSocket.Close()
+        End If
     End Sub
     Protected Sub StartListening()
         Try
@@ -69,7 +72,7 @@ Public Class clsFileServer
     ''' and the socket closed.
     ''' </summary>
     Protected Overridable Sub OnConnect(ByVal newConnection As IAsyncResult)
-        Dim clientSocket As Socket
+        Dim clientSocket As Socket = Nothing
         Dim listener As Socket = CType(newConnection.AsyncState, Socket)
         Try
             clientSocket = listener.EndAccept(newConnection)
@@ -80,9 +83,19 @@ Public Class clsFileServer
                 fileData.CopyTo(New NetworkStream(clientSocket))
             End Using
             clientSocket.Shutdown(SocketShutdown.Both)
-            clientSocket.Close()
-            serverSocket.BeginAccept(New AsyncCallback(AddressOf OnConnect), serverSocket)
         Catch ex As SocketException
+        Catch ex As Exception
+            clsLogger.Instance.AddLog("FileServer === Send file threw exception - " & ex.ToString())
+        Finally
+            If Not IsNothing(clientSocket) Then
+                clientSocket.Close()
+            End If
+            If listen Then
+                Try
+                    listener.BeginAccept(New AsyncCallback(AddressOf OnConnect), listener)
+                Catch ex As ObjectDisposedException
+                End Try
+            End If
         End Try
     End Sub
     Public Property FileName() As String
