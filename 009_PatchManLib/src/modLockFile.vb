@@ -21,8 +21,8 @@ Module modLockFile
                 Return Nothing
             End If
             Dim result As New TimedLock(p_LockObject)
-            ' A timeout throws LockTimeoutException. ReadToOrWriteToTextFile catches it, so that
-            ' call returns "" without touching the file.
+            ' A timeout throws LockTimeoutException. ReadToOrWriteToTextFile catches it, so a read
+            ' returns "" and a write passes it on, without touching the file.
             If (Not System.Threading.Monitor.TryEnter(p_LockObject, System.TimeSpan.FromSeconds(p_TimeoutInSeconds))) Then
                 Throw New LockTimeoutException()
             Else
@@ -54,7 +54,8 @@ Module modLockFile
         End Sub
     End Class
     ''' <summary>
-    ''' Any failure (lock timeout, missing file, IO error) returns "", and writes always return "".
+    ''' A failed read (lock timeout, missing file, IO error) returns "". A failed write throws, and a
+    ''' successful write returns "".
     ''' With p_ReadFirstLine a read returns only the first line, or Nothing for an empty file.
     ''' WriteNew overwrites the file, WriteAppend creates it if it is missing, and both add a line
     ''' terminator.
@@ -85,7 +86,9 @@ Module modLockFile
                 End Select
             End Using
         Catch ex As Exception
-
+            If p_Operation <> ReadOrWrite.Read Then
+                Throw
+            End If
         End Try
         Return FileContents
     End Function
