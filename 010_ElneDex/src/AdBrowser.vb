@@ -292,7 +292,7 @@ Public Class AdBrowser
                 stringSplit(i) = "DC=" & stringSplit(i)
             Next
 
-            LDAPConnectionString = "LDAP://" & pServer & "/" & Join(stringSplit, ",")
+            LDAPConnectionString = "LDAP://" & If(pServer <> "", pServer & "/", "") & Join(stringSplit, ",")
 
             oDe = New System.DirectoryServices.DirectoryEntry(LDAPConnectionString, pUsername, pPassword)
 
@@ -382,10 +382,10 @@ Public Class AdBrowser
 
         Me.StartRefresh()
 
-        Dim oDe As System.DirectoryServices.DirectoryEntry
+        Dim oDe As System.DirectoryServices.DirectoryEntry = Nothing
         Dim oResults As System.DirectoryServices.SearchResult
-        Dim oDs As System.DirectoryServices.DirectorySearcher
-        Dim oResultCollection As System.DirectoryServices.SearchResultCollection
+        Dim oDs As System.DirectoryServices.DirectorySearcher = Nothing
+        Dim oResultCollection As System.DirectoryServices.SearchResultCollection = Nothing
 		Dim AdEntries As New List(Of clsAdEntry)
 
         Try
@@ -433,6 +433,12 @@ Public Class AdBrowser
                         l_LDAPpathName = oDeChild.Path
                     End Try
 
+                    Try
+                        l_SamAccountName = oDeChild.Properties("SamAccountName").Value.ToString
+                    Catch ex As Exception
+
+                    End Try
+
                     ' Walks from the result up to the domain root, adding one entry per level, so
                     ' the list is leaf-first and root-last. For example
                     ' CN=Staff,OU=Groups,DC=school,DC=local gives Staff, Groups, then the domain.
@@ -461,15 +467,24 @@ Public Class AdBrowser
 
             Next
 
-            oResultCollection.Dispose()
-            oDs.Dispose()
-
         Catch ex As Exception
 
             ' Exit Sub skips FinishRefresh, so the label stays visible and shows the error text.
             Me.DisplayConnectionError()
 
             Exit Sub
+
+        Finally
+
+            If oResultCollection IsNot Nothing Then
+                oResultCollection.Dispose()
+            End If
+            If oDs IsNot Nothing Then
+                oDs.Dispose()
+            End If
+            If oDe IsNot Nothing Then
+                oDe.Dispose()
+            End If
 
         End Try
 
@@ -677,7 +692,9 @@ Public Class AdBrowser
 							oDs.SizeLimit = 0
 							oDs.PageSize = 1000
 
-							For Each oResults In oDs.FindAll
+							Dim oResultCollection As System.DirectoryServices.SearchResultCollection = oDs.FindAll
+
+							For Each oResults In oResultCollection
 
 								Try
 
@@ -721,6 +738,10 @@ Public Class AdBrowser
 								End Try
 
 							Next
+
+							oResultCollection.Dispose()
+							oDs.Dispose()
+							oDe.Dispose()
 
 						End If
 
@@ -914,7 +935,9 @@ Public Class AdBrowser
                     oDs.SizeLimit = 0
                     oDs.PageSize = 1000
 
-                    For Each oResults In oDs.FindAll
+                    Dim oResultCollection As System.DirectoryServices.SearchResultCollection = oDs.FindAll
+
+                    For Each oResults In oResultCollection
 
                         Try
 
@@ -976,6 +999,10 @@ Public Class AdBrowser
 
                     Next
 
+                    oResultCollection.Dispose()
+                    oDs.Dispose()
+                    oDe.Dispose()
+
                     ' In OU mode the expanded node also holds child OU nodes from the initial
                     ' load, so only the placeholder at index 0 is removed. A group node's only
                     ' child is the placeholder.
@@ -1019,9 +1046,15 @@ Public Class AdBrowser
                     End If
 
                 Catch ex As Exception
-                    ' Clearing also removes the placeholder, so a failed load is not retried on
-                    ' the next expand.
-                    e.Node.Nodes.Clear()
+                    ' Removing the placeholder means a failed load is not retried on the next
+                    ' expand. In OU mode the child OU nodes from the initial load are kept.
+                    If m_ShowOUs Then
+                        If e.Node.Nodes.Count > 0 AndAlso e.Node.Nodes(0).Name = "PleaseWait" Then
+                            e.Node.Nodes.RemoveAt(0)
+                        End If
+                    Else
+                        e.Node.Nodes.Clear()
+                    End If
                 End Try
 
             End If
