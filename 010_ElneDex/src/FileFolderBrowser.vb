@@ -359,6 +359,9 @@ Public Class FileFolderBrowser
             Catch ee As Exception
             End Try
             'tidy up
+            If info.hIcon <> IntPtr.Zero Then
+                DestroyIcon(info.hIcon)
+            End If
             result = IntPtr.Zero
             info = Nothing
 
@@ -590,6 +593,7 @@ Public Class FileFolderBrowser
     Private Const SHGFI_LARGEICON As Integer = &H0
 
     Private Declare Auto Function SHGetFileInfo Lib "shell32.dll" (ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlags As Integer) As IntPtr
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
 
     Private Const MAX_PATH As Integer = 260
