@@ -293,6 +293,10 @@ Public Class IconListbox
             Me.myPanel.Controls.Remove(Items(pIndex).myPictureBox)
             Me.myPanel.Controls.Remove(Items(pIndex).myCheckBox)
             Me.myPanel.Controls.Remove(Items(pIndex).myLabel)
+            Items(pIndex).myBtn.Dispose()
+            Items(pIndex).myPictureBox.Dispose()
+            Items(pIndex).myCheckBox.Dispose()
+            Items(pIndex).myLabel.Dispose()
             RemoveHandler Items(pIndex).ItemClick, AddressOf HandleItemClick
             RemoveHandler Items(pIndex).ItemCheck, AddressOf HandleItemCheck
             ' Later items shift down one slot and are renumbered. For example, removing index 1 of
@@ -313,6 +317,7 @@ Public Class IconListbox
             For i = 0 To Me.Items.Count - 1
                 Me.Items(i).myBtn.Checked = False
             Next
+            Return True
         End If
     End Function
     Public Function Remove(ByVal pItemText As String) As Boolean
@@ -342,7 +347,12 @@ Public Class IconListbox
         ' This removes every child of the panel, header labels included. It runs back to front so
         ' the remaining indices stay valid while removing.
         For i = Me.myPanel.Controls.Count - 1 To 0 Step -1
+            Dim lControl As Control = Me.myPanel.Controls(i)
+            Dim lFont As Drawing.Font = Nothing
+            If TypeOf lControl Is Label AndAlso lControl.Font IsNot Me.myPanel.Font Then lFont = lControl.Font
             Me.myPanel.Controls.RemoveAt(i)
+            lControl.Dispose()
+            If lFont IsNot Nothing Then lFont.Dispose()
         Next i
         myPanel.ResumeLayout(True)
         For i = 0 To Items.Count - 1
@@ -376,8 +386,9 @@ Public Class IconListbox
             Me.Items(pItemIndex).UpdatingCheckbox = True
             Me.Items(pItemIndex).myCheckBox.Checked = pChecked
             Me.Items(pItemIndex).UpdatingCheckbox = False
+            Return True
         End If
-        Return True
+        Return False
     End Function
     Private Sub ResizeControls()
         Dim i As Integer
