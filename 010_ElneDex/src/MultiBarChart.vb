@@ -708,6 +708,8 @@ Public Class MultiBarChart
                             bGradientBrush = New LinearGradientBrush(rectSelect, m_DataRows(iDataIndex).BarColour1, m_DataRows(iDataIndex).BarColour2, LinearGradientMode.Vertical)
                             pDataBorderPen = New Pen(m_DataRows(iDataIndex).BarColour2)
                             Me.DrawRoundRect(gGraphicsHandle, Me.iRectangleArc, rectSelect.X, rectSelect.Y, rectSelect.X + rectSelect.Width, rectSelect.Y + rectSelect.Height, bGradientBrush, pDataBorderPen)
+                            bGradientBrush.Dispose()
+                            pDataBorderPen.Dispose()
 
                         Next
                     End If
@@ -740,6 +742,8 @@ Public Class MultiBarChart
                                 bGradientBrush = New LinearGradientBrush(rectSelect, m_DataRows(iDataIndex).BarColour1, m_DataRows(iDataIndex).BarColour2, LinearGradientMode.Vertical)
                                 pDataBorderPen = New Pen(m_DataRows(iDataIndex).BarColour2)
                                 Me.DrawRoundRect(gGraphicsHandle, Me.iRectangleArc, rectSelect.X, rectSelect.Y, rectSelect.X + rectSelect.Width, rectSelect.Y + rectSelect.Height, bGradientBrush, pDataBorderPen)
+                                bGradientBrush.Dispose()
+                                pDataBorderPen.Dispose()
 
                             End If
                         Next
@@ -877,6 +881,7 @@ Public Class MultiBarChart
         ' Export output is kept in m_GraphBitmap for getGraphImage; on screen it replaces the
         ' picture box image.
         If isDrawForExport Then
+            If m_GraphBitmap IsNot Nothing Then m_GraphBitmap.Dispose()
             m_GraphBitmap = pGraphSurface
         Else
             Me.BitmapSurfaceToPicturebox(pGraphSurface, PictureBox1.Image)
@@ -913,7 +918,7 @@ Public Class MultiBarChart
 
         sChartTitle = gInstance.MeasureString(sOpenClosedTitleText, fFontTitles)
         ' Text for the row titles.
-        gInstance.DrawString(sOpenClosedTitleText, fFontTitles, bFontColour, (rectSelect.Width / 2) - (sChartTitle.Width / 2), CType(iAxisOffsetFromTopAndBottom / 2 - sChartTitle.Height / 2, Single))
+        gInstance.DrawString(sOpenClosedTitleText, fFontTitles, bFontColour, rectSelect.X + (rectSelect.Width / 2) - (sChartTitle.Width / 2), CType(iAxisOffsetFromTopAndBottom / 2 - sChartTitle.Height / 2, Single))
 
         iStartTime = dSchoolCloseTime.TimeOfDay.TotalSeconds
 
@@ -1011,7 +1016,10 @@ Public Class MultiBarChart
             i += 1
         Loop
 
+        gLegendGraphic.Dispose()
+
         If isDrawForExport Then
+            If m_LegendBitmap IsNot Nothing Then m_LegendBitmap.Dispose()
             m_LegendBitmap = bLegendBitmap
         Else
             Me.BitmapSurfaceToPicturebox(bLegendBitmap, PictureBox2.Image)
@@ -1051,6 +1059,7 @@ Public Class MultiBarChart
     Private Sub BitmapSurfaceToPicturebox(ByRef bmpUserBitmap As Bitmap, ByRef imgPicturebox As Image)
         ' The argument passed here is a PictureBox Image property; VB copies a ByRef property
         ' argument back on return, so this assignment is what replaces the displayed image.
+        If imgPicturebox IsNot Nothing Then imgPicturebox.Dispose()
         imgPicturebox = bmpUserBitmap
     End Sub
 
@@ -1117,6 +1126,7 @@ Public Class MultiBarChart
             Case 3 ' GIF
                 ImageToSave.Save(filename, Imaging.ImageFormat.Gif)
         End Select
+        ImageToSave.Dispose()
     End Sub
 
     ''' <summary>
