@@ -604,6 +604,7 @@ Public Class RCcontrol
             Dim sz2 As SizeF = gr.MeasureString(m_Fullname, st.DefaultFont)
             Dim sz3 As SizeF = gr.MeasureString(m_ComputerName, st.DefaultFont)
             Dim sz4 As SizeF = gr.MeasureString(m_Username, st.DefaultFont)
+            gr.Dispose()
             Dim maxsize As Integer = CInt(sz.Width)
             maxsize = CInt(Math.Max(maxsize, sz2.Width))
             maxsize = CInt(Math.Max(maxsize, sz3.Width))
