@@ -254,7 +254,7 @@ Public Class RunFileOrWebsiteContent
         Else
             cbofilename.Enabled = False
 
-            If Not CHKRunAs.Checked Then
+            If CHKRunAs.Checked Then
                 txtUsername.Enabled = False
                 txtPassword.Enabled = False
             End If
