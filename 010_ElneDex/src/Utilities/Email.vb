@@ -9,8 +9,9 @@ Public Class Email
 
     Public Function AddRecipient(ByVal pEmailAddress As String) As Boolean
         Try
-            ' An address that cannot be parsed is silently ignored.
+            ' An address that cannot be parsed is not added and False is returned.
             mail.To.Add(pEmailAddress)
+            Return True
         Catch ex As Exception
 
         End Try
@@ -50,15 +51,19 @@ Public Class Email
             Next
             Try
                 smtp.Send(mail)
-                ' Attachments are cleared only after a successful send.
-                mail.Attachments.Clear()
                 Return "TRUE"
             Catch ex As Exception
                 ' The SMTP error text is returned to the caller instead of being thrown.
                 Return ex.Message
+            Finally
+                ' Attachments are released and cleared after every send attempt.
+                For Each att As System.Net.Mail.Attachment In mail.Attachments
+                    att.Dispose()
+                Next
+                mail.Attachments.Clear()
             End Try
         Catch ex As Exception
-
+            Return ex.Message
         End Try
         Return "TRUE"
     End Function
@@ -69,14 +74,18 @@ Public Class Email
             smtp = New System.Net.Mail.SmtpClient(pMailServerAddress, pPort)
             smtp.Credentials = New Net.NetworkCredential(pUsername, pPassword)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
     Public Sub Dispose()
         Try
+            For Each att As System.Net.Mail.Attachment In mail.Attachments
+                att.Dispose()
+            Next
             mail.Attachments.Clear()
             mail.Dispose()
+            smtp.Dispose()
             smtp = Nothing
         Catch ex As Exception
 
