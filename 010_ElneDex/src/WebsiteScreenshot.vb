@@ -42,6 +42,7 @@ Partial Public Class WebsiteScreenshot
     Public Function GetWebsiteSnapshot(ByVal pURL As String) As Object
         Try
             mURL = pURL
+            RemoveMyTimer()
 
             ' Disable scrolling behavior along all axis
             MyBrowser.ScrollBarsEnabled = False
@@ -52,6 +53,7 @@ Partial Public Class WebsiteScreenshot
             MyBrowser.Navigate(pURL)
 
             myTimer = New Timers.Timer
+            myTimer.SynchronizingObject = MyBrowser
             ' Determine the location of the expired event handler 
             AddHandler myTimer.Elapsed, AddressOf TimerDone
 
@@ -60,7 +62,7 @@ Partial Public Class WebsiteScreenshot
             myTimer.Start()
 
         Catch ex As Exception
-
+            RaiseEvent SnapshotComplete(Me.mURL, True)
         End Try
 
         ' Always False; the outcome arrives only through SnapshotComplete.
@@ -73,8 +75,8 @@ Partial Public Class WebsiteScreenshot
     End Function
 
     ''' <summary>
-    ''' Reached when the timer elapses before DocumentCompleted removes it; with no
-    ''' SynchronizingObject set, it runs on a thread-pool thread.
+    ''' Reached when the timer elapses before DocumentCompleted removes it; with its
+    ''' SynchronizingObject set to the browser, it runs on the browser's thread.
     ''' </summary>
     Private Sub TimerDone(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
 
@@ -85,6 +87,7 @@ Partial Public Class WebsiteScreenshot
 
             mFinishedSnapshot = True
             mSnapshotFailed = True
+            RaiseEvent SnapshotComplete(Me.mURL, True)
 
         Catch ex As Exception
         End Try
@@ -136,19 +139,13 @@ Partial Public Class WebsiteScreenshot
 
     Private Sub RemoveMyTimer()
 
-        ' Errors are ignored so that a Nothing timer, as after an earlier removal, still lets the
-        ' event below be raised.
+        ' Errors are ignored so that a Nothing timer, as after an earlier removal, is tolerated.
         On Error Resume Next
 
         RemoveHandler myTimer.Elapsed, AddressOf TimerDone
         myTimer.Enabled = False
         myTimer.Dispose()
         myTimer = Nothing
-
-
-        ' Every call reports a failed snapshot, so both the timeout path and the completed-page
-        ' path raise this.
-        RaiseEvent SnapshotComplete(Me.mURL, True)
 
     End Sub
 
