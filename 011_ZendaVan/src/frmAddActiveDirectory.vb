@@ -44,7 +44,7 @@ Public Class frmAddActiveDirectory
         TXTPassword.WatermarkText = LanguageResource.GetPhrase("Password", Nothing)
         btnOK.Text = LanguageResource.GetPhrase("OK", Nothing)
         btnCancel.Text = LanguageResource.GetPhrase("Cancel", Nothing)
-        TXTdomainName.Text = My.Settings.DomainName
+        If Not String.IsNullOrEmpty(My.Settings.DomainName) Then TXTdomainName.Text = My.Settings.DomainName
         TXTServerName.Text = My.Settings.DomainServer
         TXTUsername.Text = My.Settings.DomainUsername
     End Sub
