@@ -244,6 +244,8 @@ Public Class frmMain
 
         Catch ex As Exception
             clsUtils.LogToFile(ex.ToString, "C:\ZendaVanErrors.txt")
+            frmPleaseWait.Close()
+            frmPleaseWait.Dispose()
         End Try
 
     End Sub
