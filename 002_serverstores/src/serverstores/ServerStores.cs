@@ -472,6 +472,8 @@ namespace serverstores
                     Log.LogMessage("exam.server.filestore", LogLevel.LOGVERBOSE, "attachment desiphere");
 
                     AttachmentItem attachment = AttachmentItem.CreateFromByteArray(allBytes);
+                    if (attachment == null)
+                        continue;
                     Log.LogMessage("exam.server.filestore", LogLevel.LOGVERBOSE, "attachment desiphered id={0} name={1}", attachment.GetID(), attachment.FileName);
 
 
