@@ -175,5 +175,20 @@ namespace serverstores.Tests
             byte[] header = files.getFileByID(0).getHeaderAsByteArray();
             Assert.Equal(new byte[] { 1, 0, 0, 0, 0 }.Concat(header).Concat(new byte[] { 5, 6, 7, 8, 0 }), dat);
         }
+
+        [Fact]
+        public void ExamDatWrittenOutOfIdOrderLoadsEachFileIntoItsOwnItem()
+        {
+            Cmd("AddFile", uint.MaxValue, "t", "127.0.0.1", new Peer().Serve(Dir + "client", "t", new byte[] { 5, 6, 7, 8 }), "a.bin", (int)AttachmentType.FILE, "0,0");
+            Cmd("AddFile", uint.MaxValue, "u", "127.0.0.1", new Peer().Serve(Dir + "client", "u", new byte[] { 9, 9 }), "b.bin", (int)AttachmentType.FILE, "0,0");
+            var files = (ServerFileStore)ServerExamMassStore.getServerExamMassStore().getFileStore();
+            string dat = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "TaltetraDownloads", "swap.dat");
+            bool made = !Directory.Exists(Path.GetDirectoryName(dat));
+            files.createBinaryFileFromAttachments(new List<uint> { 1, 0 }, dat);
+            try { files.PopulateFromBinFile("swap.dat"); }
+            finally { File.Delete(dat); if (made) Directory.Delete(Path.GetDirectoryName(dat)); }
+            Assert.Equal(new byte[] { 5, 6, 7, 8 }, files.getFileByID(0).rawFile);
+            Assert.Equal(new byte[] { 9, 9 }, files.getFileByID(1).rawFile);
+        }
     }
 }
