@@ -163,6 +163,15 @@ public class InventoryTests
         Assert.Equal(new[] { "Ed Co", "Unknown vendor" }, Texts(products, "ELEMENT/VENDOR"));
     }
 
+    // With a single Installer product the Uninstall entries are still listed beside it.
+    [Fact]
+    public void OneInstallerProductKeepsTheUninstallEntries()
+    {
+        Wmi("");
+        Registry(Installed("aa01", "Editor", "Ed Co", "1.0", "20140517"), new object[] { @"Uninstall\Tool", "DisplayName", "Tool", "Version", "3" });
+        Assert.Equal(new[] { "Editor", "Tool" }, Texts(Generate(), "//ITEM[@name='PRODUCT']/ELEMENT/NAME"));
+    }
+
     // An ITEM whose name is no inventory category stops the load.
     [Fact]
     public void UnknownCategoryIsRejected()
