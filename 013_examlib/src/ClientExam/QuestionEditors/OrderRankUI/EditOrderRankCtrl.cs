@@ -182,9 +182,7 @@ namespace ClientExam.QuestionEditors.OrderRankUI
 
             for (int i = 0; i < n; i++)
             {
-                int m = _answer.getUserAns(i);
-                if (EditCorrect)
-                    m = _answer.getCorrectAnswer(i);
+                int m = EditCorrect ? _answer.getCorrectAnswer(i) : _answer.getUserAns(i);
 
                 Item a = _answer.getAnswer(m);
                 CheckBox cb = setupDragButton();
