@@ -441,6 +441,7 @@ namespace ClientExam
                     // is set by a matching reply, by a fire-and-forget command, or by Dispose.
                     for (int i = 0; i < NumberOfRetries && !Success; i++)
                     {
+                        mre.Reset();
                         String Ret = CommandToServer(szCommand,
                             new ServerCommandResponseDelegate(CommandToServerResult), args);
 
@@ -1326,7 +1327,11 @@ namespace ClientExam
         {
             string data = SendCommand("ReturnExamFile",
                     string.Format("{0}", examID));
-            // The reply is xml\x02ips@port, and ips is comma-separated. A null reply throws here.
+            // The reply is xml\x02ips@port, and ips is comma-separated. A null reply gives null.
+            if (data == null)
+            {
+                return null;
+            }
             string[] xmlExamandDownLoad = data.Split('\x02');
             string[] nameNport = xmlExamandDownLoad[1].Split('@');
             string[] ips = nameNport[0].Split(',');
