@@ -86,9 +86,9 @@ namespace LanviRo
         {
             // The payload is expected to alternate username and base64 image, separated by \x01,
             // with the first field skipped: "x\x01ann\x01<b64>" gives ann's picture. A trailing
-            // username with no image after it makes split[i + 1] go out of range.
+            // username with no image after it is skipped.
             string[] split = imageData.Split('\x01');
-            for (int i = 1; i < split.Length; i = i + 2)
+            for (int i = 1; i + 1 < split.Length; i = i + 2)
             {
                 if (!String.IsNullOrEmpty(split[i]))
                 {
