@@ -148,7 +148,7 @@ namespace LanviRo
             // username and i+1 its image.
             string[] imgs = imageData.Split('\x01');
             Image img;
-            for (int i = 1; i < imgs.Length; i += 2)
+            for (int i = 1; i + 1 < imgs.Length; i += 2)
             {                
                 if (!string.IsNullOrEmpty(imgs[i]))
                 {
