@@ -135,5 +135,15 @@ namespace LanviRo.Tests
             Assert.Equal(DialogResult.OK, report.DialogResult);
             Assert.Equal("alee", report.getSendTo());
         }
+
+        [Fact]
+        public void AMissingPictureOrANameWithNoPictureLeavesTheContactsShown()
+        {
+            var to = new List<Contact> { new Contact { name = "Ann Lee", username = "alee", desc = "", imgLocation = "/nonexistent/alee.png" } };
+            var list = new frmConfideListUsers(to, "Who should read it?");
+            list.setImages("x\u0001alee");
+            Assert.Single(Tiles(Field<Control>(list, "pnlSharpUsers")));
+            Report(to, "abcd").setImages("x\u0001alee");
+        }
     }
 }
