@@ -37,8 +37,25 @@ namespace examlib
         {
             _exams = _clientShell.GetExamSummary();
             Log.LogMessage(ExamLogEntities.LogEntity_client_deployTeacher, LogLevel.INITONLYERROR, "Exam Summary loaded");
+            // Without a window handle on the parent InvokeRequired is false, so the update waits
+            // for HandleCreated instead of touching the tree from this pool thread.
+            if (!_parent.IsHandleCreated)
+            {
+                _parent.HandleCreated += parent_HandleCreated;
+                if (!_parent.IsHandleCreated)
+                {
+                    return;
+                }
+                _parent.HandleCreated -= parent_HandleCreated;
+            }
             UpdateDisplay();
             
+        }
+
+        private void parent_HandleCreated(object sender, EventArgs e)
+        {
+            _parent.HandleCreated -= parent_HandleCreated;
+            UpdateDisplay();
         }
 
         private void UpdateDisplay()
