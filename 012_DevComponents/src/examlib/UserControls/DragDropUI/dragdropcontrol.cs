@@ -63,7 +63,14 @@ namespace examlib.UserControls.DragDropUI
 				StoryBoardItems.Clear();
 				UserLocNonDragItems.Clear();
 				AnswerDraggableItems.Clear();
+				// The old items are disposed once removed, so their handles do not build up.
+				ArrayList oldItems = new ArrayList(Controls);
 				Controls.Clear();
+				foreach (Control old in oldItems)
+				{
+					if (old is DraggableItemControl)
+						old.Dispose();
+				}
 
 				Size minSize = _answer.MinSize;
 				displayScale = 1.0; // default scale to 1
