@@ -67,6 +67,10 @@ namespace examlib.UserControls.DropDownUI
 
 		protected override void DisplayControl()
 		{
+			foreach (LabelX old in listText)
+				old.Dispose();
+			foreach (ComboBoxEx old in dropDownList.Values)
+				old.Dispose();
 			this.Controls.Clear();
 			listText.Clear();
 			dropDownList.Clear();
