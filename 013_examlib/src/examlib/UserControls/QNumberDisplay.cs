@@ -125,11 +125,9 @@ namespace examlib.UserControls
 			}
 			set
 			{
-				// The new value is accepted only while the current selection is already inside
-				// 0..NumberOfQuestions-1, so with the initial -1 this setter does nothing; the
-				// first selection has to come from NumberOfQuestions, a resize or a click. The
-				// value itself is not range-checked.
-				if (this._iSelectedQuestion >= 0 && this._iSelectedQuestion < this.NumberOfQuestions && this._iSelectedQuestion != value)
+				// The new value is accepted only inside 0..NumberOfQuestions-1; setting the
+				// same value again does nothing.
+				if (value >= 0 && value < this.NumberOfQuestions && this._iSelectedQuestion != value)
 				{
 					this._iSelectedQuestion = value;
 					this.PositionPanel2BasedOnSelectedQuestion(this._iSelectedQuestion);
