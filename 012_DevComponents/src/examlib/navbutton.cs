@@ -87,7 +87,11 @@ namespace examlib
 	/// </summary>
 	protected override void OnResize(EventArgs e)
 	{
+		if (bmpCache != null) bmpCache.Dispose();
+		if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
 		bmpCache = null;
+		bmpCachehighlight = null;
+		base.OnResize(e);
 	}
 
 	Font fnt = new Font(FontFamily.GenericSansSerif, 14.0F);
@@ -323,6 +327,10 @@ namespace examlib
 	{
 		if ((disposing && (components != null))) {
 			components.Dispose();
+		}
+		if (disposing) {
+			if (bmpCache != null) bmpCache.Dispose();
+			if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
 		}
 		base.Dispose(disposing);
 	}
