@@ -81,13 +81,15 @@ namespace examlib
         }
 
         /// <summary>
-        /// base.OnResize is not called, so the base resize handling and any Resize subscribers are
-        /// skipped. Only bmpCache is cleared, which is enough to force both bitmaps to be rebuilt
-        /// at the new size on the next paint.
+        /// Both cached bitmaps are freed, so both are rebuilt at the new size on the next paint.
         /// </summary>
         protected override void OnResize(EventArgs e)
         {
+            if (bmpCache != null) bmpCache.Dispose();
+            if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
             bmpCache = null;
+            bmpCachehighlight = null;
+            base.OnResize(e);
         }
 
         /// <summary>
@@ -407,6 +409,11 @@ namespace examlib
             if (disposing && (components != null))
             {
                 components.Dispose();
+            }
+            if (disposing)
+            {
+                if (bmpCache != null) bmpCache.Dispose();
+                if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
             }
 
             base.Dispose(disposing);

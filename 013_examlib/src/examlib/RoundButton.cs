@@ -67,11 +67,15 @@ namespace examlib
 
         /// <summary>
         /// Clearing bmpCache forces both the plain and highlight backgrounds to be rebuilt at the
-        /// new size. As in NavigationButton, base.OnResize is not called.
+        /// new size.
         /// </summary>
         protected override void OnResize(EventArgs e)
         {
+            if (bmpCache != null) bmpCache.Dispose();
+            if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
             bmpCache = null;
+            bmpCachehighlight = null;
+            base.OnResize(e);
         }
 
         protected override void OnPaint(PaintEventArgs e)
@@ -257,6 +261,11 @@ namespace examlib
             if (disposing && (components != null))
             {
                 components.Dispose();
+            }
+            if (disposing)
+            {
+                if (bmpCache != null) bmpCache.Dispose();
+                if (bmpCachehighlight != null) bmpCachehighlight.Dispose();
             }
 
             base.Dispose(disposing);
