@@ -58,6 +58,21 @@ namespace ExamStart.Tests
             Assert.Contains("pic.png", files);
         }
 
+        /// <summary>A .png that is no image: the error is shown and the dialog is ready again.</summary>
+        [Fact]
+        public void AnUnreadableImageLeavesTheDialogReady()
+        {
+            File.WriteAllBytes(Path.Combine(MakeFiles(), "bad.png"), notes);
+            NewExam("Bad image");
+            QuestionEditWizard editor = AddQuestion("MultiChoice", "With a bad image");
+            ExamStart.Host.Ask = (command, filter) => command == "User_Open" ? Path.Combine(Dir, "bad.png") : null;
+            Gui.Click(editor.FindForm(), "btnAttach");
+            Form dialog = Gui.Dialog("Add / Import Attachment");
+            Gui.Click(dialog, "btnImport");
+            Gui.Answer("Error reading in file", "OK");
+            Gui.Until(() => Gui.Find<Button>(dialog, "btnImport").Enabled, "the dialog ready again", 10000);
+        }
+
         /// <summary>An attachment of a question is opened (this machine's opener) or saved.</summary>
         [Fact]
         public void AnAttachmentIsOpenedOrSaved()
