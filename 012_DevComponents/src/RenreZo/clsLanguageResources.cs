@@ -395,8 +395,7 @@ namespace RenreZo
 
                 if (File.Exists(fileName))
                 {
-                    // Read errors are swallowed. aryLines then keeps its single empty element, and
-                    // the list ends up cleared.
+                    // A read error raises ErrorOccurred and keeps the current list as it is.
                     try
                     {
                         var reader = new StreamReader(fileName, true);
@@ -410,6 +409,10 @@ namespace RenreZo
                     }
                     catch (Exception ex)
                     {
+                        var readErrEvent = ErrorOccurred;
+                        if (readErrEvent != null)
+                            readErrEvent(ex);
+                        return;
                     }
                 }
 
