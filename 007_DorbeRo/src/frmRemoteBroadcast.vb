@@ -9,7 +9,7 @@ Public Class FRMRemoteBroadcast
         On Error Resume Next
     End Sub
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        If keyData <> Keys.Alt OrElse keyData <> Keys.F4 Then
+        If keyData = (Keys.Alt Or Keys.F4) Then
             Return True
         End If
 
