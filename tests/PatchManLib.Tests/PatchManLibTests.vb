@@ -37,6 +37,25 @@ Public Class PatchManLibTests
     End Sub
 
     <Fact>
+    Public Sub FileClient_keeps_the_old_target_when_the_server_closes_without_data()
+        Dim target As String = Path.Combine(Path.GetTempPath(), "patchman-" & Guid.NewGuid().ToString("N") & ".msu")
+        File.WriteAllText(target, "good")
+        Dim server As New TcpListener(IPAddress.Loopback, 0)
+        server.Start()
+        Dim client As New clsFileClient(CType(server.LocalEndpoint, IPEndPoint).Port, "127.0.0.1", target)
+        Assert.True(client.Connect())
+        server.AcceptSocket().Close()
+        Dim waited As Integer = 0
+        While File.Exists(target & ".taltetra") AndAlso waited < 10000
+            Threading.Thread.Sleep(100)
+            waited += 100
+        End While
+        server.Stop()
+        Assert.Equal("good", File.ReadAllText(target))
+        File.Delete(target)
+    End Sub
+
+    <Fact>
     Public Sub PatchRequest_goes_to_XML_and_back()
         Dim request As New clsPatchRequest({"PC1", "PC2"}, "d1g/est", "kb1.msu", "http://updates/kb1.msu", "Office", "Critical")
         request.HotFixName = "KB1"
