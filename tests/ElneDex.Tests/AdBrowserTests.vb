@@ -98,6 +98,18 @@ Public Class AdBrowserTests
     End Sub
 
     <Fact>
+    Public Sub A_loaded_group_entry_carries_its_account_name()
+        OnSta(Sub()
+                  Dim b As New AdBrowser
+                  Using f As Form = Host(b)
+                      Dim tv As AdvTree = Load(b, False, False)
+                      tv.SelectedNode = Child(Child(tv.Nodes(0), "Groups"), "Teachers")
+                      Assert.Equal("Teachers", b.GetSelectedEntries().Single().SamAccountName)
+                  End Using
+              End Sub)
+    End Sub
+
+    <Fact>
     Public Sub GetSelectedEntries_multiple_gives_the_ticked_groups_or_the_users_of_the_ticked_OUs_once_each()
         OnSta(Sub()
                   Dim b As New AdBrowser
