@@ -320,6 +320,13 @@ Public Class ControlTests
         File.Delete(attachment)
     End Sub
 
+    <Fact>
+    Public Sub Email_reports_an_added_recipient_and_a_sender_it_cannot_read()
+        Dim mail As New Utilities.Email("127.0.0.1", 25, "", "")
+        Assert.True(mail.AddRecipient("teacher@example.org"))
+        Assert.NotEqual("TRUE", mail.Send("school", "Report", "x", False, New List(Of String)))
+    End Sub
+
     ''' <summary>A minimal SMTP server for one session: every command is accepted, DATA is kept.</summary>
     Private Shared Function SmtpSession(ByVal listener As Net.Sockets.TcpListener) As String
         Using client As Net.Sockets.TcpClient = listener.AcceptTcpClient()
