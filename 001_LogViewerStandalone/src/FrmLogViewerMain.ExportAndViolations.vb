@@ -172,7 +172,7 @@ Partial Public Class FrmLogViewerMain
             For Each oCell In oNode.Cells
                 ' Every cell is followed by a comma, so each row ends with one; cells "10:02" and
                 ' "Block" give "10:02,Block,".
-                strTemp = strTemp & oCell.Text & ","
+                strTemp = strTemp & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
             Next
 
             sbData.Add(strTemp)
@@ -198,7 +198,7 @@ Partial Public Class FrmLogViewerMain
         For Each oNodeDel In Me.tvPrintouts.Nodes
             strTemp = ""
             For Each oCellDel In oNodeDel.Cells
-                strTemp = strTemp & oCellDel.Text & ","
+                strTemp = strTemp & frmLogViewerSearchForm.CsvField(oCellDel.Text) & ","
             Next
 
             sbData.Add(strTemp)
@@ -270,7 +270,7 @@ Partial Public Class FrmLogViewerMain
             For Each oNode As DevComponents.AdvTree.Node In Me.tvWindows.Nodes
                 strRow = ""
                 For Each oCell As DevComponents.AdvTree.Cell In oNode.Cells
-                    strRow = strRow & oCell.Text & ","
+                    strRow = strRow & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
                 Next
                 sbData.Add(strRow)
             Next
@@ -282,7 +282,7 @@ Partial Public Class FrmLogViewerMain
             For Each oNode As DevComponents.AdvTree.Node In Me.tvWebsites.Nodes
                 strRow = ""
                 For Each oCell As DevComponents.AdvTree.Cell In oNode.Cells
-                    strRow = strRow & oCell.Text & ","
+                    strRow = strRow & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
                 Next
                 sbData.Add(strRow)
             Next
@@ -294,7 +294,7 @@ Partial Public Class FrmLogViewerMain
             For Each oNode As DevComponents.AdvTree.Node In Me.tvApplications.Nodes
                 strRow = ""
                 For Each oCell As DevComponents.AdvTree.Cell In oNode.Cells
-                    strRow = strRow & oCell.Text & ","
+                    strRow = strRow & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
                 Next
                 sbData.Add(strRow)
             Next
@@ -308,7 +308,7 @@ Partial Public Class FrmLogViewerMain
             For Each oNode As DevComponents.AdvTree.Node In Me.tvPrintouts.Nodes
                 strRow = ""
                 For Each oCell As DevComponents.AdvTree.Cell In oNode.Cells
-                    strRow = strRow & oCell.Text & ","
+                    strRow = strRow & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
                 Next
                 sbData.Add(strRow)
             Next
@@ -320,7 +320,7 @@ Partial Public Class FrmLogViewerMain
             For Each oNode As DevComponents.AdvTree.Node In Me.tvDeletedFiles.Nodes
                 strRow = ""
                 For Each oCell As DevComponents.AdvTree.Cell In oNode.Cells
-                    strRow = strRow & oCell.Text & ","
+                    strRow = strRow & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
                 Next
                 sbData.Add(strRow)
             Next
@@ -332,7 +332,7 @@ Partial Public Class FrmLogViewerMain
             For Each oNode As DevComponents.AdvTree.Node In Me.tvViolations.Nodes
                 strRow = ""
                 For Each oCell As DevComponents.AdvTree.Cell In oNode.Cells
-                    strRow = strRow & oCell.Text & ","
+                    strRow = strRow & frmLogViewerSearchForm.CsvField(oCell.Text) & ","
                 Next
                 sbData.Add(strRow)
             Next

@@ -465,14 +465,14 @@ Public Class FrmLogViewerReportForm
             sb.AppendLine(myLanguageResources.GetPhrase("Count", Nothing) & "," & myLanguageResources.GetPhrase("Resource", Nothing))
             For Each item As DevComponents.AdvTree.Node In tvResults.Nodes
                 ' Item(1) is the caption cell added after the count in DisplayReportResults.
-                sb.AppendLine(item.Text & "," & item.Cells.Item(1).Text)
+                sb.AppendLine(frmLogViewerSearchForm.CsvField(item.Text) & "," & frmLogViewerSearchForm.CsvField(item.Cells.Item(1).Text))
             Next
-            ' A failed write is ignored. The success message shows only when WriteAllText returns.
+            ' The success message shows only when WriteAllText returns; a failed write shows its error.
             Try
                 IO.File.WriteAllText(strFilePath, sb.ToString)
                 DevComponents.DotNetBar.MessageBoxEx.Show(myLanguageResources.GetPhrase("Successfully Exported Results", Nothing), myLanguageResources.GetPhrase("Success", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Catch ex As Exception
-                'An error occured
+                DevComponents.DotNetBar.MessageBoxEx.Show(ex.Message, myLanguageResources.GetPhrase("Export", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub

@@ -412,7 +412,7 @@ Public Class frmLogViewerSearchForm
 
     End Sub
 
-    Private Shared Function CsvField(ByVal s As String) As String
+    Friend Shared Function CsvField(ByVal s As String) As String
         If s Is Nothing Then Return ""
         If s.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0 Then Return s
         Return """" & s.Replace("""", """""") & """"
