@@ -326,13 +326,13 @@ namespace examdata.client.examProperties.answers {
                 }
             }
             if (noneAnswered) { return StaticValues.MARK_UNANSWERED; }
-            // When MarksPerItem is 0, marking is all or nothing. The count includes new-line
-            // markers, so for example 2 correct out of 3 entries gives 0.
-            if (MarksPerItem == StaticValues.MARKSPERITEM_ALLNEEDED) { return (newMarks == listOfAnswers.Count) ? 1 : 0; }
+            // When MarksPerItem is 0, marking is all or nothing. New-line markers never score, so
+            // only the real lists are counted.
+            if (MarksPerItem == StaticValues.MARKSPERITEM_ALLNEEDED) { return (newMarks == listOfAnswers.FindAll(d => d != null && !d.IsNull).Count) ? 1 : 0; }
             return newMarks * MarksPerItem;
         }
 
-        public override int maxMarks() { return AnswerUtils.maxMarks(listOfAnswers.Count, MarksPerItem); }
+        public override int maxMarks() { return AnswerUtils.maxMarks(listOfAnswers.FindAll(d => d != null && !d.IsNull).Count, MarksPerItem); }
 
         public override object Clone() {
             return new DropDown(massStore) { _mark = _mark, _markLater = _markLater, _marksPerItem = _marksPerItem, stringArray = StaticValues.DeepCopy<string>(stringArray), listOfAnswers = StaticValues.DeepCopy<DropDownItems>(listOfAnswers), BackColor = BackColor, background = background, userAnswers = StaticValues.DeepCopy<int>(userAnswers), FontFamily = FontFamily, FontSize = FontSize, ForeColor = ForeColor, implementsBackgroundImage = implementsBackgroundImage, MinSize = MinSize, TimeAllowed = TimeAllowed };
