@@ -80,12 +80,12 @@ namespace examdata.client.examProperties
             if (obj is object[])
             {
                 object[] objs = (object[])obj;
+                ItemChanged = false;
                 if (objs[0] is UInt32)
                 {
                     UInt32 ID = (UInt32)objs[0];
                     this.massStore.updateExam(ID, this);
                 }
-                ItemChanged = false;
                 EventHandler eventHandler = objs[1] as EventHandler;
                 if (eventHandler != null)
                 {
@@ -734,12 +734,12 @@ namespace examdata.client.examProperties
             if (obj is object[])
             {
                 object[] objs = (object[])obj;
+                ItemChanged = false;
                 if (objs[0] is UInt32)
                 {
                     UInt32 ID = (UInt32)objs[0];
                     this.massStore.updateGrade(ID, this);
                 }
-                ItemChanged = false;
                 EventHandler eventHandler = objs[1] as EventHandler;
                 if (eventHandler != null)
                 {
@@ -1067,12 +1067,12 @@ namespace examdata.client.examProperties
             if (obj is object[])
             {
                 object[] objs = (object[])obj;
+                ItemChanged = false;
                 if (objs[0] is UInt32)
                 {
                     UInt32 ID = (UInt32)objs[0];
                     this.massStore.updateQuestion(ID, this);
                 }
-                ItemChanged = false;
                 EventHandler eventHandler = objs[1] as EventHandler;
                 if (eventHandler != null)
                 {
