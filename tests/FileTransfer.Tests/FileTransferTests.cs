@@ -95,4 +95,28 @@ public class FileTransferTests
         server.Stop();
         Directory.Delete(src, true); Directory.Delete(dst, true);
     }
+
+    [Fact]
+    public void HeaderSplitAcrossReadsIsParsed()
+    {
+        string dst = NewDir();
+        var listener = new TcpListener(IPAddress.Loopback, 0);
+        listener.Start();
+        var sender = new TcpClient("127.0.0.1", ((IPEndPoint)listener.LocalEndpoint).Port);
+        var ns = new NetworkStream(listener.AcceptSocket(), true);
+        var send = new Thread(() =>
+        {
+            var s = sender.GetStream();
+            s.Write(new byte[] { (byte)'a', 0x1b }, 0, 2);
+            Thread.Sleep(300);
+            s.Write(new byte[] { (byte)'3', 0x1b, 1, 2, 3 }, 0, 5);
+            sender.Close();
+        });
+        send.Start();
+        string received = new FileStreamer(ns).RecvFile(dst);
+        send.Join();
+        listener.Stop();
+        Assert.Equal(new byte[] { 1, 2, 3 }, File.ReadAllBytes(received));
+        Directory.Delete(dst, true);
+    }
 }
