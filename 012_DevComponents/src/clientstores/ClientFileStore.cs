@@ -177,8 +177,8 @@ namespace clientstores
                             XmlTextReader xmlr = new XmlTextReader(sr);
                             result = new AttachmentItem();
                             result.PopulateFromXmlSerializer(xmlr);
-                            // Cached before the pull so the header is already stored even if the
-                            // read below fails.
+                            // Cached before the pull; dropped again below if the read fails, so
+                            // the next lookup fetches it anew.
                             files.updateItem(iID, result);
 
 
@@ -195,6 +195,7 @@ namespace clientstores
                             catch (Exception ex)
                             {
                                 Log.LogMessage("exam.client.clientfilestore", LogLevel.Error, "Exception reading file ex={0}", ex.ToString());
+                                files.removeItem(iID);
                                 return null;
                             }
 
