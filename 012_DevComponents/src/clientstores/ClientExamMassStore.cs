@@ -1018,9 +1018,9 @@ namespace clientstores
 
         /// <summary>
         /// Each question gets a new ID from AddQuestion and is written back under it. The exam is
-        /// then added and saved under its own new ID, and both are refreshed. This reads
-        /// _ClientShell without a null check, and AddQuestion and AddExam can return null without a
-        /// shell, so the method only works with a connected server.
+        /// then added and saved under its own new ID, and both are refreshed. The teacher's name and
+        /// computer come from _ClientShell when there is one; without a shell, AddQuestion and
+        /// AddExam return null in a store that has a user name.
         /// </summary>
         public uint ImportNewExam(examdata.client.examProperties.ExamDetail importExam, Boolean isOldExam)
         {
@@ -1093,8 +1093,11 @@ namespace clientstores
 
             importExam.SetID(examIDFromServer);
             importExam.setMassStore(this);
-            importExam.TeacherUserName = _ClientShell.strUserName;
-            importExam.TeacherComputer = _ClientShell.strComputerName;
+            if (_ClientShell != null)
+            {
+                importExam.TeacherUserName = _ClientShell.strUserName;
+                importExam.TeacherComputer = _ClientShell.strComputerName;
+            }
             updateExam(examIDFromServer, importExam);
             this.refreshExam(importExam.GetID());
 
