@@ -121,5 +121,31 @@ namespace ClientExam.Tests
             Assert.True(choice.CorrectAnswersContains(1));
             Assert.Equal(1, choice.MaxToSelect);
         }
+
+        [Fact]
+        public void StandAloneStore_ImportsAnExam()
+        {
+            string pictureHex;
+            using (Bitmap bmp = new Bitmap(4, 4))
+            using (MemoryStream ms = new MemoryStream())
+            {
+                bmp.Save(ms, ImageFormat.Png);
+                pictureHex = BitConverter.ToString(ms.ToArray()).Replace("-", "");
+            }
+            ExamDll.Exam old = new ExamDll.Exam();
+            ExamDll.Question q = new ExamDll.Question("{\\rtf1\\ansi Name a colour\\par {\\pict\\pngblip\\picw60\\pich60\\picwgoal60\\pichgoal60 \r\n" + pictureHex + "}}", 1);
+            q.QuestionType = ExamDll.EQuestionType.TYPE_WRITTEN;
+            old.AddQuestion(q);
+            ClientExamMassStore imported = ClientExamMassStore.ConvertOldExamFormatToNew(old.GetSerialized(), "colours.exam");
+
+            // The stand-alone editor's store has no shell.
+            ClientExamMassStore store = ClientExamMassStore.newClientExamMassStore(true);
+            store.StorePath = Path.Combine(NewTempDir(), StaticValues.MassStoreFileName);
+            store.SaveAllResources();
+            store.ImportNewExam(imported.getExam(Assert.Single(imported.getExamKeys())), true);
+
+            ExamDetail exam = store.getExam(Assert.Single(store.getExamKeys()));
+            Assert.StartsWith("Name a colour", exam.GetQuestionByIndexInThisExam(0).questionDetail.text);
+        }
     }
 }
