@@ -87,24 +87,13 @@ Public Class AdBrowserTests
                       Dim entry As AdBrowser.clsAdEntry = b.GetSelectedEntries().Single()
                       Assert.True(entry.IsGroup)
                       Assert.Equal("CN=Teachers,OU=Groups,DC=school,DC=local", entry.LDAPpathname, ignoreCase:=True)
+                      Assert.Equal("Teachers", entry.SamAccountName)
 
                       teachers.Expand()
                       tv.SelectedNode = teachers.Nodes(0)
                       Assert.Equal("Teachers", b.GetSelectedEntries().Single().ItemName)
                       tv.SelectedNode = tv.Nodes(0)
                       Assert.Empty(b.GetSelectedEntries())
-                  End Using
-              End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub A_loaded_group_entry_carries_its_account_name()
-        OnSta(Sub()
-                  Dim b As New AdBrowser
-                  Using f As Form = Host(b)
-                      Dim tv As AdvTree = Load(b, False, False)
-                      tv.SelectedNode = Child(Child(tv.Nodes(0), "Groups"), "Teachers")
-                      Assert.Equal("Teachers", b.GetSelectedEntries().Single().SamAccountName)
                   End Using
               End Sub)
     End Sub
