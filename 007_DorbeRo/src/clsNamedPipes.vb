@@ -855,7 +855,6 @@ L_exit:
     End Sub
 
     Private m_SendMessageToServerLockObject As New Object
-    Private m_SendMessageToServerHandleReply As String = ""
     ''' <summary>
     ''' Returns the server's reply, or "" when not waiting, on a 15 second timeout, when no reply
     ''' arrived, or when the lock could not be taken within 10 seconds.
@@ -911,8 +910,6 @@ L_exit:
                 pPipeName = "\\.\pipe\" & pPipeName
 
             End If
-            ' Cleared first, so a failed send never leaves an earlier reply to be returned.
-            m_SendMessageToServerHandleReply = ""
             While True
 
                 lHandle = CreateFile(pPipeName, GENERIC_READ Or GENERIC_WRITE, FILE_SHARE_READ Or FILE_SHARE_WRITE, IntPtr.Zero, OPEN_EXISTING, FILE_ATTRIBUTE_NORMAL, IntPtr.Zero)
@@ -1015,9 +1012,7 @@ L_exit:
                 If lMessageRead.Count > 0 Then
                     'Here is our reply from the server
 
-                    Dim strReply As String = System.Text.UTF8Encoding.UTF8.GetString(lMessageRead.ToArray)
-                    m_SendMessageToServerHandleReply = strReply
-                    lList.Add(strReply)
+                    lList.Add(System.Text.UTF8Encoding.UTF8.GetString(lMessageRead.ToArray))
                 End If
 
             End If
