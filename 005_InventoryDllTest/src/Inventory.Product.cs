@@ -177,7 +177,7 @@ namespace InventoryDllTest
 
             // ownsHandle is true, so the new RegistryKey closes the native handle when it is
             // closed or disposed. Handles opened here must not be closed separately.
-            RegistryKey regKey = PointerToRegistryKey((IntPtr)hkResult, writable, true);
+            RegistryKey regKey = PointerToRegistryKey(hkResult, writable, true);
             return regKey;
         }
 
