@@ -18,6 +18,17 @@ namespace ClientExam.Tests
     /// </summary>
     public class ClientStoresTests
     {
+        // RTF holding the text, then a 4x4 PNG picture in hex.
+        private static string RtfWithPicture(string text)
+        {
+            using (Bitmap bmp = new Bitmap(4, 4))
+            using (MemoryStream ms = new MemoryStream())
+            {
+                bmp.Save(ms, ImageFormat.Png);
+                return "{\\rtf1\\ansi " + text + "\\par {\\pict\\pngblip\\picw60\\pich60\\picwgoal60\\pichgoal60 \r\n" + BitConverter.ToString(ms.ToArray()).Replace("-", "") + "}}";
+            }
+        }
+
         private static string NewTempDir()
         {
             string dir = Path.Combine(Path.GetTempPath(), "ClientExamTests-" + Guid.NewGuid().ToString("N"));
@@ -75,14 +86,7 @@ namespace ClientExam.Tests
         {
             // An old .exam file as ExamDll wrote it: a written answer whose question is RTF with a
             // picture, and a choose-one question.
-            string pictureHex;
-            using (Bitmap bmp = new Bitmap(4, 4))
-            using (MemoryStream ms = new MemoryStream())
-            {
-                bmp.Save(ms, ImageFormat.Png);
-                pictureHex = BitConverter.ToString(ms.ToArray()).Replace("-", "");
-            }
-            string rtf = "{\\rtf1\\ansi What is 2+2?\\par {\\pict\\pngblip\\picw60\\pich60\\picwgoal60\\pichgoal60 \r\n" + pictureHex + "}}";
+            string rtf = RtfWithPicture("What is 2+2?");
 
             ExamDll.Exam old = new ExamDll.Exam();
             old.ExamDuration = 45;
@@ -125,15 +129,8 @@ namespace ClientExam.Tests
         [Fact]
         public void StandAloneStore_ImportsAnExam()
         {
-            string pictureHex;
-            using (Bitmap bmp = new Bitmap(4, 4))
-            using (MemoryStream ms = new MemoryStream())
-            {
-                bmp.Save(ms, ImageFormat.Png);
-                pictureHex = BitConverter.ToString(ms.ToArray()).Replace("-", "");
-            }
             ExamDll.Exam old = new ExamDll.Exam();
-            ExamDll.Question q = new ExamDll.Question("{\\rtf1\\ansi Name a colour\\par {\\pict\\pngblip\\picw60\\pich60\\picwgoal60\\pichgoal60 \r\n" + pictureHex + "}}", 1);
+            ExamDll.Question q = new ExamDll.Question(RtfWithPicture("Name a colour"), 1);
             q.QuestionType = ExamDll.EQuestionType.TYPE_WRITTEN;
             old.AddQuestion(q);
             ClientExamMassStore imported = ClientExamMassStore.ConvertOldExamFormatToNew(old.GetSerialized(), "colours.exam");
