@@ -484,6 +484,10 @@ Partial Public Class FrmLogViewerMain
     Private Sub tvWebsites_NodeDoubleClick(ByVal sender As System.Object, ByVal e As DevComponents.AdvTree.TreeNodeMouseEventArgs) Handles tvWebsites.NodeDoubleClick
         Try
 
+            ' Only a web address is handed to shell execute; a logged file or program path goes to
+            ' the warning below instead of being run on this machine.
+            Dim address As Uri = Nothing
+            If Not Uri.TryCreate(e.Node.Cells(1).Text, UriKind.Absolute, address) OrElse (address.Scheme <> Uri.UriSchemeHttp AndAlso address.Scheme <> Uri.UriSchemeHttps) Then Throw New ArgumentException("Not a web address")
             Dim oProcess As New Process
             oProcess.StartInfo.UseShellExecute = True
             ' The address is wrapped in quotes so shell execute takes it as one target even with

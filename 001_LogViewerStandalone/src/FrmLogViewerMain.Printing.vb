@@ -130,9 +130,10 @@ Partial Public Class FrmLogViewerMain
                 pd.Document = PrintDocument_violations
                 If pd.ShowDialog = Windows.Forms.DialogResult.OK Then
                     ' The skip threshold outlives a print job, so it has to be reset before every
-                    ' Print; otherwise a second print would skip every line.
+                    ' Print, to 40, where the document starts; otherwise a second print would skip
+                    ' every line.
                     _iCurrentPageNum = 1
-                    _iCurrentPrintYPos = 0
+                    _iCurrentPrintYPos = 40
                     PrintDocument_violations.Print()
                     DevComponents.DotNetBar.MessageBoxEx.Show(Me, myLanguageResources.GetPhrase("Print was successfully sent to the printer", Nothing), "Taltetra - " & myLanguageResources.GetPhrase("Print Logs", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
@@ -172,7 +173,7 @@ Partial Public Class FrmLogViewerMain
                     ' Reset for the same reason: leftover values from an earlier job would
                     ' suppress lines on this one.
                     _iCurrentPageNum = 1
-                    _iCurrentPrintYPos = 0
+                    _iCurrentPrintYPos = 40
                     PrintDocument_entries.Print()
                     DevComponents.DotNetBar.MessageBoxEx.Show(Me, myLanguageResources.GetPhrase("Print was successfully sent to the printer", Nothing), "Taltetra - " & myLanguageResources.GetPhrase("Print Logs", Nothing), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
@@ -322,9 +323,10 @@ Partial Public Class FrmLogViewerMain
 
     ''' <summary>
     ''' Called after a line is drawn. When the page position is within 40 of the page height, the
-    ''' page ends and HasMorePages asks for another PrintPage call. The page position is also added
-    ''' to _iCurrentPrintYPos so the next call skips everything drawn so far. Example: on a page 850
-    ''' high, a position of 815 ends the page because 815 &gt;= 810.
+    ''' page ends and HasMorePages asks for another PrintPage call. What the page drew (its position
+    ''' less the 40 that every page starts at) is also added to _iCurrentPrintYPos so the next call
+    ''' skips everything drawn so far. Example: on a page 850 high, a position of 815 ends the page
+    ''' because 815 &gt;= 810.
     ''' </summary>
     Private Function NeedNewPage(ByVal currentYpos As Integer, ByRef printer As PrintPageEventArgs) As Boolean
         LogFunctionCall("NeedNewPage")
@@ -332,7 +334,7 @@ Partial Public Class FrmLogViewerMain
         If currentYpos >= printer.PageBounds.Height - 40 Then
             printer.HasMorePages = True
             _iCurrentPageNum += 1
-            _iCurrentPrintYPos += currentYpos
+            _iCurrentPrintYPos += currentYpos - 40
             NeedNewPage = True
         End If
     End Function

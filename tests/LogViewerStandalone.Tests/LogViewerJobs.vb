@@ -163,6 +163,13 @@ Public Class LogViewerJobs
         ClickNode(Win.tvWebsites, Ask(Function() Win.tvWebsites.Nodes(0)), "NodeDoubleClick")
         WaitFor("the opener", Function() File.Exists(Out("opened.txt")) AndAlso File.ReadAllText(Out("opened.txt")).Length > 0)
         Assert.Equal("http://intranet.example/timetable", File.ReadAllText(Out("opened.txt")).Trim())
+        ' A logged program path is not handed to the opener.
+        File.Delete(Out("opened.txt"))
+        Dim row As Node = Ask(Function() Win.tvWebsites.Nodes(0))
+        Run(Sub() row.Cells(1).Text = "C:\Mail\mail.exe")
+        Later(Sub() Raise(Win.tvWebsites, "NodeDoubleClick", New TreeNodeMouseEventArgs(row, MouseButtons.Left, 2, 0, 0, 0)))
+        Assert.Equal("There was an error and Taltetra couldn't launch your default web browser", AnswerMessage())
+        Assert.False(File.Exists(Out("opened.txt")))
     End Sub
 
     <Fact> Public Sub Job11_CancelARunningOperation()
