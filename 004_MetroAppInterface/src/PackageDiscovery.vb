@@ -208,7 +208,7 @@ Public Class PackageDiscovery
         Impersonation.StopImperosonation(context)
 
         LogToFile(userSid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\", "C:\MetroAppDebugOut.txt")
-        Using regPack = Registry.Users.CreateSubKey(userSid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\", RegistryKeyPermissionCheck.ReadSubTree)
+        Using regPack = Registry.Users.OpenSubKey(userSid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & pPackageIDFullname & "\Server\")
             If Not regPack Is Nothing Then
                 Dim packageIDs As String() = regPack.GetSubKeyNames
                 For Each currentID In packageIDs
