@@ -63,14 +63,17 @@ namespace utils
         static DateTime LogFileLastReadin = DateTime.MinValue;
 
         /// <summary>
-        /// Returns the shared Log, creating it on first use. It is not locked, so two threads
-        /// calling it at once can each build one.
+        /// Returns the shared Log, creating it on first use. It is locked, so two threads calling
+        /// it at once build one Log and start one worker.
         /// </summary>
         public static Log createLog()
         {
-            if (staticLog == null)
+            lock (oQLock)
             {
-                staticLog = new Log();
+                if (staticLog == null)
+                {
+                    staticLog = new Log();
+                }
             }
             return staticLog;
         }
