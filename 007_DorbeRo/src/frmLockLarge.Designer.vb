@@ -71,7 +71,7 @@ Partial Class frmLock
         Me.lblInformation.Name = "lblInformation"
         Me.lblInformation.Size = New System.Drawing.Size(754, 196)
         Me.lblInformation.TabIndex = 1
-        Me.lblInformation.Text = "x"
+        Me.lblInformation.Text = ""
         Me.lblInformation.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'frmLock

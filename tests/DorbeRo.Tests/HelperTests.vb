@@ -48,6 +48,13 @@ Public Class HelperTests
         Dim locks = FormsOf(Of frmLock)(helper)
         Assert.Equal(Screen.AllScreens.Length, locks.Count)
         Assert.Equal("Locked for the test", locks(0).lblInformation.Text)
+        ' Shown with no reason set, a lock screen gives the default message.
+        OnUi(helper, Sub()
+                         Dim plain As New frmLock
+                         plain.Show()
+                         Assert.Equal("This computer has been locked", plain.ReasonLocked)
+                         plain.Dispose()
+                     End Sub)
         Assert.Equal(Color.FromArgb(255, 0, 128, 0), locks(0).TextColor)
         Assert.NotNull(locks(0).BackImage)
         Assert.True(iAmLocked)
