@@ -770,10 +770,12 @@ Public Class MultiBarChart
                     If lUsersToChart(iUserIndex) = m_DataRows(iDataIndex).RowIdentifier Then  ' match by lesson period, avoids overflow of different classes displaying in the wrong times as they are selected
                         ' Set the bar details for each user and draw the detail
 
-                        iStartTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampBegin)
-                        ' Events(0) is read here, so every data row needs at least one event or
-                        ' this throws.
-                        iEndTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampEnd)
+                        ' Events(0) is read only when the row has one: a row with no events (no
+                        ' activity that day) still gets its name.
+                        If m_DataRows(iDataIndex).Events.Count > 0 Then
+                            iStartTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampBegin)
+                            iEndTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampEnd)
+                        End If
                         ' Only Y and Height are used from this rectangle, to centre the row name
                         ' on its row.
                         Dim rectSelect As New RectangleF(iAxisOffsetFromTopAndBottom + CDbl(iStartTime / dbScaleFactor), (sngRowHeight * (iUserIndex - iDisplayIndex)) + iAxisOffsetFromTopAndBottom + iYBarBuffer, CDbl(iEndTime / dbScaleFactor) - CDbl(iStartTime / dbScaleFactor), sngRowHeight - (iYBarBuffer))
@@ -832,8 +834,10 @@ Public Class MultiBarChart
                     If lUsersToChart(iUserIndex) = m_DataRows(iDataIndex).RowIdentifier Then  ' match by lesson period, avoids overflow of different classes displaying in the wrong times as they are selected
                         ' Set the bar details for each user and draw the detail
 
-                        iStartTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampBegin)
-                        iEndTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampEnd)
+                        If m_DataRows(iDataIndex).Events.Count > 0 Then
+                            iStartTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampBegin)
+                            iEndTime = DistanceFromMidnight(m_DataRows(iDataIndex).Events(0).DateTimeStampEnd)
+                        End If
                         Dim rectSelect As New RectangleF(iAxisOffsetFromTopAndBottom + CDbl(iStartTime / dbScaleFactor), (sngRowHeight * iUserIndex) + iAxisOffsetFromTopAndBottom + iYBarBuffer, CDbl(iEndTime / dbScaleFactor) - CDbl(iStartTime / dbScaleFactor), sngRowHeight - (iYBarBuffer))
 
                         ' Rectangles with rounded corners for the row titles (also highlight when clicked)

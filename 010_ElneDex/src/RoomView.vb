@@ -352,6 +352,8 @@ Public Class RoomView
                     End If
                     Us.Ticked = p_Ticked
                     Us.State = p_State
+                    Us.Displays = p_Displays
+                    Us.OS = p_OS
                     Us.RoomPositionX = p_RoomPositionX
                     Us.RoomPositionY = p_RoomPositionY
                     If m_ViewUsernameFirst Then
@@ -562,6 +564,7 @@ Public Class RoomView
 
                 If Us.TaltetraID = p_TaltetraID Then
                     ' Each matching entry is set without telling the host.
+                    Us.Ticked = p_Ticked
                     m_SuppressTickUserEvent = True
                     lvRoomView.Items(i).Checked = p_Ticked
                     m_SuppressTickUserEvent = False

@@ -134,6 +134,11 @@ Public Class ControlTests
                       Assert.Equal("BM", Text.Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(dir, "c.bmp")), 0, 2))
                       Assert.Equal("GIF8", Text.Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(dir, "c.gif")), 0, 4))
                       Directory.Delete(dir, True)
+
+                      ' A row with no events yet (no activity that day) still draws.
+                      c.AddDataRow(New MultiBarChart.clsDataRow With {.RowIdentifier = "Idle", .DateOfEvents = "2024-03-04"}, False)
+                      c.UpdateChart()
+                      Assert.NotNull(c.getGraphImage(800, 400))
                   End Using
               End Sub)
     End Sub
@@ -190,11 +195,16 @@ Public Class ControlTests
                       c.AddRoomViewUser(2, "PC2", "dave", "", "10.0.0.2", 1, StatusType.Active, False, 200, 10, True, OperatingSystemType.Chromebook)
                       Assert.Equal(3, lv.Items.Count)
                       Assert.Equal(3, lv.Items(1).ImageIndex)
+                      c.AddRoomViewUser(3, "PC3", "carol", "", "10.0.0.3", 3, StatusType.Active, False, 10, 150, True, OperatingSystemType.Mac)
+                      Assert.Equal({3, 7}, {c.UserPositions(2).Displays, lv.Items(2).ImageIndex})
 
                       c.UsersToggleTickAll(True)
                       Assert.True(c.UserPositions.All(Function(u) u.Ticked))
                       Assert.Empty(ticked)
                       lv.Items(0).Checked = False
+                      Assert.Equal({"PC1False"}, ticked)
+                      c.ToggleTickUser(2, False)
+                      Assert.False(c.UserPositions(1).Ticked)
                       Assert.Equal({"PC1False"}, ticked)
 
                       ' Drag PC1 by (30, 20). (Mono's ListView keeps icons on its grid, so the item is read where it stands.)
