@@ -253,6 +253,9 @@ namespace ClientExam
 
         private void btnPreview_MouseUp(object sender, MouseEventArgs e)
         {
+            // Like Save, Preview waits until the question has loaded.
+            if (this._curQuestion == null)
+                return;
             // The preview works on a copy made by an XML round trip, so marking or answering in
             // the preview cannot change the question being edited.
             Question previewCopy = new Question(0, _curQuestion.answerDetail.massStore);
@@ -276,6 +279,9 @@ namespace ClientExam
         /// <param name="stage">index of the answer edit panel, -1 for the Question</param>
         public void setStage(int stage)
         {
+            // Next and Previous do nothing until Display has built the editors.
+            if (this.QACtrl == null)
+                return;
             if (this.curStage < stageQuestion)
             {
                 this.curStage = stageQuestion;
