@@ -50,6 +50,12 @@ namespace serverstores.Tests
             Assert.Equal(0, mark(0, new[] { 0, 2 }, new[] { 0 }));
             Assert.Equal(3, mark(3, new[] { 0, 2 }, new[] { 0 }));
             Assert.Equal(-2, mark(0, new[] { 0 }, new[] { 0, 1 }));
+            // Moving an option moves the user's pick with it.
+            var moved = new MultiChoice(null);
+            for (int i = 0; i < 3; i++) moved.addAnswer(new Item(null, "o" + i), i, i == 0);
+            moved.addUserAnswer(0);
+            moved.swapAnswers(0, 2);
+            Assert.Equal(1, Remark(moved));
 
             // HotSpot: each region needs three points; a picked region marks as a choice.
             var hs = new HotSpot(null);
@@ -157,6 +163,12 @@ namespace serverstores.Tests
             Assert.Equal(-1, Remark(att));
             att.comment = "see my file";
             Assert.Equal(-2, Remark(att));
+            // The answer's colours come back with the saved question.
+            att.BackColor = Color.Navy;
+            att.ForeColor = Color.Gold;
+            var loaded = new Attachment(null);
+            utils.SerializeHelper.populateFromXML(utils.SerializeHelper.generateXMLStr(att), loaded);
+            Assert.Equal(new[] { Color.Navy.ToArgb(), Color.Gold.ToArgb() }, new[] { loaded.BackColor.ToArgb(), loaded.ForeColor.ToArgb() });
         }
 
         [Fact]

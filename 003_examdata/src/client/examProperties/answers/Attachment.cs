@@ -155,8 +155,6 @@ namespace examdata.client.examProperties.answers
             writer.WriteAttributeString(XML_MarksPerItemTag, "" + this._marksPerItem);
             writer.WriteAttributeString(XML_TimeAllowedTag, "" + this.TimeAllowed);
             writer.WriteAttributeString(XML_MinSizeTag, this.MinSize.Width + "," + this.MinSize.Height);
-            // These colour attributes are not read back by PopulateFromXmlSerializer, so on load
-            // the colours come from SetDefaults.
             SerializeHelper.XMLSerializeColorAsAttrib(this.BackColor, ColourPic.XML_BackColor, writer);
             SerializeHelper.XMLSerializeColorAsAttrib(this.ForeColor, ColourPic.XML_ForeColor, writer);
             this.GenerateXmlStudent(writer);
@@ -164,8 +162,7 @@ namespace examdata.client.examProperties.answers
         }
 
         /// <summary>
-        /// Reads what XmlSerialize writes, plus the student fields; BackImage and the colours are
-        /// not handled here.
+        /// Reads what XmlSerialize writes, plus the student fields; BackImage is not handled here.
         /// </summary>
         public override void PopulateFromXmlSerializer(XmlReader reader)
         {
@@ -206,6 +203,12 @@ namespace examdata.client.examProperties.answers
                                     break;
                                 case XML_CommentTag:
                                     this.comment = reader.Value;
+                                    break;
+                                case XML_BackColor:
+                                    this.BackColor = SerializeHelper.XMLDeserializeColorFromString(reader.Value);
+                                    break;
+                                case XML_ForeColor:
+                                    this.ForeColor = SerializeHelper.XMLDeserializeColorFromString(reader.Value);
                                     break;
 
                             }

@@ -16,7 +16,7 @@ namespace examdata.client.examProperties.answers {
         /// <summary>
         /// Swapping two answers also remaps the correct indices. If both are correct, their entries
         /// swap. If only one is correct, it is rewritten to point at the other position, so the
-        /// correct text stays marked correct.
+        /// correct text stays marked correct. The user's selections follow their options the same way.
         /// </summary>
         public void swapAnswers(int idx1, int idx2) {
             if (idx1 >= 0 && idx2 >= 0 && idx1 < answers.Count && idx2 < answers.Count) {
@@ -35,6 +35,8 @@ namespace examdata.client.examProperties.answers {
                         correctAnswers.Insert(field2, idx1);
                     }
                 }
+                for (int i = 0; i < userSelected.Count; i++)
+                    userSelected[i] = userSelected[i] == idx1 ? idx2 : userSelected[i] == idx2 ? idx1 : userSelected[i];
             } else {
                 throw new IndexOutOfRangeException(string.Format("Index's must be within range 0 to {0}", answers.Count - 1));
             }

@@ -160,6 +160,12 @@ namespace examdata.client.examProperties.answers
                                     case XML_CommentTag:
                                         this.comment = reader.Value;
                                         break;
+                                    case XML_BackColor:
+                                        this.BackColor = utils.SerializeHelper.XMLDeserializeColorFromString(reader.Value);
+                                        break;
+                                    case XML_ForeColor:
+                                        this.ForeColor = utils.SerializeHelper.XMLDeserializeColorFromString(reader.Value);
+                                        break;
                                 }
                             }
                             // Move the reader back to the element node.

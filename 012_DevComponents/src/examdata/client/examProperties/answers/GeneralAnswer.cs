@@ -25,8 +25,8 @@ namespace examdata.client.examProperties.answers
                 swap<Item>(answers, idx1, idx2);
             else
                 throw new IndexOutOfRangeException(string.Format("Index's must be within range 0 to {0}", answers.Count - 1));
-            // Swaps only the answers list first, then fixes correctAnswers so the same options
-            // stay marked correct. userSelected is left unchanged by a swap.
+            // Swaps only the answers list first, then fixes correctAnswers and userSelected so the
+            // same options stay marked correct and selected.
             int ind1 = correctAnswers.IndexOf(idx1);
             int ind2 = correctAnswers.IndexOf(idx2);
             // If only one of the two positions is correct, the correct entry moves to the other
@@ -40,6 +40,8 @@ namespace examdata.client.examProperties.answers
                 correctAnswers.RemoveAt(ind2);
                 correctAnswers.Insert(ind2 , idx1);
             }
+            for (int i = 0; i < userSelected.Count; i++)
+                userSelected[i] = userSelected[i] == idx1 ? idx2 : userSelected[i] == idx2 ? idx1 : userSelected[i];
         }
         public static void swap<T>(List<T> list, int indexFrom, int indexTo)
         {
