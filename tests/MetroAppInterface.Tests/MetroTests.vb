@@ -20,8 +20,7 @@ Public Class MetroTests
         Assert.Equal("Contoso.Chess_8wekyb3d8bbwe!App", packages("Contoso.Chess").AppUserModelId)
         Assert.Equal(MetroPackage.AppState.RUNNING, packages("Contoso.Chess").State)
         ' The search for an AppUserModelId leaves no empty key behind for a package that has none there.
-        Dim sid As String = AccountSid.SidOf(New Security.Principal.NTAccount(Environment.UserDomainName, Environment.UserName)).ToString()
-        Assert.Null(Microsoft.Win32.Registry.Users.OpenSubKey(sid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & Chess))
+        Assert.Null(Microsoft.Win32.Registry.Users.OpenSubKey(Sid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & Chess))
         ' A later pass finds the packages it knows: it refreshes their state and reports nothing new.
         File.WriteAllText(PackagesFile, File.ReadAllText(PackagesFile).Replace(Weather & "|Suspended", Weather & "|Running"))
         Form1.PackageDiscovery.DiscoverPackages()

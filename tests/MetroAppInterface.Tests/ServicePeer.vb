@@ -64,13 +64,14 @@ Public Module Shared_
     Public ReadOnly PackagesFile As String = Path.GetTempFileName()
     Public Const Weather As String = "Contoso.Weather_1.0.0.0_x64__8wekyb3d8bbwe"
     Public Const Chess As String = "Contoso.Chess_2.1.0.0_x64__8wekyb3d8bbwe"
+    Public ReadOnly Sid As String
 
     Sub New()
         ' Mono's registry for this run, seeded with the AppUserModelIds the two ways Windows keeps
         ' them: under ActivatableClasses (Windows 8) and in an AppX class (Windows 10).
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "metro-registry-" & Guid.NewGuid().ToString("N"))).FullName)
         Environment.SetEnvironmentVariable("METRO_PACKAGES_FILE", PackagesFile)
-        Dim sid As String = MetroAppInterface.AccountSid.SidOf(New Security.Principal.NTAccount(Environment.UserDomainName, Environment.UserName)).ToString()
+        Sid = MetroAppInterface.AccountSid.SidOf(New Security.Principal.NTAccount(Environment.UserDomainName, Environment.UserName)).ToString()
         Registry.Users.CreateSubKey(sid & "\SOFTWARE\Classes\ActivatableClasses\Package\" & Weather & "\Server\App").SetValue("AppUserModelId", "Contoso.Weather_8wekyb3d8bbwe!App")
         Using appx = Registry.Users.CreateSubKey(sid & "\SOFTWARE\Classes\AppX4hxtad77fbk3\Application")
             appx.SetValue("ApplicationName", "@{" & Chess & "?ms-resource://Chess/Resources/AppName}")
