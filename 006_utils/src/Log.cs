@@ -123,10 +123,11 @@ namespace utils
             checkAndLoadloggingdetail();
 
             // Errors are also written straight to the critical error file, whether or not a
-            // category accepts them.
+            // category accepts them. Without arguments the text is written as it is, as the
+            // worker writes it.
             if (level == LogLevel.Error)
             {
-                LogCritialError(string.Format(format, args));
+                LogCritialError(args == null || args.Length == 0 ? format : string.Format(format, args));
             }
 
             QueueMessage(szCategoryName, level, format, args);

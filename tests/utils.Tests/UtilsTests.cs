@@ -72,6 +72,7 @@ public class UtilsTests
                 "<Logging FileName=\"" + name + "\"><Cat Name=\"" + name + ".*\" Levels=\"01\"/></Logging>");
             Log.LogMessage(name + ".part", LogLevel.Backend, "not logged {0}", 1);
             Log.LogMessage(name + ".part", LogLevel.Error, "failed {0}", 42);
+            Log.LogMessage(name + ".part", LogLevel.Error, "braces {kept}");
 
             string[] files = new string[0];
             for (int i = 0; i < 100 && files.Length == 0; i++)
@@ -85,7 +86,9 @@ public class UtilsTests
             Assert.Contains(name + ".part Error thread~", text);
             Assert.Contains("failed 42", text);
             Assert.DoesNotContain("not logged", text);
+            Assert.Contains("braces {kept}", text);
             Assert.Contains("failed 42", File.ReadAllText(Log.ErrorLoggingFile));
+            Assert.Contains("braces {kept}", File.ReadAllText(Log.ErrorLoggingFile));
             File.Delete(files[0]);
         }
         finally
