@@ -186,6 +186,10 @@ namespace serverstores.Tests
             byte[] dat = File.ReadAllBytes(Dir + "exam.dat");
             byte[] header = files.getFileByID(0).getHeaderAsByteArray();
             Assert.Equal(new byte[] { 1, 0, 0, 0, 0 }.Concat(header).Concat(new byte[] { 5, 6, 7, 8, 0 }), dat);
+
+            // An id that the store never issued: the caller hears of it, and no part-written file is left.
+            Assert.ThrowsAny<Exception>(() => files.createBinaryFileFromAttachments(new List<uint> { 0, 9 }, Dir + "bad.dat"));
+            Assert.False(File.Exists(Dir + "bad.dat"));
         }
 
         [Fact]

@@ -582,6 +582,7 @@ namespace serverstores
                             catch (Exception e)
                             {
                                 Log.LogMessage("exam.server.filestore",LogLevel.LOGERROR,"filestore FAILED2 to create bytearray from attachment ids error={0}",e.ToString());
+                                throw;
                             }
                             finally
                             {
@@ -594,6 +595,9 @@ namespace serverstores
                 catch (Exception e)
                 {
                     Log.LogMessage("exam.server.filestore",LogLevel.LOGERROR,"Exception creating save file from attachment ids error={0}",e.ToString());
+                    // The caller is told, and a part-written file is not left to be sent.
+                    if (File.Exists(szFileName)) File.Delete(szFileName);
+                    throw;
                 }
 
             }
