@@ -79,7 +79,10 @@ namespace ExamStart.Tests
         {
             File.WriteAllBytes(Path.Combine(Dir, "work.txt"), new byte[] { 7, 8, 9 });
             ExamStart.Host.Ask = (command, filter) => command == "User_Open" ? Path.Combine(Dir, "work.txt") : null;
-            WindowExamTaker taker = Deploy(Exams.Seed(server, "Take me", "t", 600, Exams.Choice, Exams.Written, Exams.FileAnswer));
+            uint exam = Exams.Seed(server, "Take me", "t", 600, Exams.Choice, Exams.Written, Exams.FileAnswer);
+            // A question's text with the '@' that separates the message's fields.
+            serverstores.ServerExamMassStore.getServerExamMassStore().getExam(exam).GetQuestionByIndexInThisExam(0).questionDetail.text = "Pick @ once";
+            WindowExamTaker taker = Deploy(exam);
 
             Gui.MouseUp(taker, "btnStart");
             Gui.Until(() => Gui.Find<Control>(taker, "ExamProgressBar").Text.EndsWith(" of 00:10:00"), "the exam timer");
@@ -89,6 +92,7 @@ namespace ExamStart.Tests
 
             CheckBox yes = Gui.Get(() => Gui.All(taker).OfType<CheckBox>().First(c => c.Text == "yes"));
             Assert.True(Gui.Get(() => Gui.OnScreen(yes, taker)), "the question is on screen");
+            Assert.Equal("Pick @ once", Gui.Get(() => Gui.Find<Control>(taker, "QuestionTextLabel").Text));
             Gui.Do(() => yes.Checked = true);
             Gui.MouseUp(taker, "btnNext");
             string[] s = NextStatus();
@@ -97,9 +101,11 @@ namespace ExamStart.Tests
             examdata.client.examProperties.answers.AnswerUtils.populateFromStudentXML(s[11], choice);
             Assert.Equal(1, choice.answerDetail.mark());
             Gui.Until(() => Gui.Find<TextBoxBase>(taker, "EssayTextBox") != null, "the written question");
-            Gui.Do(() => Gui.Find<TextBoxBase>(taker, "EssayTextBox").Text = "because");
+            Gui.Do(() => Gui.Find<TextBoxBase>(taker, "EssayTextBox").Text = "because @ noon");
             Gui.MouseUp(taker, "btnPrev");
-            Assert.Contains("because", NextStatus()[11]);
+            Question written = Exams.Written(1);
+            AnswerUtils.populateFromStudentXML(NextStatus()[11], written);
+            Assert.Equal("because @ noon", ((Essay)written.answerDetail).UserText);
             // Jump: a click on the third question's number.
             Gui.Do(() =>
             {

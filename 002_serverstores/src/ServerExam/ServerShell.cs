@@ -1016,8 +1016,10 @@ namespace ServerExam
                 try
                 {
                     fileshare = string.Join(string.Concat('@'), SendExamDatFile(StaticValues.FileSendPath + "exam.dat"));
-                    // The exam XML and the file share parts are split by the 0x02 character.
-                    ret = utils.XMLSerialize.StringSerialize(examStoreDeployable, typeof(ServerExamMassStore), false, false) +
+                    // The exam XML and the file share parts are split by the 0x02 character. '@'
+                    // separates the SendExam message's fields, so in the XML it goes as a
+                    // character reference, which the student's XML reader reads back as '@'.
+                    ret = utils.XMLSerialize.StringSerialize(examStoreDeployable, typeof(ServerExamMassStore), false, false).Replace("@", "&#64;") +
                                      (char)2 + fileshare;
                 }
                 catch (Exception)

@@ -939,7 +939,9 @@ namespace ClientExam
             XmlTextWriter xDoc = new XmlTextWriter(strStream);
             item.XmlSerialize(xDoc);
             xDoc.Close();
-            return (strStream.ToString());
+            // '@' separates the message's fields, so it goes as a character reference, which
+            // the server's XML reader reads back as '@'.
+            return (strStream.ToString().Replace("@", "&#64;"));
         }
 
         internal void updateQuestion(uint curInd, examdata.client.examProperties.Question updatedQuestion)

@@ -256,7 +256,9 @@ namespace examlib
 
                 if (this.questionDisplay1.QuestionToDisplay != null)
                 {
-                    _strCurrentAnswerXML = AnswerUtils.generateXMLStrForStudent(this.questionDisplay1.QuestionToDisplay);
+                    // '@' separates the status message's fields; as a character reference the
+                    // teacher's XML reader reads it back as '@'.
+                    _strCurrentAnswerXML = AnswerUtils.generateXMLStrForStudent(this.questionDisplay1.QuestionToDisplay).Replace("@", "&#64;");
                     timeTaken = this.questionDisplay1.QuestionToDisplay.getTimeTaken();
 
                     // A file answer is written under a new GUID name into FileSendPath and then

@@ -872,7 +872,9 @@ namespace ClientExam
             XmlTextWriter xmlWriter = new XmlTextWriter(writer);
             item.XmlSerialize(xmlWriter);
             xmlWriter.Close();
-            return writer.ToString();
+            // '@' separates the message's fields, so it goes as a character reference, which
+            // the server's XML reader reads back as '@'.
+            return writer.ToString().Replace("@", "&#64;");
         }
 
         internal void updateQuestion(UInt32 curInd, Question updatedQuestion)
