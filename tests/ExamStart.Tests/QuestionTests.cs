@@ -160,6 +160,20 @@ namespace ExamStart.Tests
                             Gui.ClickText(editor, add);
                         Gui.Until(() => (rows = Gui.All(editor).Where(c => names.Contains(c.Name)).ToArray()).Length == 9, "three rows of " + add);
                         Assert.Empty(Gui.Get(() => rows.OfType<TextBox>().SelectMany(a => rows.Where(b => a != b && a.Bounds.IntersectsWith(b.Bounds)).Select(b => a.Name + " over " + b.Name)).ToArray()));
+                        if (add == "Add Answer Option")
+                        {
+                            // The first option, the correct answer in two places, renamed: both take the new name.
+                            DragDrop dd = Gui.Get(() => (DragDrop)Gui.All(editor).OfType<examlib.UserControls.DragDropUI.DragDropControl>().First().QuestionToDisplay.answerDetail);
+                            TextBox first = (TextBox)rows.Single(r => r.Name == "txt0");
+                            Gui.Do(() =>
+                            {
+                                foreach (int y in new[] { 100, 150 })
+                                    dd.CorrectAnswers.Add(new ItemLocation(dd.massStore, new Point(10, y), examdata.StaticValues.ItemMinSize, first.Text, uint.MaxValue));
+                                first.Text = "cat";
+                                Gui.Raise(first, "OnLostFocus", System.EventArgs.Empty);
+                            });
+                            Assert.Equal(new[] { "cat", "cat" }, Gui.Get(() => dd.CorrectAnswers.Select(a => a.Text).ToArray()));
+                        }
                     }
                 StepThroughPanels(editor);
                 Save(editor);
@@ -186,7 +200,7 @@ namespace ExamStart.Tests
         {
             NewExam("Choices");
             Save(AddQuestion("Essay", "First"));
-            QuestionEditWizard editor = AddQuestion("MultiChoice", "Pick one");
+            QuestionEditWizard editor = AddQuestion("MultiChoice", "Pick one, ask@desk");
             Gui.Do(() => Gui.Find<Button>(editor, "btnTiming").PerformClick());
             AddChoices(editor, "red", "blue");
 
@@ -208,8 +222,8 @@ namespace ExamStart.Tests
             });
             Save(editor);
 
-            Gui.Until(() => (StoredQuestion("Pick one")?.answerDetail as MultiChoice)?.CorrectAnswersContains(0) == true, "the stored correct answer");
-            MultiChoice mc = (MultiChoice)StoredQuestion("Pick one").answerDetail;
+            Gui.Until(() => (StoredQuestion("Pick one, ask@desk")?.answerDetail as MultiChoice)?.CorrectAnswersContains(0) == true, "the stored correct answer");
+            MultiChoice mc = (MultiChoice)StoredQuestion("Pick one, ask@desk").answerDetail;
             Assert.Equal(new[] { "red", "blue" }, new[] { mc.getAnswer(0).Text, mc.getAnswer(1).Text });
             Assert.Equal(3, mc.MarksPerItem);
             Assert.Equal(90, mc.TimeAllowed);
@@ -221,7 +235,7 @@ namespace ExamStart.Tests
                 Point end = lv.PointToScreen(new Point(5, lv.ClientSize.Height - 5));
                 Gui.Raise(lv, "OnDragDrop", new DragEventArgs(new DataObject(lv.Items[0]), 0, end.X, end.Y, DragDropEffects.Move, DragDropEffects.Move));
             });
-            Gui.Until(() => StoredQuestion("Pick one") != null && StoredExam("Choices").GetQuestionByIndexInThisExam(0)?.questionDetail.text == "Pick one", "the new order on the server");
+            Gui.Until(() => StoredQuestion("Pick one, ask@desk") != null && StoredExam("Choices").GetQuestionByIndexInThisExam(0)?.questionDetail.text == "Pick one, ask@desk", "the new order on the server");
 
             Gui.Do(() => Questions.Items[1].Selected = true);
             Gui.Click(Wizard, "btnDeleteQuestion");

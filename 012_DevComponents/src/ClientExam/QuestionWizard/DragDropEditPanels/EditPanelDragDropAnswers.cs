@@ -349,7 +349,7 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
                     {
                         if (itLoc.Text != txt.Text)
                         {
-                            // The first correct answer that uses the old answer text gets converted to the new text also
+                            // Every correct answer that uses the old answer text gets converted to the new text also
                             for (int ii = 0; ii < _answer.CorrectAnswers.Count; ii++)
                             {
                                 // This compares against itLoc.Text before it is updated below, so
@@ -357,7 +357,6 @@ namespace ClientExam.QuestionWizard.DragDropEditPanels
                                 if (_answer.CorrectAnswers[ii].Text == itLoc.Text)
                                 {
                                     _answer.CorrectAnswers[ii].Text = txt.Text;
-                                    break;
                                 }
                             }
 
