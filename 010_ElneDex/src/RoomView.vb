@@ -126,6 +126,8 @@ Public Class RoomView
     End Sub
 
     Private Sub lvRoomView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvRoomView.MouseDown
+        ' A new press comes after any late MouseUp of a drag that the timer ended.
+        m_TimerDidMouseUp = False
         If e.Button = Windows.Forms.MouseButtons.Left Then
             'select which item i sbeing clicked
             m_SelectedItem = lvRoomView.GetItemAt(e.X, e.Y)
@@ -145,8 +147,8 @@ Public Class RoomView
 
     Private Sub lvRoomView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvRoomView.MouseUp
         Try
-            ' m_TimerDidMouseUp is cleared only by a left press on an item. Until then every
-            ' mouse-up, right-clicks included, leaves here.
+            ' m_TimerDidMouseUp is cleared by the next press, so only the late mouse-up of a drag
+            ' that the timer ended leaves here.
             If m_TimerDidMouseUp Then Exit Sub  'already caught it
 
             If m_UserPositionsChanged Then

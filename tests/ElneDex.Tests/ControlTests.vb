@@ -216,6 +216,13 @@ Public Class ControlTests
                       Pump(200)
                       Assert.Equal({start.X + 30, start.Y + 20}, {c.UserPositions(0).RoomPositionX, c.UserPositions(0).RoomPositionY})
                       Assert.True(c.MadeRoomLayoutChanges)
+                      ' The timer ended that drag; a right-click on PC1 after it still reaches the host.
+                      Dim menuFor As New List(Of String)
+                      AddHandler c.UserMouseUp, Sub(x, y, u) menuFor.Add(u.ComputerName)
+                      Dim at As Point = lv.Items(0).Position
+                      Send(lv, &H204, at.X + 10, at.Y + 10, 2)
+                      Send(lv, &H205, at.X + 10, at.Y + 10)
+                      Assert.Equal({"PC1"}, menuFor)
                       Assert.Empty(errors)
                   End Using
               End Sub)
