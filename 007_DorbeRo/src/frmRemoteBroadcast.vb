@@ -175,6 +175,8 @@ Public Class FRMRemoteBroadcast
             Cursor.Hide()
             Me.TopMost = True
             timer1.Interval = 1000
+            ' The tick sets TopMost, so it is raised on the form's thread.
+            timer1.SynchronizingObject = Me
             timer1.AutoReset = True
             timer1.Start()
             Me.BringToFront()
