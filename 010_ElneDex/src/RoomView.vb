@@ -137,7 +137,6 @@ Public Class RoomView
             ' the timer off.
             m_UserPositionsChanged = False
             m_MouseDown = True
-            m_TimerDidMouseUp = False
             tmrDoMove.Enabled = True
             ' Screen coordinates are used because the timer compares this against
             ' Control.MousePosition, which is also in screen space.
